@@ -1,0 +1,19 @@
+Imports System.Windows
+
+Partial Public Class Application
+
+    Public Shared baderror As Boolean = False
+
+    Private Sub Application_Startup(ByVal Sender As Object, ByVal e As System.Windows.StartupEventArgs) Handles Me.Startup
+        ' Stored before the main window is created so code run during its construction can read
+        ' it.
+        cyreTia.DbCommon.versioninfo = Info.Version
+        Dim MainWindow As New MenuWiz
+        MainWindow.Show()
+        ' If a failure was flagged while the window was built or shown, the application closes
+        ' right after.
+        If baderror Then Me.Shutdown()
+
+    End Sub
+
+End Class

@@ -1,0 +1,54 @@
+Imports System.Data.OleDb
+
+Public Class BulkRecipe
+    Public bulkrecipelist As List(Of BulkRecipe)
+    Public Property recipeid As Integer
+    Public Property recipename As String
+    Public Property frequency As Integer
+    Public Property lastused As DateTime
+    Public Property numberofpeople As Integer
+    Public Property prepcooktime As Single
+
+    ''' <summary>
+    ''' Fills this instance's bulkrecipelist, which is not shared, from a fresh list. It always
+    ''' returns True, and nothing is caught, so errors propagate.
+    ''' </summary>
+    Public Function ReadRecipeList() As Boolean
+        Dim rc As Boolean = False
+
+        Dim brec As BulkRecipe
+        Dim cmd As New OleDbCommand(" ReadBulkRecipes", conn)
+
+
+        bulkrecipelist = New List(Of BulkRecipe)
+        cmd.CommandType = CommandType.StoredProcedure
+        rdr = cmd.ExecuteReader
+        While rdr.Read
+            brec = New BulkRecipe
+            brec.recipeid = rdr("RecipeId")
+            brec.recipename = rdr("RecipeName")
+            brec.frequency = rdr("Frequency")
+            brec.lastused = rdr("LastUsed")
+            ' A missing people count or preparation time is read as 0.
+            If rdr("NumberOfPeople") Is DBNull.Value Then
+                brec.numberofpeople = 0
+            Else
+                brec.numberofpeople = rdr("NumberOfPeople")
+            End If
+            If rdr("PreparationTime") Is DBNull.Value Then
+                brec.prepcooktime = 0
+            Else
+                brec.prepcooktime = rdr("PreparationTime")
+            End If
+            ' prepcooktime holds preparation plus cooking time. For example, 15 and 30 give 45. A
+            ' null cooking time adds nothing.
+            If Not rdr("CookingTime") Is DBNull.Value Then
+                brec.prepcooktime += rdr("CookingTime")
+            End If
+
+            bulkrecipelist.Add(brec)
+        End While
+
+        Return True
+    End Function
+End Class
