@@ -1,0 +1,10 @@
+Imports cyreTia
+Imports Xunit
+
+Public Class QuantityTests
+
+    <Fact>
+    Public Sub Placeholder()
+    End Sub
+
+End Class
