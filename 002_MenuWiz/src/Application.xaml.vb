@@ -4,6 +4,15 @@ Partial Public Class Application
 
     Public Shared baderror As Boolean = False
 
+    ''' <summary>
+    ''' The program's assembly information; its Version is the program version.
+    ''' </summary>
+    Friend ReadOnly Property Info As Microsoft.VisualBasic.ApplicationServices.AssemblyInfo
+        Get
+            Return New Microsoft.VisualBasic.ApplicationServices.AssemblyInfo(System.Reflection.Assembly.GetExecutingAssembly())
+        End Get
+    End Property
+
     Private Sub Application_Startup(ByVal Sender As Object, ByVal e As System.Windows.StartupEventArgs) Handles Me.Startup
         ' Stored before the main window is created so code run during its construction can read
         ' it.

@@ -180,11 +180,11 @@ End Class
 Public Class MenuViewConverter : Implements IValueConverter
     Public Function Convert(ByVal value As Object, ByVal targetType As System.Type, ByVal parameter As Object, ByVal culture As System.Globalization.CultureInfo) As Object Implements System.Windows.Data.IValueConverter.Convert
         Select Case value
-            Case mwMenus.levelno.menu 'calendar
+            Case mwMenus.levelno.lvldate 'calendar
                 Return New System.Windows.Media.Imaging.BitmapImage(New Uri("pack://application:,,,/Images/calender.png", UriKind.RelativeOrAbsolute))
-            Case mwMenus.levelno.meal 'meal
+            Case mwMenus.levelno.lvlmeal 'meal
                 Return New System.Windows.Media.Imaging.BitmapImage(New Uri("pack://application:,,,/Images/meals.png", UriKind.RelativeOrAbsolute))
-            Case mwMenus.levelno.recipe 'recipe
+            Case mwMenus.levelno.lvlrecipe 'recipe
                 Return New System.Windows.Media.Imaging.BitmapImage(New Uri("pack://application:,,,/Images/recipes.png", UriKind.RelativeOrAbsolute))
             Case Else : Return Nothing
         End Select
@@ -213,7 +213,7 @@ Public Class DishTypeConverter : Implements IValueConverter
     Public Function Convert(ByVal value As Object, ByVal targetType As System.Type, ByVal parameter As Object, ByVal culture As System.Globalization.CultureInfo) As Object Implements System.Windows.Data.IValueConverter.Convert
         ' Unlike the level and template converters, anything other than Meal falls back to the
         ' recipe icon instead of no image.
-        If value = DbCommon.mealdishtype.Meal Then
+        If value = DbCommon.mealdishtype.category Then
             Return New System.Windows.Media.Imaging.BitmapImage(New Uri("pack://application:,,,/Images/categorys.png", UriKind.RelativeOrAbsolute))
         Else
             Return New System.Windows.Media.Imaging.BitmapImage(New Uri("pack://application:,,,/Images/recipes.png", UriKind.RelativeOrAbsolute))
@@ -227,7 +227,7 @@ End Class
 Public Class mwTemplateViewConverter : Implements IValueConverter
     Public Function Convert(ByVal value As Object, ByVal targetType As System.Type, ByVal parameter As Object, ByVal culture As System.Globalization.CultureInfo) As Object Implements System.Windows.Data.IValueConverter.Convert
         Select Case value
-            Case mwTemplates.templatetype.menu
+            Case mwTemplates.templatetype.Day
                 Return New System.Windows.Media.Imaging.BitmapImage(New Uri("pack://application:,,,/Images/calender.png", UriKind.RelativeOrAbsolute))
             Case mwTemplates.templatetype.meal
                 Return New System.Windows.Media.Imaging.BitmapImage(New Uri("pack://application:,,,/Images/meals.png", UriKind.RelativeOrAbsolute))

@@ -110,3 +110,27 @@ Public Class fCompareIngredients
     End Function
 
 End Class
+
+''' <summary>
+''' The ingredient fields CompareIngredients keys on.
+''' </summary>
+Public Class IngredientDynamicSQL
+    Public STYPE As String
+    Public ITYPE As String
+    Public INAME As String
+End Class
+
+''' <summary>
+''' A step with the number CompareStepsbyNumber orders by.
+''' </summary>
+Public Class StepRecord
+    Public stepnumber As Integer
+End Class
+
+''' <summary>
+''' The ingredient fields fCompareIngredients keys on.
+''' </summary>
+Public Class fRecipeIngredient
+    Public ingredienttype As String
+    Public ingredientname As String
+End Class

@@ -28,7 +28,7 @@ Module GlobalData
   Public csdlg As MtnShop
   Public mmdlg As MtnCookIns
   Public imdlg As Images
-  Public dmdlg As DispMeal
+  Public dmdlg As MtnCookIns
   Public midlg As MveIngLocs
   Public sedlg As Settings
   Public iodlg As BulkIngredients

@@ -2,7 +2,7 @@ Option Strict Off
 Imports System.Windows
 Imports System.Windows.Controls
 Imports System.Windows.Input
-Imports Microsoft.Windows.Controls.Ribbon
+Imports System.Windows.Controls.Ribbon
 Imports cyreTia
 
 Partial Public Class MenuWiz
@@ -209,7 +209,7 @@ Partial Public Class MenuWiz
                 ' printcandidate tells PrintDlg what to print: 2 recipe, 3 shopping list, 5
                 ' cooking instructions. It is set before the dialog is constructed.
                 GlobalData.printcandidate = 2
-                reportwin = New PrintDlg With {.Owner = GlobalData.mw, .ShowInTaskbar = False, .WindowStyle = Windows.WindowStyle.SingleBorderWindow}
+                reportwin = New PrintDlg With {.Owner = GlobalData.mw, .ShowInTaskbar = False, .WindowStyle = System.Windows.WindowStyle.SingleBorderWindow}
             ' The second argument gives the position: 0 replace, 1 before, 2 after.
             Case "recreplacemenuitem"
                 GlobalData.mb.AddSelectedItem(0, 0)
@@ -364,14 +364,14 @@ Partial Public Class MenuWiz
                 GlobalData.sl.DeleteSelectedShoppingList()
             Case "slprint"
                 GlobalData.printcandidate = 3
-                reportwin = New PrintDlg With {.Owner = GlobalData.mw, .ShowInTaskbar = False, .WindowStyle = Windows.WindowStyle.SingleBorderWindow}
+                reportwin = New PrintDlg With {.Owner = GlobalData.mw, .ShowInTaskbar = False, .WindowStyle = System.Windows.WindowStyle.SingleBorderWindow}
         End Select
 
     End Sub
     Private Sub slistitems_ContextMenuOpening(ByVal sender As Object, ByVal e As System.Windows.Controls.ContextMenuEventArgs) Handles slistitems.ContextMenuOpening
         Dim mi As MenuItem
         For Each mi In slistitemscat.ContextMenu.Items
-            mi.Visibility = Windows.Visibility.Collapsed
+            mi.Visibility = System.Windows.Visibility.Collapsed
             Select Case mi.Name
                 Case "sldelete", "slprint"
                     'should be invisible if empty item
@@ -434,7 +434,7 @@ Partial Public Class MenuWiz
                 GlobalCode.DeleteSelectedCi()
             Case "ciprint"
                 GlobalData.printcandidate = 5
-                reportwin = New PrintDlg With {.Owner = GlobalData.mw, .ShowInTaskbar = False, .WindowStyle = Windows.WindowStyle.SingleBorderWindow}
+                reportwin = New PrintDlg With {.Owner = GlobalData.mw, .ShowInTaskbar = False, .WindowStyle = System.Windows.WindowStyle.SingleBorderWindow}
         End Select
 
     End Sub
@@ -466,7 +466,7 @@ Partial Public Class MenuWiz
             With GlobalData.mmdlg
                 .Owner = GlobalData.mw
                 .ShowInTaskbar = False
-                .WindowStyle = Windows.WindowStyle.SingleBorderWindow
+                .WindowStyle = System.Windows.WindowStyle.SingleBorderWindow
             End With
         End If
         ' Clearing the selection lets the same entry be picked twice in a row. The re-entry this

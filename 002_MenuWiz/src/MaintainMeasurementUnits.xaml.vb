@@ -165,8 +165,8 @@ Partial Public Class MaintainMeasurementUnits
         tqtydown.Text = ""
 
         ' The rename box is shown only in edit mode, which ProcessSelectedMu sets.
-        newname.Visibility = Windows.Visibility.Collapsed
-        nnlabel.Visibility = Windows.Visibility.Collapsed
+        newname.Visibility = System.Windows.Visibility.Collapsed
+        nnlabel.Visibility = System.Windows.Visibility.Collapsed
 
         mpick.Focus()
     End Sub
@@ -210,7 +210,7 @@ Partial Public Class MaintainMeasurementUnits
         End If
 
         count = 0
-        For Each munit As MeasurementUnit In MeasurementUnit.MeasurementUnitList()
+        For Each munit As MeasurementUnit In MeasurementUnit.measurementunitlist
             If munit.measurementunitid = mu.measurementunitid Then
                 MeasurementUnit.MeasurementUnitList.RemoveAt(count)
                 ' Leaving the loop right after RemoveAt keeps the For Each from moving on through
@@ -352,8 +352,8 @@ Partial Public Class MaintainMeasurementUnits
 
             mpick.IsEnabled = False
 
-            newname.Visibility = Windows.Visibility.Visible
-            nnlabel.Visibility = Windows.Visibility.Visible
+            newname.Visibility = System.Windows.Visibility.Visible
+            nnlabel.Visibility = System.Windows.Visibility.Visible
             update.IsEnabled = True
             delete.IsEnabled = True
             add.IsEnabled = False

@@ -2,7 +2,7 @@ Imports mwControlsLib
 Imports System.Windows
 Imports System.Windows.Controls
 Imports System.Windows.Input
-Imports Microsoft.Windows.Controls.Ribbon
+Imports System.Windows.Controls.Ribbon
 Imports cyreTia
 Imports cyreTia.Recipes
 Imports Microsoft.Win32
@@ -110,7 +110,7 @@ Partial Public Class MenuWiz
         End If
         ' This closes every window the application still has open, including non-modal ones such
         ' as the recipe list, before the settings are written.
-        For Each dialog In Windows.Application.Current.Windows
+        For Each dialog In System.Windows.Application.Current.Windows
             dialog.close
         Next
         My.Settings.mwposx = mw.Left
@@ -136,7 +136,7 @@ Partial Public Class MenuWiz
             .PopulateStoreSectionList()
             .Owner = mw
             .ShowInTaskbar = False
-            .WindowStyle = Windows.WindowStyle.ToolWindow
+            .WindowStyle = System.Windows.WindowStyle.ToolWindow
         End With
         ' When called from a recipe, the dialog opens prefilled with the typed name and its
         ' plural. Only adding is enabled.
@@ -186,7 +186,7 @@ Partial Public Class MenuWiz
         With cmdlg
             .Owner = mw
             .ShowInTaskbar = False
-            .WindowStyle = Windows.WindowStyle.ToolWindow
+            .WindowStyle = System.Windows.WindowStyle.ToolWindow
         End With
         If mrd.calledfromrecipes Then
             cmdlg.mu.measurementunitname = mrd.measurementunitname
@@ -362,7 +362,7 @@ Partial Public Class MenuWiz
         Dim fdlg As New FindDlg
         With fdlg
             .ShowInTaskbar = False
-            .WindowStyle = Windows.WindowStyle.SingleBorderWindow
+            .WindowStyle = System.Windows.WindowStyle.SingleBorderWindow
         End With
     End Sub
     Private Sub ExportRecipe_Executed(sender As Object, e As System.Windows.Input.ExecutedRoutedEventArgs)
@@ -372,7 +372,7 @@ Partial Public Class MenuWiz
             With ex
                 .Owner = mw
                 .ShowInTaskbar = False
-                .WindowStyle = Windows.WindowStyle.SingleBorderWindow
+                .WindowStyle = System.Windows.WindowStyle.SingleBorderWindow
             End With
         End If
     End Sub
@@ -382,7 +382,7 @@ Partial Public Class MenuWiz
         With im
             .Owner = mw
             .ShowInTaskbar = False
-            .WindowStyle = Windows.WindowStyle.SingleBorderWindow
+            .WindowStyle = System.Windows.WindowStyle.SingleBorderWindow
         End With
     End Sub
     Private Sub OpenCategory_Executed(sender As Object, e As System.Windows.Input.ExecutedRoutedEventArgs)

@@ -4,14 +4,13 @@ Imports System.Windows
 Imports System.Windows.Controls
 Imports System.Windows.Input
 Imports System.Windows.Media
-Imports Microsoft.Windows.Controls
 Imports cyreTia
 Imports mwControlsLib
 
 #End Region
 
 Partial Public Class MenuWiz
-    Inherits Microsoft.Windows.Controls.Ribbon.RibbonWindow
+    Inherits System.Windows.Controls.Ribbon.RibbonWindow
 
 #Region "TemplateMeals Context Actions"
     ''' <summary>

@@ -6,6 +6,6 @@ Imports System.Windows.Controls
 Imports Ionic.Zip
 
 Partial Public Class MenuWiz
-    Inherits Microsoft.Windows.Controls.Ribbon.RibbonWindow
+    Inherits System.Windows.Controls.Ribbon.RibbonWindow
 
 End Class

@@ -6,7 +6,7 @@ Imports System.Windows.Threading
 Imports System.Windows
 
 Partial Public Class MenuWiz
-    Inherits Microsoft.Windows.Controls.Ribbon.RibbonWindow
+    Inherits System.Windows.Controls.Ribbon.RibbonWindow
 
     REM "menuMaint"
 

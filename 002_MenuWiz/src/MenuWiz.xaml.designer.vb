@@ -1,5 +1,5 @@
 Partial Public Class MenuWiz
-    Inherits Microsoft.Windows.Controls.Ribbon.RibbonWindow
+    Inherits System.Windows.Controls.Ribbon.RibbonWindow
 
     '''<summary>
     '''AppGrid Name field
@@ -9,52 +9,52 @@ Partial Public Class MenuWiz
     '''<summary>
     '''mwribbon Name field
     '''</summary>
-    Friend WithEvents mwribbon As Microsoft.Windows.Controls.Ribbon.Ribbon
+    Friend WithEvents mwribbon As System.Windows.Controls.Ribbon.Ribbon
 
     '''<summary>
     '''OpenIngredient Name field
     '''</summary>
-    Friend WithEvents OpenIngredient As Microsoft.Windows.Controls.Ribbon.RibbonApplicationMenuItem
+    Friend WithEvents OpenIngredient As System.Windows.Controls.Ribbon.RibbonApplicationMenuItem
 
     '''<summary>
     '''OpenCategory Name field
     '''</summary>
-    Friend WithEvents OpenCategory As Microsoft.Windows.Controls.Ribbon.RibbonApplicationMenuItem
+    Friend WithEvents OpenCategory As System.Windows.Controls.Ribbon.RibbonApplicationMenuItem
 
     '''<summary>
     '''OpenStore Name field
     '''</summary>
-    Friend WithEvents OpenStore As Microsoft.Windows.Controls.Ribbon.RibbonApplicationMenuItem
+    Friend WithEvents OpenStore As System.Windows.Controls.Ribbon.RibbonApplicationMenuItem
 
     '''<summary>
     '''OpenMeasurementUnit Name field
     '''</summary>
-    Friend WithEvents OpenMeasurementUnit As Microsoft.Windows.Controls.Ribbon.RibbonApplicationMenuItem
+    Friend WithEvents OpenMeasurementUnit As System.Windows.Controls.Ribbon.RibbonApplicationMenuItem
 
     '''<summary>
     '''Home Name field
     '''</summary>
-    Friend WithEvents Home As Microsoft.Windows.Controls.Ribbon.RibbonTab
+    Friend WithEvents Home As System.Windows.Controls.Ribbon.RibbonTab
 
     '''<summary>
     '''Cmd Name field
     '''</summary>
-    Friend WithEvents Cmd As Microsoft.Windows.Controls.Ribbon.RibbonGroup
+    Friend WithEvents Cmd As System.Windows.Controls.Ribbon.RibbonGroup
 
     '''<summary>
     '''Selections Name field
     '''</summary>
-    Friend WithEvents Selections As Microsoft.Windows.Controls.Ribbon.RibbonGroup
+    Friend WithEvents Selections As System.Windows.Controls.Ribbon.RibbonGroup
 
     '''<summary>
     '''rmenu Name field
     '''</summary>
-    Friend WithEvents rmenu As Microsoft.Windows.Controls.Ribbon.RibbonSplitButton
+    Friend WithEvents rmenu As System.Windows.Controls.Ribbon.RibbonSplitButton
 
     '''<summary>
     '''rmenumenu Name field
     '''</summary>
-    Friend WithEvents rmenumenu As Microsoft.Windows.Controls.Ribbon.RibbonSplitButton
+    Friend WithEvents rmenumenu As System.Windows.Controls.Ribbon.RibbonSplitButton
 
     '''<summary>
     '''addnewmenu Name field
@@ -64,12 +64,12 @@ Partial Public Class MenuWiz
     '''<summary>
     '''menuitems Name field
     '''</summary>
-    Friend WithEvents menuitems As Microsoft.Windows.Controls.Ribbon.RibbonGallery
+    Friend WithEvents menuitems As System.Windows.Controls.Ribbon.RibbonGallery
 
     '''<summary>
     '''btemplateitemscat Name field
     '''</summary>
-    Friend WithEvents btemplateitemscat As Microsoft.Windows.Controls.Ribbon.RibbonGalleryCategory
+    Friend WithEvents btemplateitemscat As System.Windows.Controls.Ribbon.RibbonGalleryCategory
 
     '''<summary>
     '''menuprint Name field
@@ -84,7 +84,7 @@ Partial Public Class MenuWiz
     '''<summary>
     '''rmenutemplate Name field
     '''</summary>
-    Friend WithEvents rmenutemplate As Microsoft.Windows.Controls.Ribbon.RibbonSplitButton
+    Friend WithEvents rmenutemplate As System.Windows.Controls.Ribbon.RibbonSplitButton
 
     '''<summary>
     '''addtemplate Name field
@@ -94,12 +94,12 @@ Partial Public Class MenuWiz
     '''<summary>
     '''templateitems Name field
     '''</summary>
-    Friend WithEvents templateitems As Microsoft.Windows.Controls.Ribbon.RibbonGallery
+    Friend WithEvents templateitems As System.Windows.Controls.Ribbon.RibbonGallery
 
     '''<summary>
     '''templateitemscat Name field
     '''</summary>
-    Friend WithEvents templateitemscat As Microsoft.Windows.Controls.Ribbon.RibbonGalleryCategory
+    Friend WithEvents templateitemscat As System.Windows.Controls.Ribbon.RibbonGalleryCategory
 
     '''<summary>
     '''delmenutemplate Name field
@@ -109,7 +109,7 @@ Partial Public Class MenuWiz
     '''<summary>
     '''rslist Name field
     '''</summary>
-    Friend WithEvents rslist As Microsoft.Windows.Controls.Ribbon.RibbonSplitButton
+    Friend WithEvents rslist As System.Windows.Controls.Ribbon.RibbonSplitButton
 
     '''<summary>
     '''addnewshoplist Name field
@@ -119,12 +119,12 @@ Partial Public Class MenuWiz
     '''<summary>
     '''slistitems Name field
     '''</summary>
-    Friend WithEvents slistitems As Microsoft.Windows.Controls.Ribbon.RibbonGallery
+    Friend WithEvents slistitems As System.Windows.Controls.Ribbon.RibbonGallery
 
     '''<summary>
     '''slistitemscat Name field
     '''</summary>
-    Friend WithEvents slistitemscat As Microsoft.Windows.Controls.Ribbon.RibbonGalleryCategory
+    Friend WithEvents slistitemscat As System.Windows.Controls.Ribbon.RibbonGalleryCategory
 
     '''<summary>
     '''slprint Name field
@@ -139,7 +139,7 @@ Partial Public Class MenuWiz
     '''<summary>
     '''rcinstr Name field
     '''</summary>
-    Friend WithEvents rcinstr As Microsoft.Windows.Controls.Ribbon.RibbonSplitButton
+    Friend WithEvents rcinstr As System.Windows.Controls.Ribbon.RibbonSplitButton
 
     '''<summary>
     '''createcookinstructions Name field
@@ -149,12 +149,12 @@ Partial Public Class MenuWiz
     '''<summary>
     '''rcitems Name field
     '''</summary>
-    Friend WithEvents rcitems As Microsoft.Windows.Controls.Ribbon.RibbonGallery
+    Friend WithEvents rcitems As System.Windows.Controls.Ribbon.RibbonGallery
 
     '''<summary>
     '''rcitemscat Name field
     '''</summary>
-    Friend WithEvents rcitemscat As Microsoft.Windows.Controls.Ribbon.RibbonGalleryCategory
+    Friend WithEvents rcitemscat As System.Windows.Controls.Ribbon.RibbonGalleryCategory
 
     '''<summary>
     '''ciprint Name field
@@ -169,107 +169,107 @@ Partial Public Class MenuWiz
     '''<summary>
     '''Recipegrp Name field
     '''</summary>
-    Friend WithEvents Recipegrp As Microsoft.Windows.Controls.Ribbon.RibbonGroup
+    Friend WithEvents Recipegrp As System.Windows.Controls.Ribbon.RibbonGroup
 
     '''<summary>
     '''noserved Name field
     '''</summary>
-    Friend WithEvents noserved As Microsoft.Windows.Controls.Ribbon.RibbonComboBox
+    Friend WithEvents noserved As System.Windows.Controls.Ribbon.RibbonComboBox
 
     '''<summary>
     '''noservgal Name field
     '''</summary>
-    Friend WithEvents noservgal As Microsoft.Windows.Controls.Ribbon.RibbonGallery
+    Friend WithEvents noservgal As System.Windows.Controls.Ribbon.RibbonGallery
 
     '''<summary>
     '''Help Name field
     '''</summary>
-    Friend WithEvents Help As Microsoft.Windows.Controls.Ribbon.RibbonGroup
+    Friend WithEvents Help As System.Windows.Controls.Ribbon.RibbonGroup
 
     '''<summary>
     '''symbols Name field
     '''</summary>
-    Friend WithEvents symbols As Microsoft.Windows.Controls.Ribbon.RibbonComboBox
+    Friend WithEvents symbols As System.Windows.Controls.Ribbon.RibbonComboBox
 
     '''<summary>
     '''symbgal Name field
     '''</summary>
-    Friend WithEvents symbgal As Microsoft.Windows.Controls.Ribbon.RibbonGallery
+    Friend WithEvents symbgal As System.Windows.Controls.Ribbon.RibbonGallery
 
     '''<summary>
     '''Maint Name field
     '''</summary>
-    Friend WithEvents Maint As Microsoft.Windows.Controls.Ribbon.RibbonTab
+    Friend WithEvents Maint As System.Windows.Controls.Ribbon.RibbonTab
 
     '''<summary>
     '''MaintCmd Name field
     '''</summary>
-    Friend WithEvents MaintCmd As Microsoft.Windows.Controls.Ribbon.RibbonGroup
+    Friend WithEvents MaintCmd As System.Windows.Controls.Ribbon.RibbonGroup
 
     '''<summary>
     '''mselections Name field
     '''</summary>
-    Friend WithEvents mselections As Microsoft.Windows.Controls.Ribbon.RibbonGroup
+    Friend WithEvents mselections As System.Windows.Controls.Ribbon.RibbonGroup
 
     '''<summary>
     '''mingredient Name field
     '''</summary>
-    Friend WithEvents mingredient As Microsoft.Windows.Controls.Ribbon.RibbonSplitButton
+    Friend WithEvents mingredient As System.Windows.Controls.Ribbon.RibbonSplitButton
 
     '''<summary>
     '''mingredientitems Name field
     '''</summary>
-    Friend WithEvents mingredientitems As Microsoft.Windows.Controls.Ribbon.RibbonGallery
+    Friend WithEvents mingredientitems As System.Windows.Controls.Ribbon.RibbonGallery
 
     '''<summary>
     '''mingredientitemscat Name field
     '''</summary>
-    Friend WithEvents mingredientitemscat As Microsoft.Windows.Controls.Ribbon.RibbonGalleryCategory
+    Friend WithEvents mingredientitemscat As System.Windows.Controls.Ribbon.RibbonGalleryCategory
 
     '''<summary>
     '''mmeasure Name field
     '''</summary>
-    Friend WithEvents mmeasure As Microsoft.Windows.Controls.Ribbon.RibbonSplitButton
+    Friend WithEvents mmeasure As System.Windows.Controls.Ribbon.RibbonSplitButton
 
     '''<summary>
     '''mmeasureitems Name field
     '''</summary>
-    Friend WithEvents mmeasureitems As Microsoft.Windows.Controls.Ribbon.RibbonGallery
+    Friend WithEvents mmeasureitems As System.Windows.Controls.Ribbon.RibbonGallery
 
     '''<summary>
     '''mmeasureitemscat Name field
     '''</summary>
-    Friend WithEvents mmeasureitemscat As Microsoft.Windows.Controls.Ribbon.RibbonGalleryCategory
+    Friend WithEvents mmeasureitemscat As System.Windows.Controls.Ribbon.RibbonGalleryCategory
 
     '''<summary>
     '''mstore Name field
     '''</summary>
-    Friend WithEvents mstore As Microsoft.Windows.Controls.Ribbon.RibbonSplitButton
+    Friend WithEvents mstore As System.Windows.Controls.Ribbon.RibbonSplitButton
 
     '''<summary>
     '''mstoreitems Name field
     '''</summary>
-    Friend WithEvents mstoreitems As Microsoft.Windows.Controls.Ribbon.RibbonGallery
+    Friend WithEvents mstoreitems As System.Windows.Controls.Ribbon.RibbonGallery
 
     '''<summary>
     '''mstoreitemscat Name field
     '''</summary>
-    Friend WithEvents mstoreitemscat As Microsoft.Windows.Controls.Ribbon.RibbonGalleryCategory
+    Friend WithEvents mstoreitemscat As System.Windows.Controls.Ribbon.RibbonGalleryCategory
 
     '''<summary>
     '''Ingredients Name field
     '''</summary>
-    Friend WithEvents Ingredients As Microsoft.Windows.Controls.Ribbon.RibbonGroup
+    Friend WithEvents Ingredients As System.Windows.Controls.Ribbon.RibbonGroup
 
     '''<summary>
     '''MaintMaint Name field
     '''</summary>
-    Friend WithEvents MaintMaint As Microsoft.Windows.Controls.Ribbon.RibbonGroup
+    Friend WithEvents MaintMaint As System.Windows.Controls.Ribbon.RibbonGroup
 
     '''<summary>
     '''MaintHelp Name field
     '''</summary>
-    Friend WithEvents MaintHelp As Microsoft.Windows.Controls.Ribbon.RibbonGroup
+    Friend WithEvents MaintHelp As System.Windows.Controls.Ribbon.RibbonGroup
 
     '''<summary>
     '''AppBodyGrid Name field

@@ -9,18 +9,14 @@ Imports System.Windows.Automation
 Imports System.Printing
 Imports Microsoft.Win32
 Imports WF = System.Windows.Forms
-Imports Microsoft.Windows
-Imports Microsoft.Windows.Controls
-Imports Microsoft.Windows.Controls.Primitives
-Imports Microsoft.Windows.Controls.Ribbon
-Imports Microsoft.Windows.Controls.Ribbon.Primitives
+Imports System.Windows.Controls.Ribbon
+Imports System.Windows.Controls.Ribbon.Primitives
 Imports System.Windows.Markup
-Imports mwDataManager
 
 
 #End Region
 Partial Public Class MenuWiz
-    Inherits Microsoft.Windows.Controls.Ribbon.RibbonWindow
+    Inherits System.Windows.Controls.Ribbon.RibbonWindow
 
 #Region "Controls"
 #End Region

@@ -433,13 +433,13 @@ Partial Public Class MtnCookIns
         Dim selectedbtn As String = CType(sender, RadioButton).Name
         Select Case selectedbtn
             Case "off"
-                ci.ciheaderrec.ciinitialstartoption = CookIns.cookstart.None
+                ci.ciheaderrec.ciinitialstartoption = CookIns.startopt.off
             Case "asplanned"
-                ci.ciheaderrec.ciinitialstartoption = CookIns.cookstart.Serve
+                ci.ciheaderrec.ciinitialstartoption = CookIns.startopt.startasplanned
             Case "startnow"
-                ci.ciheaderrec.ciinitialstartoption = CookIns.cookstart.Now
+                ci.ciheaderrec.ciinitialstartoption = CookIns.startopt.startnow
             Case "atselection"
-                ci.ciheaderrec.ciinitialstartoption = CookIns.cookstart.Selection
+                ci.ciheaderrec.ciinitialstartoption = CookIns.startopt.startatselection
         End Select
         SetStartOption()
 
@@ -542,14 +542,14 @@ SkipSort:
 
         start.IsEnabled = True
         Select Case ci.ciheaderrec.ciinitialstartoption
-            Case CookIns.cookstart.None
+            Case CookIns.startopt.off
                 off.IsChecked = True
                 start.IsEnabled = False
-            Case CookIns.cookstart.Selection
+            Case CookIns.startopt.startatselection
                 atselection.IsChecked = True
-            Case CookIns.cookstart.Serve
+            Case CookIns.startopt.startasplanned
                 asplanned.IsChecked = True
-            Case CookIns.cookstart.Now
+            Case CookIns.startopt.startnow
                 startnow.IsChecked = True
         End Select
     End Sub
@@ -798,7 +798,7 @@ SkipSort:
                 times(0) = stepspan.ToString("c")
                 times(1) = checkspan.ToString("c")
                 times(2) = endspan.ToString("c")
-                Me.Dispatcher.BeginInvoke(Windows.Threading.DispatcherPriority.Normal, _
+                Me.Dispatcher.BeginInvoke(System.Windows.Threading.DispatcherPriority.Normal, _
                                           New updatedelegate(AddressOf UpdateTimes), times)
                 Thread.Sleep(onesecond)
                 stepspan -= onesecond
@@ -818,7 +818,7 @@ SkipSort:
             Else
                 playmusic(0) = False
             End If
-            Me.Dispatcher.BeginInvoke(Windows.Threading.DispatcherPriority.Normal, _
+            Me.Dispatcher.BeginInvoke(System.Windows.Threading.DispatcherPriority.Normal, _
                                           New paramdelegate(AddressOf Me.Wakeup), playmusic)
 
         End While

@@ -145,10 +145,10 @@ Public Class MtnMenus
         insertorupdate = False
         GlobalData.currentfunctionname = "menu"
         GlobalData.mw.mstartdate.IsEnabled = True
-        GlobalData.mw.maintmenu.Visibility = Windows.Visibility.Visible
+        GlobalData.mw.maintmenu.Visibility = System.Windows.Visibility.Visible
         GlobalData.mw.menutemplateused.Focus()
         GlobalData.mw.mnumberofpeople.Text = My.Settings.defpeopleserved
-        GlobalData.mw.mmenugb.Visibility = Windows.Visibility.Collapsed
+        GlobalData.mw.mmenugb.Visibility = System.Windows.Visibility.Collapsed
         GlobalData.mw.menutemplateused.ItemsSource = mwTemplates.templatelist
         GlobalData.datahaschanged = False
 
@@ -200,7 +200,7 @@ Public Class MtnMenus
         GlobalData.mw.menuname.Text += " - " & newdate.ToShortDateString
         GlobalData.mw.menuname.IsEnabled = False
         GlobalData.mw.mstartdate.IsEnabled = False
-        GlobalData.mw.mmenugb.Visibility = Windows.Visibility.Visible
+        GlobalData.mw.mmenugb.Visibility = System.Windows.Visibility.Visible
 
         If bm.sourcetype = 0 Then
             'copy template to mt object
@@ -277,7 +277,7 @@ Public Class MtnMenus
         GlobalData.mw.menulb.Items.Clear()
         GlobalData.mw.menulb.ItemsSource = bm.MenuViewlist
         GlobalData.mw.menutemplateused.IsEnabled = False
-        GlobalData.mw.buildmenu.Visibility = Windows.Visibility.Collapsed
+        GlobalData.mw.buildmenu.Visibility = System.Windows.Visibility.Collapsed
         GlobalData.datahaschanged = True
     End Function
 
@@ -382,7 +382,7 @@ Public Class MtnMenus
             End If
         End If
         ClearMenuFields()
-        GlobalData.mw.maintmenu.Visibility = Windows.Visibility.Hidden
+        GlobalData.mw.maintmenu.Visibility = System.Windows.Visibility.Hidden
         GlobalData.currentfunctionname = ""
         GlobalData.currentitemid = -1
         GlobalData.mw.AppBodyGrid.Background.Opacity = GlobalData.bgimageopacity
@@ -514,7 +514,7 @@ Public Class MtnMenus
         GlobalData.mw.buildmenu.IsEnabled = False
 
 
-        GlobalData.mw.mmenugb.Visibility = Windows.Visibility.Visible
+        GlobalData.mw.mmenugb.Visibility = System.Windows.Visibility.Visible
         Return True
 
     End Function
@@ -597,7 +597,7 @@ Public Class MtnMenus
             bm.sourcetype = 0            'source = template
             bm.sourceid = menutemplate.templateid
         End If
-        GlobalData.mw.buildmenu.Visibility = Windows.Visibility.Visible
+        GlobalData.mw.buildmenu.Visibility = System.Windows.Visibility.Visible
         Return True
     End Function
 
@@ -634,12 +634,12 @@ Public Class MtnMenus
         bm.BuildMenuList(bm.numberofdays, newdate)
         GlobalData.mw.menulb.ItemsSource = bm.MenuViewlist
 
-        GlobalData.mw.maintmenu.Visibility = Windows.Visibility.Visible
+        GlobalData.mw.maintmenu.Visibility = System.Windows.Visibility.Visible
         GlobalData.mw.numberofpeople.Focus()
         GlobalData.mw.mstartdate.IsEnabled = False
         GlobalData.mw.menuname.IsEnabled = False
         GlobalData.mw.menutemplateused.IsEnabled = False
-        GlobalData.mw.buildmenu.Visibility = Windows.Visibility.Collapsed
+        GlobalData.mw.buildmenu.Visibility = System.Windows.Visibility.Collapsed
         'turn image to semi opaque to fade main body of window
         GlobalData.mw.maintmenu.Background.Opacity = GlobalData.bgimageopacity
         GlobalData.mw.AppBodyGrid.Background.Opacity = 0
@@ -723,7 +723,7 @@ Public Class MtnMenus
         End If
 
         Dim idx As Integer = 0
-        For Each ms In mwMenus.menulist
+        For Each ms As mwMenus In mwMenus.menulist
             If ms.menuid = bm.menuid Then
                 ' Exit For right after the assignment keeps the enumerator from advancing over the
                 ' changed list.
@@ -749,7 +749,7 @@ Public Class MtnMenus
         bm.numberofdays = GlobalData.mw.numberofdays.Text
         bm.numberofpeople = GlobalData.mw.mnumberofpeople.Text
 
-        For Each ms In mwMenus.menulist
+        For Each ms As mwMenus In mwMenus.menulist
             If mcode.Trim.ToLower = ms.menuname.Trim.ToLower And (bm.menuid <> ms.menuid) Then
                 GlobalData.mw.messages.Text = "Menu with " & mcode & " already exists. Please choose another name or date."
                 Beep()

@@ -36,7 +36,7 @@ Partial Public Class MtnShop
         ' Owned by the main window, so it stays above it and is left out of the taskbar.
         Me.Owner = GlobalData.mw
         Me.ShowInTaskbar = False
-        Me.WindowStyle = Windows.WindowStyle.ToolWindow
+        Me.WindowStyle = System.Windows.WindowStyle.ToolWindow
         shname.Focus()
 
     End Sub
@@ -324,8 +324,8 @@ Partial Public Class MtnShop
             shsections.Items.Clear()
             shname.IsEnabled = True
             shind.IsChecked = False
-            shnewname.Visibility = Windows.Visibility.Hidden
-            shnnlabel.Visibility = Windows.Visibility.Hidden
+            shnewname.Visibility = System.Windows.Visibility.Hidden
+            shnnlabel.Visibility = System.Windows.Visibility.Hidden
             shupdate.IsEnabled = False
             shdelete.IsEnabled = False
             shcopy.IsEnabled = False
@@ -457,8 +457,8 @@ Partial Public Class MtnShop
             shind.IsChecked = False
         End If
         shname.IsEnabled = False
-        shnewname.Visibility = Windows.Visibility.Visible
-        shnnlabel.Visibility = Windows.Visibility.Visible
+        shnewname.Visibility = System.Windows.Visibility.Visible
+        shnnlabel.Visibility = System.Windows.Visibility.Visible
         shupdate.IsEnabled = True
         shdelete.IsEnabled = True
         shcopy.IsEnabled = True

@@ -22,9 +22,9 @@ Public Class MtnShopList
         GlobalData.mw.slmenusource.Text = ""
         GlobalData.mw.slmanualbrand.Text = ""
         ' Restoring these controls lets the next list add staples and a menu again.
-        GlobalData.mw.sladdregulars.Visibility = Windows.Visibility.Visible
-        GlobalData.mw.sladdlabel.Visibility = Windows.Visibility.Visible
-        GlobalData.mw.slgetmenu.Visibility = Windows.Visibility.Visible
+        GlobalData.mw.sladdregulars.Visibility = System.Windows.Visibility.Visible
+        GlobalData.mw.sladdlabel.Visibility = System.Windows.Visibility.Visible
+        GlobalData.mw.slgetmenu.Visibility = System.Windows.Visibility.Visible
         Return True
     End Function
 
@@ -46,7 +46,7 @@ Public Class MtnShopList
             End If
         End If
         ClearAllFields()
-        mw.maintslist.Visibility = Windows.Visibility.Hidden
+        mw.maintslist.Visibility = System.Windows.Visibility.Hidden
         currentfunctionname = ""
         appbodyopen = False
         GlobalData.mw.AppBodyGrid.Background.Opacity = GlobalData.bgimageopacity
@@ -88,7 +88,7 @@ Public Class MtnShopList
         shl.slistdate = Today.ToShortDateString
 
         mw.slmenusource.IsEnabled = True
-        mw.maintslist.Visibility = Windows.Visibility.Visible
+        mw.maintslist.Visibility = System.Windows.Visibility.Visible
 
         mw.slistname.Focus()
 
@@ -244,11 +244,11 @@ Public Class MtnShopList
         ' Controls for sources already in the saved list are hidden, matching the state left by
         ' ReadShopList.
         If shl.slistregular <> 0 Then
-            mw.sladdregulars.Visibility = Windows.Visibility.Collapsed
-            mw.sladdlabel.Visibility = Windows.Visibility.Collapsed
+            mw.sladdregulars.Visibility = System.Windows.Visibility.Collapsed
+            mw.sladdlabel.Visibility = System.Windows.Visibility.Collapsed
         End If
         If shl.slistmenuid <> 0 Then
-            mw.slgetmenu.Visibility = Windows.Visibility.Collapsed
+            mw.slgetmenu.Visibility = System.Windows.Visibility.Collapsed
             For Each tmenu As mwMenus In mwMenus.menulist
                 If tmenu.menuid = shl.slistmenuid Then
                     shl.menurec = tmenu
@@ -275,7 +275,7 @@ Public Class MtnShopList
 
         MergeShoppingLists()
 
-        mw.maintslist.Visibility = Windows.Visibility.Visible
+        mw.maintslist.Visibility = System.Windows.Visibility.Visible
 
         mw.slistname.Focus()
         mw.slmenusource.ItemsSource = mwMenus.menulist
@@ -342,12 +342,12 @@ Public Class MtnShopList
         ' Each source is hidden or disabled once used, so the same menu or staples cannot be
         ' merged in twice.
         If opt = 1 Then
-            mw.slgetmenu.Visibility = Windows.Visibility.Collapsed
+            mw.slgetmenu.Visibility = System.Windows.Visibility.Collapsed
             mw.slmenusource.IsEnabled = False
             mw.slmenusource.SelectedItem = shl.menurec
         Else
-            mw.sladdregulars.Visibility = Windows.Visibility.Collapsed
-            mw.sladdlabel.Visibility = Windows.Visibility.Collapsed
+            mw.sladdregulars.Visibility = System.Windows.Visibility.Collapsed
+            mw.sladdlabel.Visibility = System.Windows.Visibility.Collapsed
         End If
     End Sub
 
@@ -427,7 +427,7 @@ Public Class MtnShopList
         ' The regulars flag comes from the add-regulars button being collapsed. ReadShopList(2)
         ' collapses it after adding staples, and ReadSelectedSList collapses it for lists saved
         ' with staples.
-        If mw.sladdregulars.Visibility = Windows.Visibility.Collapsed Then
+        If mw.sladdregulars.Visibility = System.Windows.Visibility.Collapsed Then
             shl.slistregular = 1
         Else
             shl.slistregular = 0

@@ -40,14 +40,14 @@ Partial Public Class RepIng
             checktoggle.Content = "Untick All"
             Me.currtick = False
 
-            deleteafterlb.Visibility = Windows.Visibility.Visible
-            deleteaftercb.Visibility = Windows.Visibility.Visible
+            deleteafterlb.Visibility = System.Windows.Visibility.Visible
+            deleteaftercb.Visibility = System.Windows.Visibility.Visible
         Else
             checktoggle.Content = "Tick All"
             Me.currtick = True
 
-            deleteafterlb.Visibility = Windows.Visibility.Collapsed
-            deleteaftercb.Visibility = Windows.Visibility.Collapsed
+            deleteafterlb.Visibility = System.Windows.Visibility.Collapsed
+            deleteaftercb.Visibility = System.Windows.Visibility.Collapsed
             deleteaftercb.IsChecked = False
 
         End If
@@ -78,8 +78,8 @@ Partial Public Class RepIng
         recipeitemgrid.ItemsSource = Nothing
         recipeitemgrid.ItemsSource = rbi.recipelist
 
-        deleteafterlb.Visibility = Windows.Visibility.Visible
-        deleteaftercb.Visibility = Windows.Visibility.Visible
+        deleteafterlb.Visibility = System.Windows.Visibility.Visible
+        deleteaftercb.Visibility = System.Windows.Visibility.Visible
 
         Return True
 
@@ -99,7 +99,7 @@ Partial Public Class RepIng
 
     Private Sub ReplaceIngredient()
 
-        If irdfrom Is Nothing OrElse irdto Is Nothing OrElse irdfrom.ingr.ingredientid = -1 Or irdto.ingr.ingredientid = -1 Then
+        If irdfrom.ingr Is Nothing OrElse irdto.ingr Is Nothing OrElse irdfrom.ingr.ingredientid = -1 Or irdto.ingr.ingredientid = -1 Then
             repingmsg.Text = "You have to select both the from and to ingredient.  No changes made"
             Beep()
             Exit Sub
@@ -219,8 +219,8 @@ Partial Public Class RepIng
             End If
         Next
 
-        deleteafterlb.Visibility = Windows.Visibility.Visible
-        deleteaftercb.Visibility = Windows.Visibility.Visible
+        deleteafterlb.Visibility = System.Windows.Visibility.Visible
+        deleteaftercb.Visibility = System.Windows.Visibility.Visible
 
     End Sub
 
@@ -230,8 +230,8 @@ Partial Public Class RepIng
     ''' </summary>
     Private Sub selcheckbox_UnChecked(sender As Object, e As RoutedEventArgs)
 
-        deleteafterlb.Visibility = Windows.Visibility.Collapsed
-        deleteaftercb.Visibility = Windows.Visibility.Collapsed
+        deleteafterlb.Visibility = System.Windows.Visibility.Collapsed
+        deleteaftercb.Visibility = System.Windows.Visibility.Collapsed
         deleteaftercb.IsChecked = False
 
     End Sub

@@ -119,28 +119,28 @@ Partial Public Class Settings
         '
         ' Show the relevant settings data for the selected item
         '
-        general.Visibility = Windows.Visibility.Collapsed
-        recipes.Visibility = Windows.Visibility.Collapsed
-        ci.Visibility = Windows.Visibility.Collapsed
-        retention.Visibility = Windows.Visibility.Collapsed
-        backgrnd.Visibility = Windows.Visibility.Collapsed
-        version.Visibility = Windows.Visibility.Collapsed
+        general.Visibility = System.Windows.Visibility.Collapsed
+        recipes.Visibility = System.Windows.Visibility.Collapsed
+        ci.Visibility = System.Windows.Visibility.Collapsed
+        retention.Visibility = System.Windows.Visibility.Collapsed
+        backgrnd.Visibility = System.Windows.Visibility.Collapsed
+        version.Visibility = System.Windows.Visibility.Collapsed
 
         Dim headname = CType(sender, ListBoxItem).Name
 
         Select Case headname
             Case "headgeneral"
-                general.Visibility = Windows.Visibility.Visible
+                general.Visibility = System.Windows.Visibility.Visible
             Case "headrecipe"
-                recipes.Visibility = Windows.Visibility.Visible
+                recipes.Visibility = System.Windows.Visibility.Visible
             Case "headci"
-                ci.Visibility = Windows.Visibility.Visible
+                ci.Visibility = System.Windows.Visibility.Visible
             Case "headretention"
-                retention.Visibility = Windows.Visibility.Visible
+                retention.Visibility = System.Windows.Visibility.Visible
             Case "headbackground"
-                backgrnd.Visibility = Windows.Visibility.Visible
+                backgrnd.Visibility = System.Windows.Visibility.Visible
             Case "headversion"
-                version.Visibility = Windows.Visibility.Visible
+                version.Visibility = System.Windows.Visibility.Visible
         End Select
 
     End Sub

@@ -157,8 +157,8 @@ Class MaintainIngredients
         deleteingredient.IsEnabled = True
         updateingredient.IsEnabled = True
         addingredient.IsEnabled = False
-        newingredientname.Visibility = Windows.Visibility.Visible
-        newingredientlabel.Visibility = Windows.Visibility.Visible
+        newingredientname.Visibility = System.Windows.Visibility.Visible
+        newingredientlabel.Visibility = System.Windows.Visibility.Visible
         ' The picker stays locked while an ingredient is being edited; ClearIngredientDlgFields
         ' unlocks it.
         ipick.IsEnabled = False
@@ -206,8 +206,8 @@ Class MaintainIngredients
         ingredientrec.ingredientlocationlist = New ObservableCollection(Of IngredientLocation)
         locations.ItemsSource = Nothing
         'change enable and disable buttons for an ingredient change
-        newingredientname.Visibility = Windows.Visibility.Hidden
-        newingredientlabel.Visibility = Windows.Visibility.Hidden
+        newingredientname.Visibility = System.Windows.Visibility.Hidden
+        newingredientlabel.Visibility = System.Windows.Visibility.Hidden
         ipick.IsEnabled = True
         deleteingredient.IsEnabled = False
         updateingredient.IsEnabled = False
@@ -311,7 +311,7 @@ Class MaintainIngredients
         Else
             EnableFields(True)
         End If
-        If newingredientname.Visibility = Windows.Visibility.Visible Then
+        If newingredientname.Visibility = System.Windows.Visibility.Visible Then
             newingredientname.Focus()
         Else
             plural.Focus()
@@ -465,7 +465,7 @@ Class MaintainIngredients
     Private Sub noningredient_Checked(sender As Object, e As RoutedEventArgs) Handles noningredient.Checked
         ' A non-ingredient cannot use the "When in a selected menu" option, so a checked one moves
         ' to Manual. That Checked event also marks the data as changed.
-        menuselected.Visibility = Windows.Visibility.Hidden
+        menuselected.Visibility = System.Windows.Visibility.Hidden
         menuselected.IsEnabled = False
         If menuselected.IsChecked = True Then manual.IsChecked = True
         datahaschanged = True
@@ -475,7 +475,7 @@ Class MaintainIngredients
         menuselected.IsEnabled = True
         ' Unchecking restores the default menu-selected option.
         menuselected.IsChecked = True
-        menuselected.Visibility = Windows.Visibility.Visible
+        menuselected.Visibility = System.Windows.Visibility.Visible
         datahaschanged = True
     End Sub
 

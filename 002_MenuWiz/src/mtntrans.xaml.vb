@@ -77,8 +77,8 @@ Partial Public Class MtnTrans
         DeactivateDelete()
         ' Setting srctype to -1 above runs the Else branch of srctype_SelectionChanged, which
         ' shows the unit picker. Both pickers are collapsed again afterwards.
-        ingsp.Visibility = Windows.Visibility.Collapsed
-        musp.Visibility = Windows.Visibility.Collapsed
+        ingsp.Visibility = System.Windows.Visibility.Collapsed
+        musp.Visibility = System.Windows.Visibility.Collapsed
 
         Return
     End Sub
@@ -247,11 +247,11 @@ Partial Public Class MtnTrans
     Private Sub srctype_SelectionChanged(ByVal sender As System.Object, ByVal e As System.Windows.Controls.SelectionChangedEventArgs) Handles srctype.SelectionChanged
 
         If srctype.SelectedIndex = 0 Then
-            ingsp.Visibility = Windows.Visibility.Visible
-            musp.Visibility = Windows.Visibility.Collapsed
+            ingsp.Visibility = System.Windows.Visibility.Visible
+            musp.Visibility = System.Windows.Visibility.Collapsed
         Else
-            musp.Visibility = Windows.Visibility.Visible
-            ingsp.Visibility = Windows.Visibility.Collapsed
+            musp.Visibility = System.Windows.Visibility.Visible
+            ingsp.Visibility = System.Windows.Visibility.Collapsed
         End If
 
         importname.Focus()
@@ -360,7 +360,7 @@ Partial Public Class MtnTrans
 
         Owner = mw
         ShowInTaskbar = False
-        WindowStyle = Windows.WindowStyle.ToolWindow
+        WindowStyle = System.Windows.WindowStyle.ToolWindow
 
         srcname.Focus()
         ' Index 2 is WW, the source that is loaded below.
