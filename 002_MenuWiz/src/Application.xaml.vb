@@ -18,6 +18,9 @@ Partial Public Class Application
         ' it.
         cyreTia.DbCommon.versioninfo = Info.Version
         Dim MainWindow As New MenuWiz
+        ' Window_Loaded, which flags a failed start, runs only after Show has returned, so the
+        ' program is also closed from there.
+        AddHandler MainWindow.Loaded, Sub() If baderror Then Me.Shutdown()
         MainWindow.Show()
         ' If a failure was flagged while the window was built or shown, the application closes
         ' right after.
