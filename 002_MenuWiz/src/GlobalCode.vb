@@ -85,7 +85,7 @@ Module GlobalCode
     ''' <summary>
     ''' Deletes the shopping lists and menus older than the retention settings (days; 0 keeps
     ''' them all) through their own delete routines, which also take them out of the shared lists.
-    ''' A menu counts from its last day. One that cannot be deleted is kept.
+    ''' A menu counts from its last day. One that cannot be deleted is kept, and the message says so.
     ''' </summary>
     Private Sub DeleteOldHistory()
         Dim keep As Integer = Val(My.Settings.shoplistkeepdays)
@@ -94,7 +94,8 @@ Module GlobalCode
                 If s.slistdate.AddDays(keep) < Today Then
                     Try
                         s.DeleteShoppingListDb()
-                    Catch
+                    Catch ex As Exception
+                        mw.messages.Text = "Old shopping list " & s.slistfullname & " not deleted. " & ex.Message
                     End Try
                 End If
             Next
@@ -105,7 +106,8 @@ Module GlobalCode
                 If mn.startdate.AddDays(mn.numberofdays + keep) < Today Then
                     Try
                         mn.DeleteMenuDb()
-                    Catch
+                    Catch ex As Exception
+                        mw.messages.Text = "Old menu " & mn.menuname & " not deleted. " & ex.Message
                     End Try
                 End If
             Next
@@ -349,7 +351,7 @@ Module GlobalCode
     ''' </summary>
     Public Function GetMealTypeId(header As Object) As Integer
         For Each m In MealType.mealtypelist
-            If String.Compare(m.mealtypename, CStr(header).Trim, True) = 0 Then Return m.mealtypeid
+            If String.Compare(m.mealtypename, CStr(header), True) = 0 Then Return m.mealtypeid
         Next
         Return -1
     End Function
