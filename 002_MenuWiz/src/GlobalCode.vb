@@ -35,7 +35,12 @@ Module GlobalCode
             newdb = Not File.Exists(dbfullpath)
             conn.ConnectionString = initconnectionstring & dbfullpath
             conn.Open()
-            If newdb AndAlso Not DbCommon.CreateDatabase() Then Return initrc.dberror
+            If newdb AndAlso Not DbCommon.CreateDatabase() Then
+                ' A half-built file would be taken for a user's database at the next start.
+                conn.Close()
+                File.Delete(dbfullpath)
+                Return initrc.dberror
+            End If
             Select Case m.CheckVersion()
                 Case migraterc.updateneeded
                     ' A database just created from the script is upgraded without asking.
