@@ -1,3 +1,5 @@
+Imports cyreTia
+
 Public Class RecipeListSource(Of GenericList)
 #Disable Warning BC40000
     Inherits List(Of IMenuWizRecipeListRecord)

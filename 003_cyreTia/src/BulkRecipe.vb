@@ -1,13 +1,14 @@
 Imports System.Data.OleDb
 
 Public Class BulkRecipe
+    Implements IMenuWizRecipeListRecord
     Public bulkrecipelist As List(Of BulkRecipe)
     Public Property recipeid As Integer
-    Public Property recipename As String
-    Public Property frequency As Integer
-    Public Property lastused As DateTime
-    Public Property numberofpeople As Integer
-    Public Property prepcooktime As Single
+    Public Property recipename As String Implements IMenuWizRecipeListRecord.recipename
+    Public Property frequency As Integer Implements IMenuWizRecipeListRecord.frequency
+    Public Property lastused As DateTime Implements IMenuWizRecipeListRecord.lastused
+    Public Property numberofpeople As Integer Implements IMenuWizRecipeListRecord.numberofpeople
+    Public Property prepcooktime As Single Implements IMenuWizRecipeListRecord.prepcooktime
 
     ''' <summary>
     ''' Fills this instance's bulkrecipelist, which is not shared, from a fresh list. It always
