@@ -209,6 +209,7 @@ Friend Module jet
     Friend Function run(cn As OleDbConnection, sql As String, values As List(Of Object)) As OleDbDataReader
         Dim db As SqliteConnection = cn.db
         Dim toks As List(Of token) = tokenize(sql)
+        If toks.Count > 0 AndAlso toks(toks.Count - 1).iss(";") Then toks.RemoveAt(toks.Count - 1)
         If toks.Count < 2 Then Throw New InvalidOperationException("Invalid SQL statement: " & sql)
         If toks(0).isw("CREATE") OrElse toks(0).isw("DROP") OrElse toks(0).isw("ALTER") Then
             cn.cache.Clear()
@@ -287,10 +288,11 @@ Friend Module jet
         ' names that are no parameter: the tables in the statement, their columns and the aliases
         Dim tables As HashSet(Of String) = tablenames(db)
         Dim known As New HashSet(Of String)(StringComparer.OrdinalIgnoreCase)
+        Dim seen As New HashSet(Of String)(StringComparer.OrdinalIgnoreCase)
         For i As Integer = 0 To toks.Count - 1
             If toks(i).isname AndAlso tables.Contains(toks(i).text) Then
                 known.Add(toks(i).text)
-                known.UnionWith(columnsof(db, toks(i).text))
+                If seen.Add(toks(i).text) Then known.UnionWith(columnsof(db, toks(i).text))
                 If i + 1 < toks.Count AndAlso toks(i + 1).kind = tk.word AndAlso Not keywords.Contains(toks(i + 1).text) Then known.Add(toks(i + 1).text)
             ElseIf toks(i).isw("AS") AndAlso i + 1 < toks.Count AndAlso toks(i + 1).isname Then
                 known.Add(toks(i + 1).text)
