@@ -102,6 +102,29 @@ Public Class DbCommon
         Dim measurementunitname As String
         Dim showdialog As Boolean
     End Structure
+    ''' <summary>
+    ''' Fills a new, empty database on the open conn from MenuWiz.sql, which lies beside this
+    ''' program. Statements end with ; and lines starting with -- are skipped. Returns False at the
+    ''' first failing statement, with the error and the statement in dberrormsg.
+    ''' </summary>
+    Shared Function CreateDatabase() As Boolean
+        Dim script As String = ""
+        dberrormsg = ""
+        For Each line As String In File.ReadAllLines(Path.Combine(AppContext.BaseDirectory, "MenuWiz.sql"))
+            If Not line.TrimStart.StartsWith("--") Then script &= line & vbCrLf
+        Next
+        For Each stmt As String In script.Split(";"c)
+            If stmt.Trim = "" Then Continue For
+            Try
+                Dim cm As New OleDbCommand(stmt.Trim, conn)
+                cm.ExecuteNonQuery()
+            Catch ex As Exception
+                dberrormsg = ex.Message & " " & stmt.Trim
+                Return False
+            End Try
+        Next
+        Return True
+    End Function
     Shared Function DecimalToFraction(qty As String) As String
         Dim fraction As String = ""
         Dim frc As String
