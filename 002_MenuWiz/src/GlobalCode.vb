@@ -1,4 +1,3 @@
-<<<<<<< HEAD
 Imports System.Collections.ObjectModel
 Imports System.IO
 Imports System.Windows
@@ -450,8 +449,7 @@ Module GlobalCode
     End Function
 #End Region
 
-=======
-Module GlobalCode
+#Region "Windows"
     ''' <summary>
     ''' Opens a window that shows the recipe recipeid; -1 shows the current item, the recipe last
     ''' picked in the ribbon. Each window stays in displayedrecipes until it is closed.
@@ -462,5 +460,5 @@ Module GlobalCode
         displayedrecipes.Add(dr)
         dr.Show()
     End Sub
->>>>>>> windows
+#End Region
 End Module
