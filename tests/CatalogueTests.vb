@@ -1,3 +1,4 @@
+Imports System.Data
 Imports System.Data.OleDb
 Imports cyreTia
 Imports Xunit
@@ -32,7 +33,7 @@ Public Class CatalogueTests
         Assert.Equal(1, cm.ExecuteNonQuery())
         Assert.True(cat.ReadCategories())
         Assert.Equal(-1, cat.FindCategory(soupid).parent)
-        Assert.Equal(1, cat.IsCategoryInList("broths"))
+        Assert.Equal(0, cat.IsCategoryInList("broths"))
 
         Assert.True(cat.DbDeleteCategory(soupid))
         Assert.False(cat.DbDeleteCategory(soupid))

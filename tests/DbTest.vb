@@ -1,4 +1,5 @@
 Imports System.Collections.ObjectModel
+Imports System.Data
 Imports System.Data.OleDb
 Imports System.IO
 Imports cyreTia

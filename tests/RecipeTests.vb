@@ -1,3 +1,4 @@
+Imports System.Data
 Imports System.Data.OleDb
 Imports cyreTia
 Imports Xunit
