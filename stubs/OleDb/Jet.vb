@@ -179,6 +179,8 @@ Friend Module jet
 
     ' the hidden tables that hold saved queries and named relationships
     Friend Sub prepare(db As SqliteConnection)
+        ' no wait for the disk after each statement, as the statements run one by one
+        exec(db, "PRAGMA synchronous = OFF")
         exec(db, "CREATE TABLE IF NOT EXISTS MSysQueries (Name TEXT COLLATE NOCASE PRIMARY KEY, Body TEXT)")
         exec(db, "CREATE TABLE IF NOT EXISTS MSysRelationships (Name TEXT COLLATE NOCASE PRIMARY KEY, " &
                  "TableName TEXT COLLATE NOCASE, Cols TEXT, RefTable TEXT COLLATE NOCASE, RefCols TEXT)")
