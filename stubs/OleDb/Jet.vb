@@ -330,7 +330,7 @@ Friend Module jet
                     res.params.Add(t.text)
                     k = res.params.Count - 1
                 End If
-                t = New token(tk.raw, "@p" & k, t.pos)
+                t = New token(tk.raw, "@p" & k & " COLLATE NOCASE", t.pos)   ' Jet compares text ignoring case
             End If
             outt.Add(t)
         Next
@@ -338,7 +338,7 @@ Friend Module jet
         Return res
     End Function
 
-    ' A plain column in a select list gets its own name as alias, as Access names it: SQLite would
+    ' A table.column in a select list gets the column's name as alias, as Access names it: SQLite would
     ' call a column of a parenthesised join Name:1, and matches a UNION's ORDER BY only by alias.
     Private Sub aliascolumns(toks As List(Of token))
         Dim i As Integer = 0
@@ -358,8 +358,7 @@ Friend Module jet
                 If i = toks.Count OrElse (depth = 0 AndAlso (toks(i).iss(",") OrElse toks(i).iss(")") OrElse toks(i).iss(";") OrElse
                                                             toks(i).isw("FROM") OrElse toks(i).isw("UNION"))) Then
                     Dim n As Integer = i - start
-                    If (n = 1 AndAlso toks(start).isname) OrElse
-                       (n = 3 AndAlso toks(start).isname AndAlso toks(start + 1).iss(".") AndAlso toks(start + 2).isname) Then
+                    If n = 3 AndAlso toks(start).isname AndAlso toks(start + 1).iss(".") AndAlso toks(start + 2).isname Then
                         toks.InsertRange(i, {New token(tk.word, "AS", -1), New token(tk.bracket, toks(i - 1).text, -1)})
                         i += 2
                     End If
