@@ -12,7 +12,7 @@ Public Class QuantityTests
     <InlineData("½", 0.5F)>
     <InlineData("1 ¾", 1.75F)>
     <InlineData("", 0.0F)>
-    <InlineData("a pinch", -1.0F)>
+    <InlineData("pinch", -1.0F)>
     <InlineData("1 7/9", -1.0F)>
     Public Sub QtyToDecimalReadsWholeNumbersFractionsAndMixedNumbers(typed As String, expected As Single)
         Assert.Equal(expected, DbCommon.QtyToDecimal(typed))
