@@ -399,6 +399,43 @@ Partial Public Class MtnCookIns
         End Select
     End Sub
 
+    ''' <summary>
+    ''' Serves start, pause, mmcancel and mmupdate by element Name. Start first places the run by
+    ''' the start option: as planned, in the step now due (or on a waiting row before the first
+    ''' step); now, at the first step; at selection, at the selected step. Those two shift every
+    ''' time so the step starts now.
+    ''' </summary>
+    Private Sub MethodButtons_Click(ByVal sender As Object, ByVal e As System.Windows.RoutedEventArgs)
+        Select Case CType(sender, Button).Name
+            Case "start"
+                currenttime = Now
+                startinstep = notime
+                Select Case ci.ciheaderrec.ciinitialstartoption
+                    Case CookIns.startopt.startasplanned
+                        currentstep = ci.mealmethods.FindLastIndex(Function(m) m.servetime <= currenttime)
+                        If currentstep = -1 Then
+                            ci.mealmethods.Insert(0, New MealRecipeMethod With {.description = "Waiting for start time", .servetime = currenttime})
+                            currentstep = 0
+                        Else
+                            startinstep = currenttime - ci.mealmethods(currentstep).servetime
+                        End If
+                    Case CookIns.startopt.startnow
+                        currentstep = 0
+                        AdjustTimes()
+                    Case CookIns.startopt.startatselection
+                        currentstep = Math.Max(methodgrid.SelectedIndex, 0)
+                        AdjustTimes()
+                End Select
+                StartCooking()
+            Case "pause"
+                DoPause()
+            Case "mmupdate"
+                UpdateMethods()
+            Case "mmcancel"
+                Me.Close()
+        End Select
+    End Sub
+
     Private Sub methoddown_Click(ByVal sender As System.Object, ByVal e As System.Windows.RoutedEventArgs) Handles methoddown.Click
         methoddown.IsEnabled = False
         MoveMethod(False)
@@ -446,9 +483,9 @@ Partial Public Class MtnCookIns
     End Sub
 
     Private Sub Window_Closing(ByVal sender As System.Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles MyBase.Closing
-        ' The timer thread is a foreground thread, so it must be aborted or it keeps running after
+        ' The timer thread is a foreground thread, so it must be stopped or it keeps running after
         ' the window closes.
-        If timerthread IsNot Nothing Then timerthread.Abort()
+        If timerthread IsNot Nothing Then timerthread.Interrupt()
         My.Settings.dmposx = Me.Left
         My.Settings.dmposy = Me.Top
 
@@ -513,6 +550,27 @@ Partial Public Class MtnCookIns
 SkipSort:
         Return result
     End Function
+
+    ''' <summary>
+    ''' Moves each step whose result can stand (maxstandingtime) up to that long earlier, into an
+    ''' idle gap after an earlier step (see TryMoveMethod). The step it feeds still starts at its
+    ''' planned servetime plus preparation and cooking time.
+    ''' </summary>
+    Private Sub AdjustMethods()
+        For idx As Integer = 0 To ci.mealmethods.Count - 1
+            activityindex = idx
+            ' Gaps are looked for only after the previous step of the same recipe (from 0 if none).
+            prevactivityindex = 0
+            If idx > 0 Then prevactivityindex = ci.mealmethods.FindLastIndex(idx - 1, idx, Function(m) m.recipeid = ci.mealmethods(idx).recipeid) + 1
+            With ci.mealmethods(idx)
+                preparationtime = New TimeSpan(0, .preparationtime, 0)
+                cooktime = New TimeSpan(0, .cookingtime, 0)
+                canstandtime = New TimeSpan(0, .maxstandingtime, 0)
+                nextactivitystart = .servetime + preparationtime + cooktime
+            End With
+            If canstandtime > notime Then TryMoveMethod()
+        Next
+    End Sub
 
     Private Sub MakeMethodsVisible()
         servetimelbl.Visibility = Visibility.Collapsed
@@ -713,7 +771,7 @@ SkipSort:
     ''' </summary>
     Private Sub DoPause()
         ChangePausedButtons(True)
-        timerthread.Abort()
+        timerthread.Interrupt()
         ' The Time column is editable only while the countdown is stopped.
         methodgrid.Columns(2).IsReadOnly = False
         If ci.mealmethods(0).description = "Waiting for start time" Then
@@ -721,6 +779,22 @@ SkipSort:
             currentstep -= 1
             RefreshMethods()
         End If
+    End Sub
+
+    ''' <summary>
+    ''' checkspan becomes the time from step stepindex to the first later step marked as a
+    ''' checkpoint, or notime when there is none (or stepindex is before the first step).
+    ''' </summary>
+    Private Sub GetNextCheckpoint(ByVal stepindex As Integer)
+        checkspan = notime
+        If stepindex < 0 Then Exit Sub
+        For idx As Integer = stepindex + 1 To ci.mealmethods.Count - 1
+            If ci.mealmethods(idx).checkpoint = 1 Then
+                ' startinstep is the part of the step already gone when a run starts inside it.
+                checkspan = ci.mealmethods(idx).servetime - ci.mealmethods(stepindex).servetime - startinstep
+                Exit Sub
+            End If
+        Next
     End Sub
 
     ''' <summary>
@@ -769,7 +843,7 @@ SkipSort:
     ''' <summary>
     ''' Runs on a worker thread, so every UI change goes through Dispatcher.BeginInvoke. The loop
     ''' ends only by Exit Sub when the last step is reached, or when DoPause or Window_Closing
-    ''' aborts the thread.
+    ''' interrupts its sleep.
     ''' </summary>
     Private Sub TimeThread()
         Dim playmusic() As Boolean = New Boolean() {False}
@@ -800,7 +874,11 @@ SkipSort:
                 times(2) = endspan.ToString("c")
                 Me.Dispatcher.BeginInvoke(System.Windows.Threading.DispatcherPriority.Normal, _
                                           New updatedelegate(AddressOf UpdateTimes), times)
-                Thread.Sleep(onesecond)
+                Try
+                    Thread.Sleep(onesecond)
+                Catch ex As ThreadInterruptedException
+                    Exit Sub
+                End Try
                 stepspan -= onesecond
                 ' A checkspan of zero means no checkpoint is pending. It is left at zero, and
                 ' UpdateTimes then blanks that field.
