@@ -154,9 +154,7 @@ Partial Public Class MenuWiz
                 DisplayRecipe(mb.bm.MenuViewlist(origpos).itemid)
             Case "cmethods"
                 Dim dt As Date = mb.FindItemDate(origpos)
-                ' The name comes from the row after the selected one, so the selected row must not
-                ' be the last row in MenuViewlist.
-                mmdlg = New MtnCookIns(mb.bm.MenuViewlist(origpos).itemid, mb.bm.MenuViewlist(origpos + 1).itemname, mb.bm.numberofpeople, dt)
+                mmdlg = New MtnCookIns(mb.bm.MenuViewlist(origpos).itemid, mb.bm.MenuViewlist(origpos).itemname, mb.bm.numberofpeople, dt)
                 With mmdlg
                     .Owner = mw
                     .ShowInTaskbar = False
