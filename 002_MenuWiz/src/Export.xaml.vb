@@ -101,8 +101,8 @@ Public Class Export
                 If Not ds.Tables("Recipes").Rows(i).Item("ImageSource") = "-1" Then
                     fname = ds.Tables("Recipes").Rows(i).Item("ImageSource")
                     ' FixNullFields has already cut ImageSource down to a file name, so images are
-                    ' always read from workdirectory, not from their stored path.
-                    fname = workdirectory & System.IO.Path.GetFileName(fname)
+                    ' always read from imagedirectory (which ends with a separator).
+                    fname = imagedirectory & System.IO.Path.GetFileName(fname)
                     ' Images go under the "RecipeImages" folder inside the archive. Their names
                     ' match the bare file names written into recipes.xml.
                     zip.AddFile(fname, "RecipeImages")

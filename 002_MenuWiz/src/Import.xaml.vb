@@ -328,7 +328,7 @@ Partial Public Class Import
             Exit Function
         End Try
 
-        savefilename = DbCommon.workdirectory & imagefile
+        savefilename = DbCommon.imagedirectory & imagefile
         If IO.File.Exists(savefilename) Then
             If MsgBox("Image " & imagefile & " already in RecipeImage folder." _
                     & Chr(13) & "Do you want to overwite it?", vbYesNo _
