@@ -245,7 +245,8 @@ Partial Public Class Import
                 mr.re.recipeheader.recipename = rname
                 mr.re.recipeheader.frequency = ds.Tables.Item("Recipes").Rows(i).Item("Frequency")
                 mr.re.recipeheader.lastused = ds.Tables.Item("Recipes").Rows(i).Item("LastUsed")
-                If Not mr.re.recipeheader.userinfo Is Nothing Then
+                ' WriteXml leaves out null values, so the column is missing when no recipe has notes.
+                If ds.Tables.Item("Recipes").Columns.Contains("UserInfo") AndAlso Not ds.Tables.Item("Recipes").Rows(i).Item("UserInfo") Is DBNull.Value Then
                     mr.re.recipeheader.userinfo = ds.Tables.Item("Recipes").Rows(i).Item("UserInfo")
                 End If
                 ' -1 in the archive becomes 0 people.
