@@ -72,7 +72,7 @@ Public Class ImportTrans
                     If imptrans.measurementunitpluralind = 0 Then
                         imptrans.measurementunitname = DbCommon.rdr.Item("MeasurementUnitName")
                     Else
-                        imptrans.measurementunitname = DbCommon.rdr.Item("MeasurementUnitName")
+                        imptrans.measurementunitname = DbCommon.rdr.Item("MeasurementUnitPlural")
                     End If
                 End If
                 imptrans.importname = DbCommon.rdr.Item("ImportName")
