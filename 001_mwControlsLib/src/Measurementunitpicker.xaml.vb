@@ -261,7 +261,7 @@ Partial Public Class MPicker
         Else
             mrd.mur = MeasurementUnit.measurementunitlist(ri.index)
             If ri.plural = 1 Then
-                mrd.plural = -1
+                mrd.plural = 1
             Else
                 mrd.plural = 0
             End If

@@ -268,7 +268,7 @@ Partial Public Class MtnTrans
         If ing.ingr.ingredientid <> -1 Then
             it1.ingredientid = ing.ingr.ingredientid
             ' The plural flag decides which form of the name is stored with the translation.
-            If ing.plural = 1 Then
+            If ing.plural = -1 Then
                 it1.ingredientpluralind = 1
                 it1.ingredientname = ing.ingr.plural
             Else
