@@ -160,7 +160,7 @@ ExitPoint:
     Public Function InsertTemplateDb() As Integer
 
         Dim insertcmd As OleDbCommand
-        Dim rwcnt As Integer
+        Dim rwcnt As Integer = -1
         insertcmd = New OleDbCommand("InsertTemplate", DbCommon.conn)
         InsertTemplateDb = -1
         insertcmd.CommandType = CommandType.StoredProcedure
