@@ -1002,7 +1002,7 @@ SkipSort:
         Try
             ' Only play(0) is read. The grid refresh runs whether or not a tune plays.
             If play(0) = True Then
-                player.Open(New Uri(file, UriKind.Relative))
+                player.Open(New Uri(file, UriKind.Absolute))
                 player.Volume = My.Settings.civolume
                 player.Play()
             End If

@@ -99,7 +99,7 @@ Partial Public Class Settings
                     ' Window_Closing calls My.Settings.Save, so this tune choice is kept even if
                     ' the window is then cancelled.
                     My.Settings.citunenumber = cicombo.SelectedIndex
-                    player.Open(New Uri(sndfile, UriKind.Relative))
+                    player.Open(New Uri(sndfile, UriKind.Absolute))
                     ' MediaPlayer volume runs from 0 to 1, the same range as the slider.
                     player.Volume = cislider.Value
                     player.Play()
@@ -238,6 +238,7 @@ Partial Public Class Settings
         '
         ' Init stores data
         '
+        shname.ItemsSource = cyreTia.Shop.storelist
         For x = 0 To cyreTia.Shop.storelist.Count - 1
             ' If no store matches homestoreid, the loop sets no selection.
             st = cyreTia.Shop.storelist(x)
@@ -275,7 +276,6 @@ Partial Public Class Settings
         '
         ' Set background image opacity slider value
         '
-        shname.ItemsSource = cyreTia.Shop.storelist
         oslider.Value = My.Settings.bgimageopacity
         '
         ' Set up sound playing combobox
