@@ -635,7 +635,7 @@ Public Class MtnMenus
         GlobalData.mw.menulb.ItemsSource = bm.MenuViewlist
 
         GlobalData.mw.maintmenu.Visibility = System.Windows.Visibility.Visible
-        GlobalData.mw.numberofpeople.Focus()
+        GlobalData.mw.mnumberofpeople.Focus()
         GlobalData.mw.mstartdate.IsEnabled = False
         GlobalData.mw.menuname.IsEnabled = False
         GlobalData.mw.menutemplateused.IsEnabled = False
