@@ -649,6 +649,7 @@ e As System.Windows.Input.KeyboardFocusChangedEventArgs) Handles caname.PreviewL
         My.Settings.cawidth = CInt(Me.Width)
         My.Settings.caheight = CInt(Me.Height)
         My.Settings.Save()
+        DbCommon.focusdlg = ""
     End Sub
 
     Private Sub Window_GotFocus(sender As Object, e As System.Windows.RoutedEventArgs) Handles Me.GotFocus
