@@ -561,7 +561,7 @@ SkipSort:
             activityindex = idx
             ' Gaps are looked for only after the previous step of the same recipe (from 0 if none).
             prevactivityindex = 0
-            If idx > 0 Then prevactivityindex = ci.mealmethods.FindLastIndex(idx - 1, idx, Function(m) m.recipeid = ci.mealmethods(idx).recipeid) + 1
+            If idx > 0 Then prevactivityindex = ci.mealmethods.FindLastIndex(idx - 1, idx, Function(m) m.recipeid = ci.mealmethods(activityindex).recipeid) + 1
             With ci.mealmethods(idx)
                 preparationtime = New TimeSpan(0, .preparationtime, 0)
                 cooktime = New TimeSpan(0, .cookingtime, 0)
