@@ -17,7 +17,6 @@ Friend Module jet
         bracket
         str
         num
-        datelit
         sym
         raw
     End Enum
@@ -59,14 +58,9 @@ Friend Module jet
     End Class
 
     Private ReadOnly keywords As New HashSet(Of String)(StringComparer.OrdinalIgnoreCase) From {
-        "SELECT", "DISTINCT", "DISTINCTROW", "ALL", "TOP", "FROM", "WHERE", "AND", "OR", "NOT", "NULL", "IS",
-        "IN", "LIKE", "BETWEEN", "ORDER", "BY", "ASC", "DESC", "GROUP", "HAVING", "INNER", "LEFT", "RIGHT",
-        "OUTER", "JOIN", "ON", "AS", "INSERT", "INTO", "VALUES", "UPDATE", "SET", "DELETE", "UNION",
-        "EXISTS", "TRUE", "FALSE", "MOD", "CASE", "WHEN", "THEN", "ELSE", "END"}
-
-    ' Access functions under their SQLite names
-    Private ReadOnly funcs As New Dictionary(Of String, String)(StringComparer.OrdinalIgnoreCase) From {
-        {"Nz", "ifnull"}, {"UCase", "upper"}, {"LCase", "lower"}, {"Len", "length"}, {"Mid", "substr"}}
+        "SELECT", "DISTINCT", "ALL", "FROM", "WHERE", "AND", "OR", "NOT", "NULL", "IS", "IN", "LIKE", "BETWEEN",
+        "ORDER", "BY", "ASC", "DESC", "GROUP", "HAVING", "INNER", "LEFT", "RIGHT", "OUTER", "JOIN", "ON", "AS",
+        "INSERT", "INTO", "VALUES", "UPDATE", "SET", "DELETE", "UNION", "EXISTS"}
 
     Friend Function tokenize(sql As String) As List(Of token)
         Dim toks As New List(Of token)
@@ -76,10 +70,10 @@ Friend Module jet
             Dim st As Integer = i
             If Char.IsWhiteSpace(c) Then
                 i += 1
-            ElseIf c = "["c OrElse c = "#"c Then
-                Dim e As Integer = sql.IndexOf(If(c = "["c, "]"c, "#"c), i + 1)
-                If e < 0 Then Throw New InvalidOperationException("Syntax error: no closing " & If(c = "["c, "]", "#") & " in " & sql)
-                toks.Add(New token(If(c = "["c, tk.bracket, tk.datelit), sql.Substring(i + 1, e - i - 1), st))
+            ElseIf c = "["c Then
+                Dim e As Integer = sql.IndexOf("]"c, i + 1)
+                If e < 0 Then Throw New InvalidOperationException("Syntax error: no closing ] in " & sql)
+                toks.Add(New token(tk.bracket, sql.Substring(i + 1, e - i - 1), st))
                 i = e + 1
             ElseIf c = "'"c OrElse c = """"c Then
                 ' a string literal; Jet takes double quotes too, and a doubled quote inside
@@ -125,8 +119,6 @@ Friend Module jet
                 Return "[" & t.text & "]"
             Case tk.str
                 Return "'" & t.text.Replace("'", "''") & "'"
-            Case tk.datelit
-                Return "'" & DateTime.Parse(t.text, CultureInfo.InvariantCulture).ToString(datefmt, CultureInfo.InvariantCulture) & "'"
             Case Else
                 Return t.text
         End Select
@@ -217,14 +209,14 @@ Friend Module jet
             cn.cache.Clear()
             Dim what As String = toks(0).text.ToUpperInvariant & " " & toks(1).text.ToUpperInvariant
             Select Case what
-                Case "CREATE PROCEDURE", "CREATE PROC", "CREATE VIEW"
+                Case "CREATE PROCEDURE"
                     Dim a As Integer = toks.FindIndex(3, Function(t) t.isw("AS"))
                     If a < 0 OrElse a + 1 >= toks.Count Then Throw New InvalidOperationException("Syntax error in CREATE PROCEDURE: " & sql)
                     If query(db, "SELECT 1 FROM MSysQueries WHERE Name = @p0", toks(2).text).Count > 0 Then
                         Throw New InvalidOperationException("Object '" & toks(2).text & "' already exists.")
                     End If
                     exec(db, "INSERT INTO MSysQueries (Name, Body) VALUES (@p0, @p1)", toks(2).text, sql.Substring(toks(a + 1).pos).Trim)
-                Case "DROP PROCEDURE", "DROP PROC", "DROP VIEW"
+                Case "DROP PROCEDURE"
                     If exec(db, "DELETE FROM MSysQueries WHERE Name = @p0", toks(2).text) = 0 Then
                         Throw New InvalidOperationException("The Microsoft Access database engine cannot find the input table or query '" & toks(2).text & "'.")
                     End If
@@ -252,9 +244,8 @@ Friend Module jet
             cmd.CommandText = tr.sql
             For k As Integer = 0 To tr.params.Count - 1
                 Dim v As Object = values(k)
-                ' dates as sortable text, Yes as -1 like Access
+                ' dates as sortable text
                 If TypeOf v Is DateTime Then v = CDate(v).ToString(datefmt, CultureInfo.InvariantCulture)
-                If TypeOf v Is Boolean Then v = If(CBool(v), -1, 0)
                 cmd.Parameters.AddWithValue("@p" & k, v)
             Next
             Using r As SqliteDataReader = cmd.ExecuteReader()
@@ -301,31 +292,17 @@ Friend Module jet
             End If
         Next
 
+        ' an Access parameter: a name that is nothing else (no function, keyword, table, column or alias);
+        ' bound in order of first appearance
         Dim outt As New List(Of token)
-        Dim top As String = Nothing
         For i As Integer = 0 To toks.Count - 1
             Dim t As token = toks(i)
-            If top IsNot Nothing AndAlso t.text = top AndAlso i > 0 AndAlso toks(i - 1).isw("TOP") Then Continue For
             Dim nxt As token = If(i + 1 < toks.Count, toks(i + 1), Nothing)
             Dim dotted As Boolean = (i > 0 AndAlso toks(i - 1).iss(".")) OrElse (nxt IsNot Nothing AndAlso nxt.iss("."))
-            If t.kind = tk.word AndAlso nxt IsNot Nothing AndAlso nxt.iss("(") Then
-                ' a function
-                If funcs.ContainsKey(t.text) Then t = New token(tk.raw, funcs(t.text), t.pos)
-            ElseIf t.isw("DISTINCTROW") Then
-                Continue For
-            ElseIf t.isw("TOP") AndAlso nxt IsNot Nothing AndAlso nxt.kind = tk.num Then
-                top = nxt.text
-                Continue For
-            ElseIf t.isw("TRUE") OrElse t.isw("FALSE") Then
-                t = New token(tk.raw, If(t.isw("TRUE"), "-1", "0"), t.pos)
-            ElseIf t.isw("MOD") Then
-                t = New token(tk.raw, "%", t.pos)
-            ElseIf t.iss("&") Then
-                t = New token(tk.raw, "||", t.pos)
-            ElseIf t.iss("?") OrElse (t.isname AndAlso Not dotted AndAlso Not known.Contains(t.text) AndAlso
-                                      (t.kind = tk.bracket OrElse Not keywords.Contains(t.text))) Then
-                ' an Access parameter: a name that is nothing else; bound in order of first appearance
-                Dim k As Integer = If(t.iss("?"), -1, res.params.FindIndex(Function(p) String.Equals(p, t.text, StringComparison.OrdinalIgnoreCase)))
+            Dim func As Boolean = t.kind = tk.word AndAlso nxt IsNot Nothing AndAlso nxt.iss("(")
+            If t.isname AndAlso Not dotted AndAlso Not func AndAlso Not known.Contains(t.text) AndAlso
+               (t.kind = tk.bracket OrElse Not keywords.Contains(t.text)) Then
+                Dim k As Integer = res.params.FindIndex(Function(p) String.Equals(p, t.text, StringComparison.OrdinalIgnoreCase))
                 If k < 0 Then
                     res.params.Add(t.text)
                     k = res.params.Count - 1
@@ -334,7 +311,7 @@ Friend Module jet
             End If
             outt.Add(t)
         Next
-        res.sql = emit(outt) & If(top Is Nothing, "", " LIMIT " & top)
+        res.sql = emit(outt)
         Return res
     End Function
 
@@ -348,10 +325,7 @@ Friend Module jet
                 Continue While
             End If
             i += 1
-            While i < toks.Count AndAlso (toks(i).isw("DISTINCT") OrElse toks(i).isw("DISTINCTROW") OrElse toks(i).isw("ALL") OrElse
-                                          toks(i).isw("TOP") OrElse toks(i - 1).isw("TOP"))
-                i += 1
-            End While
+            If i < toks.Count AndAlso (toks(i).isw("DISTINCT") OrElse toks(i).isw("ALL")) Then i += 1
             Dim start As Integer = i
             Dim depth As Integer = 0
             Do
@@ -401,68 +375,48 @@ Friend Module jet
         Return names
     End Function
 
-    ' FOREIGN KEY (cols) REFERENCES t [(cols)], with toks(i) = FOREIGN
-    Private Function foreignkey(name As String, table As String, toks As List(Of token), i As Integer) As relation
-        Dim r As New relation With {.name = name, .table = table}
-        i += 2
-        r.cols = namelist(toks, i)
-        r.reftable = toks(i + 1).text
-        i += 2
-        If i < toks.Count AndAlso toks(i).iss("(") Then r.refcols = namelist(toks, i)
-        Return r
-    End Function
-
-    ' Jet column type -> SQLite declared type that OleDbDataReader.nettype maps back
+    ' Jet column type -> SQLite declared type that OleDbDataReader.nettype maps back; text compares
+    ' ignoring case, as in Jet
     Private Function columntype(jettype As String, size As String) As String
         Select Case jettype.ToUpperInvariant
-            Case "TEXT", "CHAR", "VARCHAR", "CHARACTER", "NCHAR", "NVARCHAR", "STRING", "ALPHANUMERIC"
+            Case "COUNTER"
+                Return "INTEGER PRIMARY KEY AUTOINCREMENT"
+            Case "TEXT"
                 Return "TEXT" & size & " COLLATE NOCASE"
-            Case "MEMO", "LONGTEXT", "LONGCHAR", "NOTE", "NTEXT"
+            Case "MEMO"
                 Return "LONGTEXT COLLATE NOCASE"
-            Case "SMALLINT", "SHORT", "INTEGER2"
+            Case "SMALLINT", "SHORT"
                 Return "SMALLINT"
-            Case "INTEGER", "INT", "LONG", "INTEGER4"
+            Case "INTEGER", "LONG"
                 Return "INTEGER"
-            Case "BYTE", "TINYINT", "INTEGER1"
-                Return "TINYINT"
-            Case "SINGLE", "REAL", "FLOAT4", "IEEESINGLE"
+            Case "SINGLE", "REAL"
                 Return "REAL"
-            Case "DOUBLE", "FLOAT", "FLOAT8", "NUMBER", "IEEEDOUBLE"
-                Return "DOUBLE"
-            Case "DATE", "DATETIME", "TIME", "TIMESTAMP"
+            Case "DATE", "DATETIME"
                 Return "DATETIME"
-            Case "YESNO", "BIT", "LOGICAL", "LOGICAL1", "BOOLEAN"
-                Return "BOOLEAN"
-            Case "CURRENCY", "MONEY"
-                Return "CURRENCY"
             Case Else
-                Throw New InvalidOperationException("Syntax error in field definition: type " & jettype)
+                Throw New NotSupportedException("The OleDb stand-in has no field type " & jettype)
         End Select
     End Function
 
+    ' CREATE TABLE t (col type[(size)] [NOT NULL] [PRIMARY KEY], ..., CONSTRAINT n FOREIGN KEY (col) REFERENCES p)
     Private Sub createtable(db As SqliteConnection, toks As List(Of token))
         Dim table As String = toks(2).text
         If Not toks(3).iss("(") Then Throw New InvalidOperationException("Syntax error in CREATE TABLE statement.")
-        Dim items As List(Of List(Of token)) = splitlist(toks, 4)
-        ' a table-level PRIMARY KEY on a single Counter column becomes SQLite's autoincrement key
-        Dim tablepk As List(Of String) = Nothing
-        For Each item In items
-            Dim p As Integer = item.FindIndex(Function(t) t.isw("PRIMARY"))
-            If p >= 0 AndAlso (p = 0 OrElse item(0).isw("CONSTRAINT")) Then tablepk = namelist(item, p + 2)
-        Next
         Dim defs As New List(Of String)
         Dim rels As New List(Of relation)
-        Dim autopk As String = Nothing
-        For Each item In items
-            Dim cname As String = If(item(0).isw("CONSTRAINT"), item(1).text, Nothing)
-            Dim k As Integer = If(cname Is Nothing, 0, 2)
-            If item(k).isw("FOREIGN") Then
-                rels.Add(foreignkey(cname, table, item, k))
-            ElseIf item(k).isw("PRIMARY") OrElse item(k).isw("UNIQUE") OrElse item(k).isw("CHECK") Then
+        For Each item In splitlist(toks, 4)
+            If item(0).isw("CONSTRAINT") AndAlso item(2).isw("FOREIGN") Then
+                Dim r As New relation With {.name = item(1).text, .table = table}
+                Dim i As Integer = 4
+                r.cols = namelist(item, i)
+                r.reftable = item(i + 1).text
+                i += 2
+                ' no column list: the referenced table's primary key
+                If i < item.Count AndAlso item(i).iss("(") Then r.refcols = namelist(item, i)
+                rels.Add(r)
+            ElseIf item(0).isw("CONSTRAINT") OrElse item(0).isw("PRIMARY") OrElse item(0).isw("UNIQUE") Then
                 defs.Add(emit(item))
             Else
-                ' name type[(size)] then NOT NULL, DEFAULT x, UNIQUE, [CONSTRAINT n] PRIMARY KEY, REFERENCES t
-                Dim col As String = item(0).text
                 Dim i As Integer = 2
                 Dim size As String = ""
                 If i < item.Count AndAlso item(i).iss("(") Then
@@ -470,67 +424,30 @@ Friend Module jet
                     size = emit(item.GetRange(i, e - i + 1)).Replace(" ", "")
                     i = e + 1
                 End If
-                Dim pk As Boolean = False
-                Dim rname As String = Nothing
-                Dim rest As New List(Of token)
-                While i < item.Count
-                    If item(i).isw("CONSTRAINT") Then
-                        rname = item(i + 1).text
-                        i += 2
-                    ElseIf item(i).isw("PRIMARY") Then
-                        pk = True
-                        i += 2
-                    ElseIf item(i).isw("REFERENCES") Then
-                        Dim r As New relation With {.name = rname, .table = table, .reftable = item(i + 1).text}
-                        r.cols.Add(col)
-                        i += 2
-                        If i < item.Count AndAlso item(i).iss("(") Then r.refcols = namelist(item, i)
-                        rels.Add(r)
-                    ElseIf item(i).isw("WITH") Then
-                        i += 2                                  ' WITH COMPRESSION
-                    Else
-                        rest.Add(item(i))
-                        i += 1
-                    End If
-                End While
-                Dim type As String
-                If {"COUNTER", "AUTOINCREMENT", "IDENTITY"}.Contains(item(1).text.ToUpperInvariant) AndAlso
-                   (pk OrElse tablepk Is Nothing OrElse (tablepk.Count = 1 AndAlso String.Equals(tablepk(0), col, StringComparison.OrdinalIgnoreCase))) Then
-                    type = "INTEGER PRIMARY KEY AUTOINCREMENT"
-                    autopk = col
-                ElseIf {"COUNTER", "AUTOINCREMENT", "IDENTITY"}.Contains(item(1).text.ToUpperInvariant) Then
-                    type = "INTEGER"
-                Else
-                    type = columntype(item(1).text, size) & If(pk, " PRIMARY KEY", "")
-                End If
-                defs.Add(q(col) & " " & type & If(rest.Count > 0, " " & emit(rest), ""))
+                Dim rest As List(Of token) = item.Skip(i).ToList
+                ' a Counter is SQLite's autoincrement key, which carries PRIMARY KEY itself
+                If item(1).isw("COUNTER") Then rest.RemoveAll(Function(t) t.isw("PRIMARY") OrElse t.isw("KEY"))
+                defs.Add(q(item(0).text) & " " & columntype(item(1).text, size) & If(rest.Count > 0, " " & emit(rest), ""))
             End If
         Next
-        If autopk IsNot Nothing AndAlso tablepk IsNot Nothing Then
-            defs.RemoveAll(Function(d) d.StartsWith("PRIMARY", StringComparison.OrdinalIgnoreCase) OrElse d.StartsWith("CONSTRAINT", StringComparison.OrdinalIgnoreCase) AndAlso d.ToUpperInvariant.Contains(" PRIMARY "))
-        End If
         exec(db, "CREATE TABLE " & q(table) & " (" & String.Join(", ", defs) & ")")
         For Each r In rels
             addrelation(db, r)
         Next
     End Sub
 
-    ' ALTER TABLE t DROP CONSTRAINT n  |  ALTER TABLE t ADD CONSTRAINT n FOREIGN KEY (c) REFERENCES p
+    ' ALTER TABLE t DROP CONSTRAINT n: a relationship of t, which can then no longer hold up a DROP TABLE
     Private Sub altertable(db As SqliteConnection, toks As List(Of token))
-        Dim table As String = toks(2).text
-        If toks.Count = 6 AndAlso toks(3).isw("DROP") AndAlso toks(4).isw("CONSTRAINT") Then
-            Dim name As String = toks(5).text
-            If exec(db, "DELETE FROM MSysRelationships WHERE Name = @p0 AND TableName = @p1", name, table) = 0 Then
-                Throw New InvalidOperationException("CHECK constraint '" & name & "' does not exist.")
-            End If
-            For Each ev In {"INSERT", "UPDATE", "DELETE"}
-                exec(db, "DROP TRIGGER IF EXISTS " & q("MSysRel_" & name & "_" & ev))
-            Next
-        ElseIf toks.Count > 7 AndAlso toks(3).isw("ADD") AndAlso toks(4).isw("CONSTRAINT") AndAlso toks(6).isw("FOREIGN") Then
-            addrelation(db, foreignkey(toks(5).text, table, toks, 6))
-        Else
+        If toks.Count <> 6 OrElse Not toks(3).isw("DROP") OrElse Not toks(4).isw("CONSTRAINT") Then
             Throw New NotSupportedException("The OleDb stand-in does not carry out: " & emit(toks))
         End If
+        Dim name As String = toks(5).text
+        If exec(db, "DELETE FROM MSysRelationships WHERE Name = @p0 AND TableName = @p1", name, toks(2).text) = 0 Then
+            Throw New InvalidOperationException("CHECK constraint '" & name & "' does not exist.")
+        End If
+        For Each ev In {"INSERT", "UPDATE", "DELETE"}
+            exec(db, "DROP TRIGGER IF EXISTS " & q("MSysRel_" & name & "_" & ev))
+        Next
     End Sub
 
     ' records a relationship and enforces it as Jet does: a child row needs its parent, a parent with
@@ -538,7 +455,6 @@ Friend Module jet
     Private Sub addrelation(db As SqliteConnection, r As relation)
         If r.refcols.Count = 0 Then r.refcols = columnsof(db, r.reftable, pk:=True)
         If r.refcols.Count <> r.cols.Count Then Throw New InvalidOperationException("Relationship to " & r.reftable & " needs the columns of its primary key.")
-        If r.name Is Nothing Then r.name = r.reftable & r.table
         If query(db, "SELECT 1 FROM MSysRelationships WHERE Name = @p0", r.name).Count > 0 Then
             Throw New InvalidOperationException("Relationship '" & r.name & "' already exists.")
         End If

@@ -64,18 +64,15 @@ Public Class OleDbDataReader
         End Get
     End Property
 
-    ' the .NET type for a column's declared type, as jet.columntype writes them
+    ' the .NET type for a column's declared type as jet.columntype writes it, or for an expression's
+    ' value as SQLite names its type (INTEGER, REAL, TEXT)
     Friend Shared Function nettype(decl As String) As Type
         Dim d As String = If(decl, "").ToUpperInvariant
-        If d.Contains("SMALLINT") Then Return GetType(Short)
-        If d.Contains("TINYINT") Then Return GetType(Byte)
-        If d.Contains("BOOL") Then Return GetType(Boolean)
-        If d.Contains("INT") Then Return GetType(Integer)
-        If d.Contains("DATE") OrElse d.Contains("TIME") Then Return GetType(DateTime)
-        If d.Contains("REAL") Then Return GetType(Single)
-        If d.Contains("DOUB") OrElse d.Contains("FLOA") Then Return GetType(Double)
-        If d.Contains("CURRENCY") Then Return GetType(Decimal)
-        If d.Contains("TEXT") OrElse d.Contains("CHAR") Then Return GetType(String)
+        If d = "SMALLINT" Then Return GetType(Short)
+        If d = "INTEGER" Then Return GetType(Integer)
+        If d = "DATETIME" Then Return GetType(DateTime)
+        If d = "REAL" Then Return GetType(Single)
+        If d.EndsWith("TEXT") Then Return GetType(String)
         Return GetType(Object)
     End Function
 
@@ -83,7 +80,6 @@ Public Class OleDbDataReader
         If v Is DBNull.Value OrElse t Is GetType(Object) Then Return v
         Try
             If t Is GetType(DateTime) AndAlso TypeOf v Is String Then Return DateTime.Parse(CStr(v), CultureInfo.InvariantCulture)
-            If t Is GetType(Boolean) Then Return Convert.ToInt64(v) <> 0
             Return Convert.ChangeType(v, t, CultureInfo.InvariantCulture)
         Catch ex As Exception
             ' a value its column's type can't hold comes back as stored
