@@ -18,7 +18,7 @@ Friend Module jet
         str
         num
         sym
-        raw
+        raw         ' SQLite text the translation puts in
     End Enum
 
     Friend Class token
@@ -180,7 +180,7 @@ Friend Module jet
 
     Private Function tablenames(db As SqliteConnection) As HashSet(Of String)
         Dim names As New HashSet(Of String)(StringComparer.OrdinalIgnoreCase)
-        For Each row In query(db, "SELECT name FROM sqlite_master WHERE type IN ('table','view')")
+        For Each row In query(db, "SELECT name FROM sqlite_master WHERE type = 'table'")
             names.Add(CStr(row(0)))
         Next
         Return names
