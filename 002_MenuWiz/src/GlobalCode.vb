@@ -34,6 +34,12 @@ Module GlobalCode
             Directory.CreateDirectory(imagedirectory)
             newdb = Not File.Exists(dbfullpath)
             conn.ConnectionString = initconnectionstring & dbfullpath
+            If newdb AndAlso OperatingSystem.IsWindows() Then
+                ' The Access engine opens only an existing file, so an empty one is made first.
+                Dim cat As Object = CreateObject("ADOX.Catalog")
+                cat.Create(conn.ConnectionString)
+                cat.ActiveConnection.Close()
+            End If
             conn.Open()
             If newdb AndAlso Not DbCommon.CreateDatabase() Then
                 ' A half-built file would be taken for a user's database at the next start.
