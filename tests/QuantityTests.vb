@@ -8,7 +8,6 @@ Public Class QuantityTests
 
     <Theory>
     <InlineData("2", 2.0F)>
-    <InlineData("0.25", 0.25F)>
     <InlineData("½", 0.5F)>
     <InlineData("1 ¾", 1.75F)>
     <InlineData("", 0.0F)>

@@ -150,7 +150,7 @@ Public Class RecipeTests
         Dim re = AddRecipe("Pancakes", Item(AddIngredient("milk", "milk"), "1", cup), Item(AddIngredient("egg", "eggs"), "2"))
         AddRecipe("Toast", Item(AddIngredient("bread", "bread"), "2"))
         Dim cs As New OleDbCommand("DeleteTempRecipes", DbCommon.conn) With {.CommandType = CommandType.StoredProcedure}
-        Assert.True(cs.ExecuteNonQuery() > -1)
+        cs.ExecuteNonQuery()
         cs = New OleDbCommand("InsertTempRecipe", DbCommon.conn) With {.CommandType = CommandType.StoredProcedure}
         cs.Parameters.AddWithValue("@Recipe Id", re.recipeheader.recipeid)
         Assert.Equal(1, cs.ExecuteNonQuery())

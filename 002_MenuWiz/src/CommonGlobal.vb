@@ -211,7 +211,7 @@ End Class
 
 Public Class DishTypeConverter : Implements IValueConverter
     Public Function Convert(ByVal value As Object, ByVal targetType As System.Type, ByVal parameter As Object, ByVal culture As System.Globalization.CultureInfo) As Object Implements System.Windows.Data.IValueConverter.Convert
-        ' Unlike the level and template converters, anything other than Meal falls back to the
+        ' Unlike the level and template converters, anything other than a category falls back to the
         ' recipe icon instead of no image.
         If value = DbCommon.mealdishtype.category Then
             Return New System.Windows.Media.Imaging.BitmapImage(New Uri("pack://application:,,,/Images/categorys.png", UriKind.RelativeOrAbsolute))

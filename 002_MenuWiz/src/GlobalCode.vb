@@ -84,11 +84,6 @@ Module GlobalCode
             dberrormsg = ex.Message
             Return initrc.dberror
         End Try
-        mw.maintrecipe.Visibility = Visibility.Hidden
-        mw.maintmenu.Visibility = Visibility.Hidden
-        mw.mainttemplate.Visibility = Visibility.Hidden
-        mw.maintslist.Visibility = Visibility.Hidden
-        mw.noserved.IsEnabled = False
         appbodyopen = False
         Return initrc.ok
     End Function
@@ -104,7 +99,7 @@ Module GlobalCode
             For Each s In ShoppingList.slist.ToList
                 If s.slistdate.AddDays(keep) < Today Then
                     Try
-                        s.DeleteShoppingListDb()
+                        If Not s.DeleteShoppingListDb() Then mw.messages.Text = "Old shopping list " & s.slistfullname & " not deleted. " & s.slmsg
                     Catch ex As Exception
                         mw.messages.Text = "Old shopping list " & s.slistfullname & " not deleted. " & ex.Message
                     End Try
@@ -116,7 +111,7 @@ Module GlobalCode
             For Each mn In mwMenus.menulist.ToList
                 If mn.startdate.AddDays(mn.numberofdays + keep) < Today Then
                     Try
-                        mn.DeleteMenuDb()
+                        If Not mn.DeleteMenuDb() Then mw.messages.Text = "Old menu " & mn.menuname & " not deleted. " & mn.bmmsg
                     Catch ex As Exception
                         mw.messages.Text = "Old menu " & mn.menuname & " not deleted. " & ex.Message
                     End Try
