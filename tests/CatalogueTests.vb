@@ -110,8 +110,6 @@ Public Class CatalogueTests
         Dim applesid = AddSection(sh, "Apples", fruitid, 3)
         Dim emptyid = AddAisle(sh, "Aisle 2", 4)
 
-        Assert.True(Shop.ReadAllStores())
-        Assert.Equal(sh.storeid, Shop.homeshopid)
         Assert.True(sh.ReadStoreSections(sh.storeid, True))
         Assert.Equal("", sh.stmsg)
         Assert.Equal({"1 Bakery", "0 Aisle 1", "1 Apples", "0 Aisle 2"},
@@ -128,7 +126,7 @@ Public Class CatalogueTests
         sh.homeind = 0
         Assert.True(sh.UpdateStoreDb())
         Assert.True(Shop.ReadAllStores())
-        Assert.Equal({"Big shop"}, Shop.storelist.Select(Function(s) s.storename))
+        Assert.Equal({"Big shop", "Supermarket"}, Shop.storelist.Select(Function(s) s.storename))
         Assert.True(sh.ReadStoreSections(sh.storeid, True))
         Assert.Equal({"Aisle 9", "Bread", "Aisle 1", "Apples"},
                      sh.storesectionslist.Select(Function(s) If(s.rectype = 0, s.storeislename, s.sectionname)))
@@ -137,7 +135,7 @@ Public Class CatalogueTests
         Assert.True(sh.DeleteStoreAisle(fruitid) AndAlso sh.DeleteStoreAisle(emptyid))
         Assert.True(sh.DeleteStoreIngredientLocations() AndAlso sh.DeleteStore())
         Assert.True(Shop.ReadAllStores())
-        Assert.Empty(Shop.storelist)
+        Assert.Equal({"Supermarket"}, Shop.storelist.Select(Function(s) s.storename))
     End Sub
 
     <Fact>

@@ -47,6 +47,10 @@ Public Class MigrateTests
         Assert.True(MealType.ReadMealTypes())
         Assert.Equal(6, MealType.mealtypelist.Count)
         Assert.Equal("General", Recipes.categorieslist(0).categoriesname)
+        ' One store, marked home, which the start takes when the home store setting names none.
+        Assert.True(Shop.ReadAllStores())
+        Assert.Equal(1, Shop.storelist.Single.homeind)
+        Assert.Equal(Shop.storelist.Single.storeid, Shop.homeshopid)
         ' Dropping a saved query fails when it does not exist; the database is thrown away after.
         For Each name In called
             Assert.Equal(0, New OleDbCommand("DROP PROCEDURE " & name.Trim, DbCommon.conn).ExecuteNonQuery())

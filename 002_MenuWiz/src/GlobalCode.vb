@@ -64,6 +64,8 @@ Module GlobalCode
                     AndAlso MeasurementUnit.ReadMeasurementUnits() AndAlso MealType.ReadMealTypes() AndAlso Shop.ReadAllStores() _
                     AndAlso tm.ReadTemplates() AndAlso mwMenus.ReadMenus() AndAlso ShoppingList.ReadAllShoppingLists() _
                     AndAlso CookIns.CreateCookList()) Then Return initrc.dberror
+            ' A home store setting that names no store (as on a new database) takes the store marked home.
+            If Not Shop.storelist.Any(Function(s) s.storeid = My.Settings.homestoreid) Then My.Settings.homestoreid = Shop.homeshopid
             Recipes.noparentcatlist = New ObservableCollection(Of Recipes.Categories)
             For Each c In Recipes.categorieslist
                 If c.parent = -1 Then Recipes.noparentcatlist.Add(c)

@@ -567,6 +567,7 @@ Partial Public Class MtnShop
             i += 1
         Next
 
+        If shind.IsChecked Then My.Settings.homestoreid = sh.storeid
         shmsg.Text = "Store updated successfully"
         datahaschanged = False
 
@@ -615,6 +616,7 @@ Partial Public Class MtnShop
 
             ' save store to collection
             Shop.storelist.Add(sh)
+            If newindore Then My.Settings.homestoreid = sh.storeid
 
             ' update shop list data in database
             If Not UpdateAislesSections() Then Exit Function

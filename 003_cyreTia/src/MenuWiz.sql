@@ -28,6 +28,7 @@ CREATE TABLE ShoppingListItems (SListId integer NOT NULL, IngredientId integer N
 
 INSERT INTO DatabaseVersion (CurrentVersion) VALUES ('1.0');
 INSERT INTO Categories (CategoriesName, IsExpanded) VALUES ('General', 0);
+INSERT INTO Stores (StoreName, HomeInd) VALUES ('Supermarket', 1);
 
 CREATE PROCEDURE ReadDatabaseVersion AS SELECT DatabaseVersion.CurrentVersion FROM DatabaseVersion;
 CREATE PROCEDURE UpdateDatabaseVersion AS UPDATE DatabaseVersion SET CurrentVersion = [Current Version];
