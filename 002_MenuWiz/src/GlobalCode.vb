@@ -469,7 +469,7 @@ Module GlobalCode
     ''' <summary>
     ''' Opens cooking instructions for the meal of the open menu's selected row, as the meal row's
     ''' "cmethods" item does: new ones when the meal has none yet. A recipe row stands for the meal
-    ''' above it.
+    ''' above it. A menu with unsaved changes is saved first.
     ''' </summary>
     Public Sub DisplayCookingInstructions()
         Dim idx As Integer = -1
@@ -483,6 +483,8 @@ Module GlobalCode
             Exit Sub
         End If
 
+        ' A meal row carries its meal id only once the menu is saved.
+        If GlobalData.datahaschanged AndAlso Not OpenMWObject(3) Then Exit Sub
         Dim mv As MenuView = GlobalData.mb.bm.MenuViewlist(idx)
         GlobalData.mmdlg = New MtnCookIns(mv.itemid, mv.itemname, GlobalData.mb.bm.numberofpeople, GlobalData.mb.FindItemDate(idx))
         With GlobalData.mmdlg

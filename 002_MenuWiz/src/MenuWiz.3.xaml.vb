@@ -153,6 +153,8 @@ Partial Public Class MenuWiz
             Case "cdisplayrecipe"
                 DisplayRecipe(mb.bm.MenuViewlist(origpos).itemid)
             Case "cmethods"
+                ' A meal row carries its meal id only once the menu is saved.
+                If datahaschanged AndAlso Not OpenMWObject(3) Then Exit Sub
                 Dim dt As Date = mb.FindItemDate(origpos)
                 mmdlg = New MtnCookIns(mb.bm.MenuViewlist(origpos).itemid, mb.bm.MenuViewlist(origpos).itemname, mb.bm.numberofpeople, dt)
                 With mmdlg

@@ -143,6 +143,7 @@ Public Class MtnMenus
         GlobalData.mw.messages.Text = ""
         ' A newly built menu has no menuid yet, so the first save must insert.
         insertorupdate = False
+        bm = New mwMenus
         GlobalData.currentfunctionname = "menu"
         GlobalData.mw.mstartdate.IsEnabled = True
         GlobalData.mw.maintmenu.Visibility = System.Windows.Visibility.Visible
@@ -426,9 +427,9 @@ Public Class MtnMenus
     Public Function DeleteSelectedMenu() As Boolean
 
         DeleteSelectedMenu = False
-        ' Replaces the working menu with one that holds only the id and name of the menu to
-        ' delete.
-        bm = New mwMenus
+        ' Works on its own menu, which holds only the id and name of the menu to delete. The
+        ' menu being edited (Me.bm) stays as it was unless it is the one deleted.
+        Dim bm As New mwMenus
         bm.menuid = GlobalData.currentitemid
         bm.menuname = GlobalData.currentitemname
 
@@ -443,7 +444,7 @@ Public Class MtnMenus
             Exit Function
         End If
 
-        ClearMenuFields()
+        If bm.menuid = Me.bm.menuid Then ClearMenuFields()
 
         GlobalData.mw.messages.Text = "Menu successfully deleted"
         Return True

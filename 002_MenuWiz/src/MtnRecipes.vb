@@ -165,7 +165,7 @@ Public Class MtnRecipes
         datahaschanged = True
     End Sub
 
-    Private Function DeleteRecipe() As Boolean
+    Private Function DeleteRecipe(re As Recipes) As Boolean
         ' Child rows (methods, ingredients, categories) are deleted first and the header last.
         ' The first failure stops the sequence, so the header is only deleted after all its
         ' child rows are gone.
@@ -201,14 +201,15 @@ Public Class MtnRecipes
         DeleteSelectedRecipe = False
         mw.messages.Text = ""
         If appbodyopen = True AndAlso currentfunctionname = "recipe" Then
-            If re.recipeheader.recipeid = currentitemid Then
+            If Me.re.recipeheader.recipeid = currentitemid Then
                 Beep()
                 mw.messages.Text = "Recipe being edited. Must be closed before it can be deleted."
                 Exit Function
             End If
         End If
-        ' The usage checks and deletes below work from re.recipeheader. A fresh header is
-        ' built here, carrying only the id and name of the selected item.
+        ' The usage checks and deletes below work from their own re, so the recipe being edited
+        ' (Me.re) stays as it was. Its header carries only the id and name of the selected item.
+        Dim re As New Recipes
         re.recipeheader = New Recipes.RecipeHead
         re.recipeheader.recipeid = currentitemid
         re.recipeheader.recipename = currentitemname
@@ -278,7 +279,7 @@ Public Class MtnRecipes
             Exit Function
         End If
         GlobalCode.DeleteRecipeItem(re.recipecategories)
-        DeleteRecipe()
+        DeleteRecipe(re)
         ReadRecipeNameList()
         Return True
     End Function

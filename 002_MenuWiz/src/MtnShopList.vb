@@ -55,7 +55,8 @@ Public Class MtnShopList
 
     Public Function DeleteSelectedShoppingList() As Boolean
         Dim rc As Boolean = False
-        shl = New ShoppingList()
+        ' Its own list object, so the list being edited (Me.shl) stays as it was.
+        Dim shl As New ShoppingList()
         ' CInt throws if currentitemid is not numeric.
         shl.slistid = CInt(currentitemid)
         shl.slistname = currentitemname

@@ -194,7 +194,8 @@ Public Class MtnTemplates
     Public Function DeleteSelectedTemplate() As Boolean
         DeleteSelectedTemplate = False
         mw.messages.Text = ""
-        mn = New mwTemplates
+        ' Its own template object, so the template being edited (Me.mn) stays as it was.
+        Dim mn As New mwTemplates
         mn.templatename = currentitemname
         mn.templateid = CInt(currentitemid)
         If MsgBox("Delete " + mn.templatename + " ?", MsgBoxStyle.YesNo, Title:="Delete Template") = MsgBoxResult.No Then
