@@ -99,7 +99,7 @@ Partial Public Class RepIng
 
     Private Sub ReplaceIngredient()
 
-        If irdfrom.ingr Is Nothing OrElse irdto.ingr Is Nothing OrElse irdfrom.ingr.ingredientid = -1 Or irdto.ingr.ingredientid = -1 Then
+        If irdfrom.ingr Is Nothing OrElse irdto.ingr Is Nothing OrElse irdfrom.ingr.ingredientid = -1 OrElse irdto.ingr.ingredientid = -1 Then
             repingmsg.Text = "You have to select both the from and to ingredient.  No changes made"
             Beep()
             Exit Sub
