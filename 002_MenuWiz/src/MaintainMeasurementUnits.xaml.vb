@@ -337,8 +337,6 @@ Partial Public Class MaintainMeasurementUnits
                 muup = mu1.Clone
             End If
 
-            spup.DataContext = muup
-
             sqtydown.Text = mu.sourceqtydown
             tqtydown.Text = mu.targetqtydown
             downlabel.Content = " " & mu.measurementunitname & " converts to "
@@ -347,8 +345,6 @@ Partial Public Class MaintainMeasurementUnits
                 mu1 = MeasurementUnit.GetMuFromList(mu.mudownid)
                 mudown = mu1.Clone
             End If
-
-            spdown.DataContext = mudown
 
             mpick.IsEnabled = False
 
