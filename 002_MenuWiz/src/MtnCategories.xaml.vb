@@ -331,7 +331,7 @@ e As System.Windows.Input.KeyboardFocusChangedEventArgs) Handles caname.PreviewL
         If isnew Then
             NdxNew = AddNewCategory()
             ''   add category to maintenance and add dlg menus
-            GlobalCode.AddMenuItem(parentcatname, categoryrec.categoriesname, categoryrec.categoriesid)
+            GlobalCode.AddMenuItem(categoryrec.parentname, categoryrec.categoriesname, categoryrec.categoriesid)
         Else
             ''    delete and add to menus
             GlobalCode.DeleteMenuItem(oldparentcatname, categoryrec.categoriesid)
