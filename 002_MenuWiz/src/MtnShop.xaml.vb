@@ -615,6 +615,9 @@ Partial Public Class MtnShop
 
             ' save store to collection
             Shop.storelist.Add(sh)
+            ' The store is now saved, so the next save of it takes the update path.
+            insertorupdate = True
+            shnewname.Text = sh.storename
 
             ' update shop list data in database
             If Not UpdateAislesSections() Then Exit Function
