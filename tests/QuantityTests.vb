@@ -23,6 +23,9 @@ Public Class QuantityTests
     <InlineData("2.75", "2 ¾")>
     <InlineData("0.26", "¼")>
     <InlineData("1.32", "1 ⅓")>
+    <InlineData("1.93", "1 11/12")>
+    <InlineData("1.99", "2")>
+    <InlineData("0.99", "1")>
     <InlineData("0", "")>
     Public Sub DecimalToFractionRoundsToTheNearestTableFraction(qty As String, expected As String)
         Assert.Equal(expected, DbCommon.DecimalToFraction(qty))

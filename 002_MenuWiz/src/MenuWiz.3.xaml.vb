@@ -348,9 +348,7 @@ Partial Public Class MenuWiz
             End If
             If ri IsNot Nothing Then
                 ri.ingredientid = ingr.ingr.ingredientid
-                ' Here a plural value of -1 selects the plural name. MuPicked selects the plural
-                ' when its value is 1. Both methods write ri.pluralind, so the latest pick decides
-                ' it.
+                ' Here a plural value of -1 selects the plural name.
                 If ingr.plural = -1 Then
                     ri.pluralind = 1
                     ri.ingredientname = ingr.ingr.plural
@@ -466,10 +464,10 @@ Partial Public Class MenuWiz
             If ri IsNot Nothing Then
                 ri.measurementunitid = mu.mur.measurementunitid
                 If mu.plural = 1 Then
-                    ri.pluralind = 1
+                    ri.measurementplural = 1
                     ri.measurementunitname = mu.mur.measurementunitplural
                 Else
-                    ri.pluralind = 0
+                    ri.measurementplural = 0
                     ri.measurementunitname = mu.mur.measurementunitname
                 End If
             End If
@@ -529,8 +527,10 @@ Partial Public Class MenuWiz
                 Beep()
                 e.Handled = True
             Else
-                ' A valid entry is written back in the converted form.
+                ' A valid entry is written back in the converted form, and is what a change of
+                ' the number of people scales.
                 txtbx.Text = s
+                CType(cell.DataContext, Recipes.RecipeIngredient).realquantity = QtyToDecimal(s)
             End If
         End If
     End Sub

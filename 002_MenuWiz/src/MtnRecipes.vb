@@ -521,7 +521,7 @@ Public Class MtnRecipes
             Beep()
             Exit Function
         End If
-        If re.recipeheader.recipename Is Nothing Then
+        If Trim(re.recipeheader.recipename) = "" Then
             Beep()
             mw.messages.Text = "No recipe name. Please enter a name."
             Exit Function

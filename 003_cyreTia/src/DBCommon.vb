@@ -142,6 +142,9 @@ Public Class DbCommon
             If frc <= fractiontable(i, 2) Then
                 If CDbl(frc) - CDbl(fractiontable(i - 1, 2)) < CDbl(fractiontable(i, 2)) - CDbl(frc) Then
                     whole += fractiontable(i - 1, 1)
+                ElseIf i = fractiontable.GetUpperBound(0) Then
+                    ' Nearer to the next whole number than to 11/12.
+                    Exit For
                 Else
                     whole += fractiontable(i, 1)
                 End If
@@ -150,7 +153,7 @@ Public Class DbCommon
         Next
 
         'If we get here then we will have to round up
-        intqty = CDbl(whole) + 1
+        intqty = Val(whole) + 1
         whole = intqty.ToString
         Return whole
 
