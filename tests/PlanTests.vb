@@ -163,6 +163,17 @@ Public Class PlanTests
     End Sub
 
     <Fact>
+    Public Sub ShoppingListWithoutItemsIsSaved()
+        ' As MtnShopList saves a new list before any item was added: its item list is Nothing.
+        Dim sl As New ShoppingList With {.slistname = "Empty", .slistdate = start, .sliststoreid = 1}
+        Assert.Equal(1, sl.InsertShoppingListDb())
+        sl.slistid = ReadId("GetShoppingListId", "SListId", sl.slistname, sl.slistdate)
+        Assert.True(sl.InsertShoppingListItems())
+        Assert.True(sl.ReadShoppingListItemsDB())
+        Assert.Empty(sl.newshoppingitemslist)
+    End Sub
+
+    <Fact>
     Public Sub ImportTranslationsAreStoredReadUpdatedAndDeleted()
         Dim egg = AddIngredient("egg", "eggs")
         Dim cup = AddUnit("cup", "cups")

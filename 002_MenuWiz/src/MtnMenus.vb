@@ -241,6 +241,8 @@ Public Class MtnMenus
                     Dim rn As RecipeNames
                     ' A category row is filled for the date of the most recent date row above it.
                     rn = ChooseRecipe(tm.itemid, itmdate)
+                    ' Filled or empty, the row carries its category, so it can be replaced from it.
+                    bm.MenuViewrec.categoryid = tm.itemid
                     If rn Is Nothing Then
                         GlobalData.mw.messages.Text = "No candidate in category " & tm.itemname
                         datapopulated += 1
@@ -252,7 +254,6 @@ Public Class MtnMenus
                     Else
                         bm.MenuViewrec.itemid = rn.recipeid
                         bm.MenuViewrec.itemname = rn.recipename
-                        bm.MenuViewrec.categoryid = tm.itemid
                         Dim CRec As New mwMenus.chosenrecipe
                         CRec.recipeid = rn.recipeid
                         CRec.datelastused = itmdate
@@ -339,10 +340,12 @@ Public Class MtnMenus
         If candidaterecipes.Count > 0 Then
             ' Random.Next excludes its upper bound, so j runs from 0 to Count - 1.
             Dim j As Integer = r.Next(0, candidaterecipes.Count)
-            ' Tags the returned recipe with the requested category, not its own subcategory.
-            ' AddItemToMenuView copies this value into the row's categoryid.
-            candidaterecipes(j).categoriesid = catid
-            Return candidaterecipes(j)
+            ' Returns a copy tagged with the requested category, not its own subcategory, so the
+            ' shared recipe list keeps its own. AddItemToMenuView copies this value into the
+            ' row's categoryid.
+            ChooseRecipe = GlobalCode.FindRecipeNamesRec(candidaterecipes(j).recipeid)
+            ChooseRecipe.categoriesid = catid
+            Return ChooseRecipe
         End If
 
         'if no candidates found, use search all recipes whose category = candidate category
@@ -364,8 +367,9 @@ Public Class MtnMenus
             Return Nothing
         End If
         Dim i As Integer = r.Next(0, candidaterecipes.Count)
-        candidaterecipes(i).categoriesid = catid
-        Return candidaterecipes(i)
+        ChooseRecipe = GlobalCode.FindRecipeNamesRec(candidaterecipes(i).recipeid)
+        ChooseRecipe.categoriesid = catid
+        Return ChooseRecipe
     End Function
 
     Public Function CloseMenu() As Boolean

@@ -407,6 +407,7 @@ Public Class MtnShopList
         End If
 
         ' update the list object to reflect the new updates
+        shl.slistfullname = shl.slistname + " - " + shl.slistdate.ToShortDateString
         Dim indx As Integer = 0
         ' The cached entry with the same id is swapped for shl so the saved list set matches the
         ' database.

@@ -285,7 +285,8 @@ Public Class MtnTemplates
         Dim cmd As OleDb.OleDbCommand
         InsertTemplate = False
         mn.templatename = mw.templatename.Text
-        mn.numberofdays = CInt(mw.menudays.Text)
+        ' VerifyTemplateFields reports a day count that is no number.
+        If IsNumeric(mw.menudays.Text) Then mn.numberofdays = CInt(mw.menudays.Text)
         If Not VerifyTemplateFields() Then
             Exit Function
         End If

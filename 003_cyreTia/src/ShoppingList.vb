@@ -268,6 +268,8 @@ Public Class ShoppingList
     Public Function InsertShoppingListItems() As Boolean
         slmsg = ""
         InsertShoppingListItems = False
+        ' A list saved before any item was added has no item list.
+        If shoppingitemslist Is Nothing Then Return True
         For Each shopitem In shoppingitemslist
             Dim SetCmd As New OleDb.OleDbCommand("InsertShoppingListItems", conn)
             SetCmd.CommandType = CommandType.StoredProcedure
