@@ -21,7 +21,6 @@ Public Class Export
         fname.Text = workdirectory & "\recipes.xml"
         exportlist = New List(Of ExStruct)
 
-        ds = New DataSet
         Me.Show()
 
     End Sub
@@ -64,6 +63,7 @@ Public Class Export
     Private Sub ExportRecipe()
         Dim fname As String = ""
         rmessages.Text = ""
+        ds = New DataSet
         ' Every query below joins on TempRecipes, so only recipe ids loaded here are exported.
         UpdateTempTable()
 
@@ -141,7 +141,7 @@ Public Class Export
             ds.Tables("Recipes").Rows(i).Item("NumberOfPeople") = -1
             If ds.Tables("Recipes").Rows(i).Item("HardCopyLocation") Is DBNull.Value Then _
             ds.Tables("Recipes").Rows(i).Item("HardCopyLocation") = "-1"
-            If ds.Tables("Recipes").Rows(i).Item("ImageSource") Is DBNull.Value Then
+            If ds.Tables("Recipes").Rows(i).Item("ImageSource") Is DBNull.Value OrElse ds.Tables("Recipes").Rows(i).Item("ImageSource") = "" Then
                 ds.Tables("Recipes").Rows(i).Item("ImageSource") = "-1"
             Else
                 Dim tempp As String = ""

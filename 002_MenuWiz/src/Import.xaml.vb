@@ -16,8 +16,7 @@ Partial Public Class Import
     Dim tmpptr3 As Integer
     Dim importsource As String
     ''' <summary>
-    ''' ds and importreport live as long as the dialog does. A second Import click in the same
-    ''' dialog adds to the rows and report lines of the first.
+    ''' ds and importreport start empty at each Import click.
     ''' </summary>
     Dim ds As New DataSet
     ''' <summary>
@@ -145,7 +144,7 @@ Partial Public Class Import
 
     ''' <summary>
     ''' Same matching and remapping as AddIngredients, applied to the RecipeIngredients
-    ''' MeasurementUnitId column.
+    ''' MeasurementUnitId column. An inserted unit's up and down units are mapped the same way.
     ''' </summary>
     Private Function AddMeasurementUnits() As Boolean
 
@@ -154,6 +153,8 @@ Partial Public Class Import
         Dim strqty As String
         Dim tmpmunit As MeasurementUnit
         Dim curmunit As MeasurementUnit
+        Dim muids As New Dictionary(Of Integer, Integer)
+        Dim newunits As New Dictionary(Of Integer, MeasurementUnit)
 
         AddMeasurementUnits = False
         If ds.Tables.Item("MeasurementUnits") Is Nothing Then
@@ -169,6 +170,7 @@ Partial Public Class Import
                 If mname = curmunit.measurementunitname Or mplural = curmunit.measurementunitname Or
                    mname = curmunit.measurementunitplural Or mplural = curmunit.measurementunitplural Then
                     found = True
+                    muids(importid) = curmunit.measurementunitid
 
                     If importid = curmunit.MeasurementUnitId Then Exit For
                     UpdateImportMMUs(importid, curmunit.measurementunitid)
@@ -191,19 +193,22 @@ Partial Public Class Import
                 strqty = ds.Tables.Item("MeasurementUnits").Rows(i).Item("TargetQtyDown").ToString()
                 tmpmunit.TargetQtyDown = DecimalToFraction(strqty)
 
-                ' -1 means no linked larger unit, so muupid keeps its default. MuDown below works
-                ' the same way.
-                If Not ds.Tables.Item("MeasurementUnits").Rows(i).Item("MuUp") = -1 Then
-                    tmpmunit.muupid = ds.Tables.Item("MeasurementUnits").Rows(i).Item("MuUp")
-                End If
-                If Not ds.Tables.Item("MeasurementUnits").Rows(i).Item("MuDown") = -1 Then
-                    tmpmunit.mudownid = ds.Tables.Item("MeasurementUnits").Rows(i).Item("MuDown")
-                End If
                 newid = tmpmunit.InsertNewMeasurementUnit()
                 importreport.Add("Measurement Unit " & mname & " imported.")
+                muids(importid) = newid
+                newunits.Add(i, tmpmunit)
 
                 UpdateImportMMUs(importid, newid)
             End If
+        Next
+
+        ' The up and down units are linked once every archive unit has its local id. -1, or a
+        ' unit the archive does not carry, leaves the link empty.
+        For Each nu In newunits
+            Dim r As DataRow = ds.Tables.Item("MeasurementUnits").Rows(nu.Key)
+            If muids.ContainsKey(r.Item("MuUp")) Then nu.Value.muupid = muids(r.Item("MuUp"))
+            If muids.ContainsKey(r.Item("MuDown")) Then nu.Value.mudownid = muids(r.Item("MuDown"))
+            nu.Value.UpdateExistingMeasurementUnit()
         Next
 
         Return True
@@ -211,8 +216,8 @@ Partial Public Class Import
     End Function
 
     ''' <summary>
-    ''' Recipes whose name exactly matches an existing recipe are skipped and reported. All imported
-    ''' recipes go into the single imported category.
+    ''' Recipes whose name matches an existing recipe, trimmed and ignoring case, are skipped and
+    ''' reported. All imported recipes go into the single imported category.
     ''' </summary>
     Private Function AddRecipes()
         Dim i, newid, catid, recipeid As Integer
@@ -232,7 +237,7 @@ Partial Public Class Import
             found = False
             ' check whether recipe already exists
             For Each rc In RecipeNames.recipenamelist
-                If rname = rc.recipename Then
+                If rname.Trim.ToLower = rc.recipename.Trim.ToLower Then
                     found = True
                     importreport.Add("Recipe " & rname & " not imported - already in database.")
                     Exit For
@@ -438,6 +443,8 @@ Partial Public Class Import
 
         rmessages.Text = ""
         totrecipesimported = 0
+        ds = New DataSet
+        importreport.Clear()
         Dim tmpstream1 As New MemoryStream
         importreport.Add("Importing recipes on " & Today())
 
@@ -458,8 +465,10 @@ Partial Public Class Import
 
         ' load the recipes file into a dataset
         tmpstream1.Position = 0
-        ' ReadXml merges into the existing dataset rather than replacing it.
         ds.ReadXml(tmpstream1)
+        ' The archive ids stay as the rows' Original version, which UpdateImportIngs and
+        ' UpdateImportMMUs match on.
+        ds.AcceptChanges()
 
         ' Order matters. Units and ingredients remap the ids in the RecipeIngredients rows to
         ' local ids. AddRecipes then copies those rows, so it must run last. A False from any step
@@ -532,13 +541,14 @@ Partial Public Class Import
 
     ''' <summary>
     ''' Rewrites every RecipeIngredients row that uses the archive ingredient id to the local id.
+    ''' Rows are matched on the id read from the archive, so a row is rewritten once.
     ''' </summary>
     Private Sub UpdateImportIngs(importid As Integer, newid As Integer)
 
         Dim j As Integer
 
         For j = 0 To ds.Tables.Item("RecipeIngredients").Rows.Count - 1
-            If ds.Tables.Item("RecipeIngredients").Rows(j).Item("IngredientId") = importid Then
+            If ds.Tables.Item("RecipeIngredients").Rows(j).Item("IngredientId", DataRowVersion.Original) = importid Then
                 ds.Tables.Item("RecipeIngredients").Rows(j).Item("IngredientId") = newid
             End If
         Next
@@ -552,7 +562,7 @@ Partial Public Class Import
             ' MeasurementUnitId can be DBNull for ingredients without a unit. Comparing DBNull
             ' with "=" would throw.
             If ds.Tables.Item("RecipeIngredients").Rows(j).Item("MeasurementUnitId") IsNot DBNull.Value Then
-                If ds.Tables.Item("RecipeIngredients").Rows(j).Item("MeasurementUnitId") = importid Then
+                If ds.Tables.Item("RecipeIngredients").Rows(j).Item("MeasurementUnitId", DataRowVersion.Original) = importid Then
                     ds.Tables.Item("RecipeIngredients").Rows(j).Item("MeasurementUnitId") = newid
                 End If
             End If
@@ -700,7 +710,7 @@ Partial Public Class Import
             ri.ingredientname = td.searchstring
         Else
             If Not Me.CheckTranslate(td.searchstring, ri.ingredientid,
-              ri.ingredientname, "Ingredient") Then
+              ri.ingredientname, ri.pluralind, "Ingredient") Then
                 ' The "Error - " prefix is what MarkErrorRed looks for.
                 ri.ingredientname = "Error - " & td.searchstring
             End If
@@ -766,7 +776,7 @@ Partial Public Class Import
             ' get the measurement
             If td.index = -1 Then
                 If Me.CheckTranslate(td.searchstring, ri.MeasurementUnitId,
-                  ri.MeasurementUnitName, "Measurement Unit") Then
+                  ri.MeasurementUnitName, ri.MeasurementPlural, "Measurement Unit") Then
                     tmpptr = tmpptr2
                 Else
                     ' The "E " prefix is what MarkErrorRed looks for in the unit column.
@@ -786,7 +796,7 @@ Partial Public Class Import
 
     ''' <summary>
     ''' Splits the amount text into a whole number and an optional fraction, leaving tmpptr at the
-    ''' unit text. For example, "1 1/2 cups" gives "1 " plus the single-character fraction from
+    ''' unit text. For example, "1 1/2 cups" gives "1 ½" with the single-character fraction from
     ''' fractiontable, and tmpptr = 5. "2" alone gives "2" and tmpptr = 1, which equals the length,
     ''' so no unit is read.
     ''' </summary>
@@ -810,7 +820,7 @@ Partial Public Class Import
         tmpstring2 = Trim(tmpstring.Substring(tmpptr, tmpptr3 + 1 - tmpptr))
         If tmpstring2.IndexOf("/", 0) > -1 Then
             Me.ConvertFractions(tmpstring2)
-            q = q & " " & tmpstring2
+            q = Trim(q) & " " & tmpstring2
             tmpptr = tmpptr3
         End If
 
@@ -995,7 +1005,7 @@ Partial Public Class Import
             ri.ingredientname = td.searchstring
         Else
             If Not Me.CheckTranslate(td.searchstring, ri.ingredientid,
-              ri.ingredientname, "Ingredient") Then
+              ri.ingredientname, ri.pluralind, "Ingredient") Then
                 ri.ingredientname = "Error - " & td.searchstring
             End If
         End If
@@ -1017,7 +1027,7 @@ Partial Public Class Import
             ' get the measurement
             If td.index = -1 Then
                 If Me.CheckTranslate(td.searchstring, ri.MeasurementUnitId,
-                  ri.MeasurementUnitName, "Measurement Unit") Then
+                  ri.MeasurementUnitName, ri.MeasurementPlural, "Measurement Unit") Then
                     tmpptr = tmpptr2
                 End If
             ElseIf Not td.index = -1 Then
@@ -1225,7 +1235,7 @@ Partial Public Class Import
             ri.ingredientname = td.searchstring
         Else
             If Not Me.CheckTranslate(td.searchstring, ri.ingredientid,
-              ri.ingredientname, "Ingredient") Then
+              ri.ingredientname, ri.pluralind, "Ingredient") Then
                 ri.ingredientname = "Error - " & td.searchstring
             End If
         End If
@@ -1302,7 +1312,7 @@ Partial Public Class Import
             ' get the measurement
             If td.index = -1 Then
                 If Me.CheckTranslate(td.searchstring, ri.MeasurementUnitId,
-                  ri.MeasurementUnitName, "Measurement Unit") Then
+                  ri.MeasurementUnitName, ri.MeasurementPlural, "Measurement Unit") Then
                     tmpptr = tmpptr2
                 End If
             ElseIf Not td.index = -1 Then
@@ -1402,6 +1412,9 @@ Partial Public Class Import
         htmlptr = html.IndexOf("</div>", tmpptr)
         tmpstring = html.Substring(tmpptr, htmlptr - tmpptr)
         tmpstring = Trim(tmpstring)
+        tmpstring = tmpstring.Replace("<i>", "")
+        tmpstring = tmpstring.Replace("</i>", ":")
+        tmpstring = tmpstring.Replace("&deg;", "°")
         If Not tmpstring = "" Then
             rm = New Recipes.RecipeMethod
             rm.description = tmpstring
@@ -1413,11 +1426,11 @@ Partial Public Class Import
 
     ''' <summary>
     ''' Looks up search, ignoring case, in the translation table loaded for the chosen website,
-    ''' among the rows whose mwfield equals tpe. retid and retname are written only on a match, and
-    ''' False leaves them unchanged.
+    ''' among the rows whose mwfield equals tpe. retid, retname and retplural (the stored plural
+    ''' flag) are written only on a match, and False leaves them unchanged.
     ''' </summary>
     Private Function CheckTranslate(search As String, ByRef retid As Integer,
-      ByRef retname As String, tpe As String) As Boolean
+      ByRef retname As String, ByRef retplural As Integer, tpe As String) As Boolean
 
         CheckTranslate = False
         For Each i In it.translatelist
@@ -1426,9 +1439,11 @@ Partial Public Class Import
                     If tpe = "Ingredient" Then
                         retid = i.ingredientid
                         retname = i.ingredientname
+                        retplural = i.ingredientpluralind
                     Else
                         retid = i.measurementunitid
                         retname = i.measurementunitname
+                        retplural = i.measurementunitpluralind
                     End If
                     Return True
                 End If
