@@ -1667,6 +1667,8 @@ Partial Public Class Import
             Case "rcancel"
                 Me.Close()
             Case "rimport"
+                ' The import writes into mr.re, so an open item is closed first.
+                If appbodyopen AndAlso Not OpenMWObject(4) Then Exit Sub
                 If ProccessImports() = False Then Exit Sub
             Case "browse"
                 GetInputFilename()

@@ -378,8 +378,6 @@ Partial Public Class MenuWiz
     End Sub
 
     Private Sub ImportRecipe_Executed(sender As Object, e As System.Windows.Input.ExecutedRoutedEventArgs)
-        ' The import writes into mr.re, so an open item is closed first.
-        If appbodyopen AndAlso Not OpenMWObject(4) Then Exit Sub
         Dim im As New Import
         With im
             .Owner = mw
