@@ -114,6 +114,18 @@ Public Class PlanTests
     End Sub
 
     <Fact>
+    Public Sub MealRecipeMethodsComeBackInStoredOrder()
+        ' The steps are saved as MtnRecipes.UpdateRecipe does; the first takes longest to prepare.
+        Dim re = AddRecipe("Omelette", Item(AddIngredient("egg", "eggs"), "3"))
+        re.recipemethodlist.Insert(0, New Recipes.RecipeMethod With {.description = "Chop onion", .preparationtime = 10})
+        Assert.True(re.DeleteRecipeMethods() AndAlso re.InsertRecipeMethods())
+        Dim ci As New CookIns
+        ci.ciheaderrec.cimenumealid = AddMenu(re).MenuViewlist(2).itemid
+        Assert.True(ci.ReadMealRecipeMethods(), ci.cimsg)
+        Assert.Equal({"Chop onion", "Mix"}, ci.mealmethods.Select(Function(m) m.description))
+    End Sub
+
+    <Fact>
     Public Sub ShoppingListIsStoredWithItemsAndSections()
         Dim sh As New Shop With {.storename = "Corner shop"}
         Assert.Equal(1, sh.InsertStoreDb(True))

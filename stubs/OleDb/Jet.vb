@@ -173,6 +173,8 @@ Friend Module jet
     Friend Sub prepare(db As SqliteConnection)
         ' no wait for the disk after each statement, as the statements run one by one
         exec(db, "PRAGMA synchronous = OFF")
+        ' no automatic index, so a query that gives no order returns rows in stored order, as Jet does
+        exec(db, "PRAGMA automatic_index = OFF")
         exec(db, "CREATE TABLE IF NOT EXISTS MSysQueries (Name TEXT COLLATE NOCASE PRIMARY KEY, Body TEXT)")
         exec(db, "CREATE TABLE IF NOT EXISTS MSysRelationships (Name TEXT COLLATE NOCASE PRIMARY KEY, " &
                  "TableName TEXT COLLATE NOCASE, Cols TEXT, RefTable TEXT COLLATE NOCASE, RefCols TEXT)")
