@@ -245,8 +245,10 @@ Partial Public Class MtnCookIns
         startnow.IsEnabled = enable
         atselection.IsEnabled = enable
 
-        methodup.IsEnabled = enable
-        methoddown.IsEnabled = enable
+        ' Move Up and Move Down only where the selected row can move that way.
+        curmethodidx = methodgrid.SelectedIndex
+        methodup.IsEnabled = enable AndAlso curmethodidx > 0
+        methoddown.IsEnabled = enable AndAlso curmethodidx > -1 AndAlso curmethodidx < ci.mealmethods.Count - 1
 
         pause.IsEnabled = Not enable
 
@@ -770,7 +772,6 @@ SkipSort:
     ''' to keep pointing at the same method.
     ''' </summary>
     Private Sub DoPause()
-        ChangePausedButtons(True)
         timerthread.Interrupt()
         ' The Time column is editable only while the countdown is stopped.
         methodgrid.Columns(2).IsReadOnly = False
@@ -779,6 +780,7 @@ SkipSort:
             currentstep -= 1
             RefreshMethods()
         End If
+        ChangePausedButtons(True)
     End Sub
 
     ''' <summary>
