@@ -402,14 +402,15 @@ Partial Public Class MtnCookIns
     End Sub
 
     ''' <summary>
-    ''' Serves start, pause, mmcancel and mmupdate by element Name. Start first places the run by
-    ''' the start option: as planned, in the step now due (or on a waiting row before the first
-    ''' step); now, at the first step; at selection, at the selected step. Those two shift every
-    ''' time so the step starts now.
+    ''' Serves start, pause, mmcancel and mmupdate by element Name. Start checks the time sequence
+    ''' before it changes anything, then places the run by the start option: as planned, in the
+    ''' step now due (or on a waiting row before the first step); now, at the first step; at
+    ''' selection, at the selected step. Those two shift every time so the step starts now.
     ''' </summary>
     Private Sub MethodButtons_Click(ByVal sender As Object, ByVal e As System.Windows.RoutedEventArgs)
         Select Case CType(sender, Button).Name
             Case "start"
+                If Not CheckSequence() Then Exit Sub
                 currenttime = Now
                 startinstep = notime
                 Select Case ci.ciheaderrec.ciinitialstartoption
@@ -824,8 +825,6 @@ SkipSort:
 
 
     Private Sub StartCooking()
-        If Not CheckSequence() Then Exit Sub
-
         cimsg.Text = ""
         ChangePausedButtons(False)
         Dim playmusic() As Boolean = New Boolean() {True}
