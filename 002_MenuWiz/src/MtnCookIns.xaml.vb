@@ -785,7 +785,7 @@ SkipSort:
     End Sub
 
     ''' <summary>
-    ''' checkspan becomes the time from step stepindex to the first later step marked as a
+    ''' checkspan becomes the time from now, in step stepindex, to the first later step marked as a
     ''' checkpoint, or notime when there is none (or stepindex is before the first step).
     ''' </summary>
     Private Sub GetNextCheckpoint(ByVal stepindex As Integer)
@@ -793,8 +793,8 @@ SkipSort:
         If stepindex < 0 Then Exit Sub
         For idx As Integer = stepindex + 1 To ci.mealmethods.Count - 1
             If ci.mealmethods(idx).checkpoint = 1 Then
-                ' startinstep is the part of the step already gone when a run starts inside it.
-                checkspan = ci.mealmethods(idx).servetime - ci.mealmethods(stepindex).servetime - startinstep
+                ' stepspan is the time left until the step after stepindex, so this counts from now.
+                checkspan = ci.mealmethods(idx).servetime - ci.mealmethods(stepindex + 1).servetime + stepspan
                 Exit Sub
             End If
         Next
@@ -854,7 +854,6 @@ SkipSort:
 
         While currentstep > -1
             nextstep = currentstep
-            GetNextCheckpoint(currentstep)
             ' startinstep offsets only the first step counted. It is zeroed at once, so later
             ' steps count from their planned start.
             nexttime = ci.mealmethods(currentstep).servetime + startinstep
@@ -868,6 +867,7 @@ SkipSort:
             ' If two steps share a start time, stepspan is zero and the next step is reached at
             ' once with no countdown.
             stepspan = ci.mealmethods(currentstep).servetime - nexttime
+            GetNextCheckpoint(nextstep)
             endspan = ci.mealmethods(ci.mealmethods.Count - 1).servetime - nexttime
             While stepspan > notime
                 times(0) = stepspan.ToString("c")
