@@ -411,7 +411,8 @@ Partial Public Class MtnCookIns
         Select Case CType(sender, Button).Name
             Case "start"
                 If Not CheckSequence() Then Exit Sub
-                currenttime = Now
+                ' The run counts in whole seconds, so the fraction of a second is dropped.
+                currenttime = New DateTime((Now.Ticks \ TimeSpan.TicksPerSecond) * TimeSpan.TicksPerSecond)
                 startinstep = notime
                 Select Case ci.ciheaderrec.ciinitialstartoption
                     Case CookIns.startopt.startasplanned
