@@ -245,8 +245,10 @@ Partial Public Class MtnCookIns
         startnow.IsEnabled = enable
         atselection.IsEnabled = enable
 
-        methodup.IsEnabled = enable
-        methoddown.IsEnabled = enable
+        ' Move Up and Move Down only where the selected row can move that way.
+        curmethodidx = methodgrid.SelectedIndex
+        methodup.IsEnabled = enable AndAlso curmethodidx > 0
+        methoddown.IsEnabled = enable AndAlso curmethodidx > -1 AndAlso curmethodidx < ci.mealmethods.Count - 1
 
         pause.IsEnabled = Not enable
 
@@ -400,15 +402,17 @@ Partial Public Class MtnCookIns
     End Sub
 
     ''' <summary>
-    ''' Serves start, pause, mmcancel and mmupdate by element Name. Start first places the run by
-    ''' the start option: as planned, in the step now due (or on a waiting row before the first
-    ''' step); now, at the first step; at selection, at the selected step. Those two shift every
-    ''' time so the step starts now.
+    ''' Serves start, pause, mmcancel and mmupdate by element Name. Start checks the time sequence
+    ''' before it changes anything, then places the run by the start option: as planned, in the
+    ''' step now due (or on a waiting row before the first step); now, at the first step; at
+    ''' selection, at the selected step. Those two shift every time so the step starts now.
     ''' </summary>
     Private Sub MethodButtons_Click(ByVal sender As Object, ByVal e As System.Windows.RoutedEventArgs)
         Select Case CType(sender, Button).Name
             Case "start"
-                currenttime = Now
+                If Not CheckSequence() Then Exit Sub
+                ' The run counts in whole seconds, so the fraction of a second is dropped.
+                currenttime = New DateTime((Now.Ticks \ TimeSpan.TicksPerSecond) * TimeSpan.TicksPerSecond)
                 startinstep = notime
                 Select Case ci.ciheaderrec.ciinitialstartoption
                     Case CookIns.startopt.startasplanned
@@ -770,7 +774,6 @@ SkipSort:
     ''' to keep pointing at the same method.
     ''' </summary>
     Private Sub DoPause()
-        ChangePausedButtons(True)
         timerthread.Interrupt()
         ' The Time column is editable only while the countdown is stopped.
         methodgrid.Columns(2).IsReadOnly = False
@@ -779,10 +782,11 @@ SkipSort:
             currentstep -= 1
             RefreshMethods()
         End If
+        ChangePausedButtons(True)
     End Sub
 
     ''' <summary>
-    ''' checkspan becomes the time from step stepindex to the first later step marked as a
+    ''' checkspan becomes the time from now, in step stepindex, to the first later step marked as a
     ''' checkpoint, or notime when there is none (or stepindex is before the first step).
     ''' </summary>
     Private Sub GetNextCheckpoint(ByVal stepindex As Integer)
@@ -790,8 +794,8 @@ SkipSort:
         If stepindex < 0 Then Exit Sub
         For idx As Integer = stepindex + 1 To ci.mealmethods.Count - 1
             If ci.mealmethods(idx).checkpoint = 1 Then
-                ' startinstep is the part of the step already gone when a run starts inside it.
-                checkspan = ci.mealmethods(idx).servetime - ci.mealmethods(stepindex).servetime - startinstep
+                ' stepspan is the time left until the step after stepindex, so this counts from now.
+                checkspan = ci.mealmethods(idx).servetime - ci.mealmethods(stepindex + 1).servetime + stepspan
                 Exit Sub
             End If
         Next
@@ -822,8 +826,6 @@ SkipSort:
 
 
     Private Sub StartCooking()
-        If Not CheckSequence() Then Exit Sub
-
         cimsg.Text = ""
         ChangePausedButtons(False)
         Dim playmusic() As Boolean = New Boolean() {True}
@@ -853,7 +855,6 @@ SkipSort:
 
         While currentstep > -1
             nextstep = currentstep
-            GetNextCheckpoint(currentstep)
             ' startinstep offsets only the first step counted. It is zeroed at once, so later
             ' steps count from their planned start.
             nexttime = ci.mealmethods(currentstep).servetime + startinstep
@@ -867,6 +868,7 @@ SkipSort:
             ' If two steps share a start time, stepspan is zero and the next step is reached at
             ' once with no countdown.
             stepspan = ci.mealmethods(currentstep).servetime - nexttime
+            GetNextCheckpoint(nextstep)
             endspan = ci.mealmethods(ci.mealmethods.Count - 1).servetime - nexttime
             While stepspan > notime
                 times(0) = stepspan.ToString("c")
