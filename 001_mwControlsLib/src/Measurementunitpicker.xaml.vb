@@ -123,7 +123,12 @@ Partial Public Class MPicker
 
     Private Sub hits_MouseLeftButtonUp(ByVal sender As Object, ByVal e As System.Windows.Input.MouseButtonEventArgs) Handles hits.MouseLeftButtonUp
         ' This index is only valid because hits.ItemsSource is measurementunithitlist, so rows and
-        ' list entries line up.
+        ' list entries line up. A click on no row (blank area, no row preselected) picks nothing.
+        If hits.SelectedIndex = -1 Then
+            popupselectioninprogress = False
+            mnametb.Focus()
+            Exit Sub
+        End If
         mu = measurementunithitlist(hits.SelectedIndex)
         mnametb.Text = mu.measurementunitdisplay
         measurementunitnamepopup.IsOpen = False
