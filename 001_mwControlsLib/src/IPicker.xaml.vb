@@ -200,6 +200,9 @@ Partial Public Class IPicker
           e.Handled = True
           Exit Sub
         End If
+      Case Key.Return, Key.Right
+        ' The key-down handler has just accepted the text and closed the popup; keep it closed.
+        If closethepopup Then Exit Sub
     End Select
 
     ' Searching starts at three characters; shorter text closes the popup and clears the
