@@ -143,7 +143,7 @@ Partial Public Class IPicker
               ' Taken before the Add below, so it is the hit-list index of the first name that
               ' starts with the text; -1 if only later words matched.
               If ci = -1 Then ci = ingredienthitlist.Count
-            ElseIf ing.ingredientname.Substring((tind - 1), 1) = " " Then
+            ElseIf ing.ingredientname.IndexOf(" " & searchtext, StringComparison.CurrentCultureIgnoreCase) <> -1 Then
               use = True   ' preceded by a blank
             End If
           End If
