@@ -226,6 +226,7 @@ Partial Public Class IPicker
     If Not dohide Then
       ingredientnamepopup.IsOpen = False  'Simply to preven the text pors from being covered
       hits.SelectedIndex = -1
+      hits.ItemsSource = Nothing  ' no rows of an older search stay for Down and Tab to pick
     End If
   End Sub
 

@@ -207,6 +207,7 @@ Partial Public Class MPicker
         If foundmatch = False Then
             measurementunitnamepopup.IsOpen = False
             hits.SelectedIndex = -1
+            hits.ItemsSource = Nothing  ' no rows of an older search stay for Down and Tab to pick
         End If
 
     End Sub
