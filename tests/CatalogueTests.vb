@@ -127,6 +127,10 @@ Public Class CatalogueTests
         Assert.True(sh.UpdateStoreDb())
         Assert.True(Shop.ReadAllStores())
         Assert.Equal({"Big shop", "Supermarket"}, Shop.storelist.Select(Function(s) s.storename))
+        ' With no home store left, the first store becomes home.
+        Shop.storelist(1).homeind = 0
+        Assert.True(Shop.storelist(1).UpdateStoreDb() AndAlso Shop.ReadAllStores())
+        Assert.Equal(sh.storeid, Shop.homeshopid)
         Assert.True(sh.ReadStoreSections(sh.storeid, True))
         Assert.Equal({"Aisle 9", "Bread", "Aisle 1", "Apples"},
                      sh.storesectionslist.Select(Function(s) If(s.rectype = 0, s.storeislename, s.sectionname)))

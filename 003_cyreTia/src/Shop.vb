@@ -355,6 +355,7 @@ Public Class Shop
 
 
         storelist = New ObservableCollection(Of Shop)
+        homeshopid = 0
         cmd.CommandType = CommandType.StoredProcedure
         rdr = cmd.ExecuteReader
         While rdr.Read
