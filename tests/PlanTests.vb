@@ -210,6 +210,7 @@ Public Class PlanTests
         Assert.Equal(1, tr.UpdateImportTranslation(mutr))
         Assert.True(tr.DeleteImportTranslation(mutr.transid))
         Assert.False(tr.DeleteImportTranslation(mutr.transid))
+        Assert.Equal(-1, tr.GetImportTranslationId(mutr))
         Assert.True(tr.DeleteIngredientImportTranslation(egg.ingredientid))
         Assert.True(tr.GetImportTranslations("WW", list))
         Assert.Empty(list)

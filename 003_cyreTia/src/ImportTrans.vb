@@ -93,8 +93,7 @@ Public Class ImportTrans
         cmd.Parameters.AddWithValue("@Import Name", it.importname)
         cmd.CommandType = CommandType.StoredProcedure
         DbCommon.rdr = cmd.ExecuteReader
-        DbCommon.rdr.Read()
-        tid = DbCommon.rdr.Item("TransId")
+        If DbCommon.rdr.Read() Then tid = DbCommon.rdr.Item("TransId")
         Return tid
     End Function
     Function GetIngredientImportTranslationCount(ingid As Integer) As Integer
