@@ -80,6 +80,16 @@ Public Class CatalogueTests
     End Sub
 
     <Fact>
+    Public Sub IngredientIsFoundByItsPluralPastOneWithoutPlural()
+        AddIngredient("basil", Nothing)
+        Dim egg = AddIngredient("egg", "eggs")
+        Assert.True(Ingredient.ReadIngredients())
+        Dim rd As New DbCommon.returndata With {.searchstring = " Eggs "}
+        egg.IsIngredientInList(rd)
+        Assert.Equal({1, 1}, {rd.index, rd.plural})
+    End Sub
+
+    <Fact>
     Public Sub MeasurementUnitIsReadBackAndNotDeletedWhileARecipeUsesIt()
         Dim g = AddUnit("g", "g")
         Dim kg As New MeasurementUnit With {.measurementunitname = "kg", .measurementunitplural = "kgs",

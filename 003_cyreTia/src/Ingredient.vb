@@ -238,7 +238,7 @@ exit_point:
                     rd.searchstring = ingredientlist(i).ingredientname
                     rd.index = i
                     Exit For
-                ElseIf rd.searchstring.Trim.ToLower = ingredientlist(i).plural.ToLower Then
+                ElseIf ingredientlist(i).plural IsNot Nothing AndAlso rd.searchstring.Trim.ToLower = ingredientlist(i).plural.ToLower Then
                     rd.plural = 1
                     rd.searchstring = ingredientlist(i).plural
                     rd.index = i
