@@ -345,7 +345,7 @@ Partial Public Class IPicker
             inametb.Text = ingredientrec.ingredientname
             brk = True
             Exit For
-          ElseIf inametb.Text.ToLower = i.plural.ToLower Then  ' Then the plural version
+          ElseIf i.plural IsNot Nothing AndAlso inametb.Text.ToLower = i.plural.ToLower Then  ' Then the plural version
             ingredientrec = i
             inametb.Text = ingredientrec.plural
             brk = True
