@@ -36,6 +36,7 @@ Public Class PlanTests
         t.templatename = "Weekend"
         Assert.True(t.UpdateTemplateDb())
         Assert.True(t.DeleteTemplateMeals() AndAlso t.DeleteTemplate())
+        Assert.False(t.UpdateTemplateDb())
         Assert.True(t.ReadTemplates())
         Assert.Empty(mwTemplates.templatelist)
     End Sub

@@ -332,6 +332,6 @@ ExitPoint:
             Beep()
         End Try
 
-        Return True
+        Return rwcnt = 1
     End Function
 End Class
