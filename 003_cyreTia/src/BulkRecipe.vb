@@ -49,6 +49,7 @@ Public Class BulkRecipe
 
             bulkrecipelist.Add(brec)
         End While
+        rdr.Close()
 
         Return True
     End Function
