@@ -211,6 +211,7 @@ exit_point:
         rdr = cmd1.ExecuteReader()
         rdr.Read()
         ingredientid = rdr("IngredientId")
+        rdr.Close()
         ingredientlist.Add(Me)
         Return ingredientid
 
@@ -272,6 +273,7 @@ exit_point:
             ingloc.storename = rdr("StoreName")
             ingredientlocationlist.Add(ingloc)
         End While
+        rdr.Close()
         Return True
     End Function
 
@@ -296,7 +298,9 @@ exit_point:
                 If Not rdr("DefaultQuantity") Is DBNull.Value Then ing.defaultquantity = rdr("DefaultQuantity")
                 ingredientlist.Add(ing)
             End While
+            rdr.Close()
         Catch ex As Exception
+            If Not rdr Is Nothing Then rdr.Close()
             Return False
         End Try
         Return True
