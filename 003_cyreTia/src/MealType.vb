@@ -63,6 +63,7 @@ Public Class MealType
             mt.mealtypename = DbCommon.rdr("MealTypeName")
             mealtypelist.Add(mt)
         Loop
+        DbCommon.rdr.Close()
 
         Return True
 
