@@ -1162,12 +1162,13 @@ errorreturn:
             rdr = cmrv.ExecuteReader
             ' should return one record only
 
-            If Not rdr.Read Then Exit Function
+            If Not rdr.Read Then Exit Try
             ' assume a record has been found 
             ReadVersion = CSng(rdr("CurrentVersion"))
         Catch ex As Exception
 
         End Try
+        If Not rdr Is Nothing Then rdr.Close()
 
         Exit Function
 
