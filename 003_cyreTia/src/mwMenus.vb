@@ -331,6 +331,7 @@ Public Class mwMenus
                     rdr = readmealid.ExecuteReader
                     rdr.Read()
                     menuitem.itemid = CInt(rdr("MealId"))
+                    rdr.Close()
             End Select
         Next
         Return True
