@@ -193,7 +193,9 @@ ExitPoint:
 
                 rowcnt = DbCommon.rdr("Cnt")
             Loop
+            DbCommon.rdr.Close()
         Catch ex As Exception
+            If Not DbCommon.rdr Is Nothing Then DbCommon.rdr.Close()
             DbCommon.dberrormsg = ex.Message
             Return -1
         End Try
@@ -273,6 +275,7 @@ ExitPoint:
                 End If
                 templatemeallist.Add(mm)
             Loop
+            DbCommon.rdr.Close()
             'generate empty templatemeals
             Do Until daycounter > numberofdays
                 mm = New TemplateMeal
@@ -286,6 +289,7 @@ ExitPoint:
             Loop
         Catch ex As Exception
             ' On failure the list keeps the entries added before the error.
+            If Not DbCommon.rdr Is Nothing Then DbCommon.rdr.Close()
             templatemsg = "Error reading template meals. " & ex.Message
             Return False
         End Try
@@ -310,6 +314,7 @@ ExitPoint:
             mt.numberofdays = DbCommon.rdr("NumberOfDays")
             templatelist.Add(mt)
         Loop
+        DbCommon.rdr.Close()
         Return True
 
     End Function
