@@ -59,7 +59,9 @@ Public Class Category
             While rdr.Read
                 RecipeCount = rdr.Item("CountOfRecipes")
             End While
+            rdr.Close()
         Catch ex As Exception
+            If Not rdr Is Nothing Then rdr.Close()
             msg = "Error reading recipe count. " & ex.Message
             GoTo exception
         End Try
@@ -123,6 +125,7 @@ exception:
             End If
             Recipes.categorieslist.Add(crd)
         End While
+        rdr.Close()
         Return True
     End Function
 
