@@ -163,7 +163,9 @@ Public Class MeasurementUnit
                 ' With several rows, the last one wins.
                 CountOfRecipes = rdr.Item("CountOfRecipes")
             End While
+            rdr.Close()
         Catch ex As Exception
+            If Not rdr Is Nothing Then rdr.Close()
             msg = ex.Message
             GoTo exit_point
         End Try
@@ -205,6 +207,7 @@ exit_point:
             rdr = cmd1.ExecuteReader()
             rdr.Read()
             measurementunitid = rdr("MeasurementUnitId")
+            rdr.Close()
             measurementunitlist.Add(Me)
             Return measurementunitid
         End If
@@ -278,8 +281,10 @@ exit_point:
                 m.targetqtydown = DecimalToFraction(s)
                 measurementunitlist.Add(m)
             End While
+            rdr.Close()
             bnsuccess = True
         Catch ex As Exception
+            If Not rdr Is Nothing Then rdr.Close()
             msg = ex.Message
             bnsuccess = False
         End Try
