@@ -375,8 +375,10 @@ Public Class ShoppingList
                 si.sectionname = "Unknown"
                 si.shoppingsequence = 999
             End If
+            rdr.Close()
 
         Catch thisException As Exception
+            If Not rdr Is Nothing Then rdr.Close()
             slmsg = "Error reading shopping item. " + thisException.Message
             Exit Function
         End Try
