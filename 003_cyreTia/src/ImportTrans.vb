@@ -94,6 +94,7 @@ Public Class ImportTrans
         cmd.CommandType = CommandType.StoredProcedure
         DbCommon.rdr = cmd.ExecuteReader
         If DbCommon.rdr.Read() Then tid = DbCommon.rdr.Item("TransId")
+        DbCommon.rdr.Close()
         Return tid
     End Function
     Function GetIngredientImportTranslationCount(ingid As Integer) As Integer

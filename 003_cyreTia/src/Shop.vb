@@ -369,6 +369,7 @@ Public Class Shop
 
             storelist.Add(shoprec)
         End While
+        rdr.Close()
         If homeshopid = 0 AndAlso storelist.Count > 0 Then
             homeshopid = storelist(0).storeid
         End If
