@@ -36,6 +36,7 @@ Public Class PlanTests
         t.templatename = "Weekend"
         Assert.True(t.UpdateTemplateDb())
         Assert.True(t.DeleteTemplateMeals() AndAlso t.DeleteTemplate())
+        Assert.False(t.UpdateTemplateDb())
         Assert.True(t.ReadTemplates())
         Assert.Empty(mwTemplates.templatelist)
     End Sub
@@ -210,6 +211,7 @@ Public Class PlanTests
         Assert.Equal(1, tr.UpdateImportTranslation(mutr))
         Assert.True(tr.DeleteImportTranslation(mutr.transid))
         Assert.False(tr.DeleteImportTranslation(mutr.transid))
+        Assert.Equal(-1, tr.GetImportTranslationId(mutr))
         Assert.True(tr.DeleteIngredientImportTranslation(egg.ingredientid))
         Assert.True(tr.GetImportTranslations("WW", list))
         Assert.Empty(list)

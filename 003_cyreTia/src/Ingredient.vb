@@ -211,6 +211,7 @@ exit_point:
         rdr = cmd1.ExecuteReader()
         rdr.Read()
         ingredientid = rdr("IngredientId")
+        rdr.Close()
         ingredientlist.Add(Me)
         Return ingredientid
 
@@ -238,7 +239,7 @@ exit_point:
                     rd.searchstring = ingredientlist(i).ingredientname
                     rd.index = i
                     Exit For
-                ElseIf rd.searchstring.Trim.ToLower = ingredientlist(i).plural.ToLower Then
+                ElseIf ingredientlist(i).plural IsNot Nothing AndAlso rd.searchstring.Trim.ToLower = ingredientlist(i).plural.ToLower Then
                     rd.plural = 1
                     rd.searchstring = ingredientlist(i).plural
                     rd.index = i
@@ -272,6 +273,7 @@ exit_point:
             ingloc.storename = rdr("StoreName")
             ingredientlocationlist.Add(ingloc)
         End While
+        rdr.Close()
         Return True
     End Function
 
@@ -296,7 +298,9 @@ exit_point:
                 If Not rdr("DefaultQuantity") Is DBNull.Value Then ing.defaultquantity = rdr("DefaultQuantity")
                 ingredientlist.Add(ing)
             End While
+            rdr.Close()
         Catch ex As Exception
+            If Not rdr Is Nothing Then rdr.Close()
             Return False
         End Try
         Return True
