@@ -37,7 +37,7 @@ Public Class CompareIngredients
         y(2) = s1
 
         If e1.ITYPE = e2.ITYPE Then
-            total = String.Compare(s1, s2)
+            total = String.Compare(x(2), y(2))
             Return total
         Else
             ' Different types sort by the full key, e.g. "Dairy"+"Milk" gives "DairyMilk" and is
@@ -101,7 +101,7 @@ Public Class fCompareIngredients
         y(2) = s1
 
         If e1.ingredienttype = e2.ingredienttype Then
-            total = String.Compare(s1, s2)
+            total = String.Compare(x(2), y(2))
             Return total
         Else
             total = String.Compare(x(2), y(2))
