@@ -100,6 +100,10 @@ Partial Public Class MenuWiz
             Me.Focus()
         Catch exc As Exception
             Dim errmsg As String = exc.Message.ToString
+            ' The window is not whole, so the start stops (Application_Startup reads baderror).
+            Application.baderror = True
+            Beep()
+            MsgBox(errmsg, MsgBoxStyle.OkOnly, "Critical Error")
         End Try
     End Sub
     Private Sub Window_Closed(sender As Object, e As EventArgs) Handles Me.Closed
