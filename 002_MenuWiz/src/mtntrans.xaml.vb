@@ -121,6 +121,12 @@ Partial Public Class MtnTrans
         If it1.transid > 0 Then
             cbi = srctype.SelectedItem
             it1.mwfield = cbi.Content
+            ' A row switched to the other kind needs an entry of that kind picked.
+            If (it1.ingredientid = 0 And it1.mwfield = "Ingredient") Or (it1.measurementunitid = 0 And it1.mwfield = "Measurement Unit") Then
+                trmsg.Text = "Invalid " & LCase(it1.mwfield) & ". It must exist in MenuWiz. Nothing saved."
+                Beep()
+                Return False
+            End If
             ' The DataContext may still point at an earlier object, so the text is read straight
             ' from the box.
             it1.importname = importname.Text
@@ -144,6 +150,11 @@ Partial Public Class MtnTrans
         Else
 
             cbi = srctype.SelectedItem
+            If cbi Is Nothing Then
+                trmsg.Text = "Choose Ingredient or Measurement Unit. Nothing saved."
+                Beep()
+                Return False
+            End If
             it1.source = inetsrc
             it1.mwfield = cbi.Content
             it1.importname = importname.Text
