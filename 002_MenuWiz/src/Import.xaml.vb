@@ -286,6 +286,7 @@ Partial Public Class Import
                 DbCommon.rdr = cmd.ExecuteReader()
                 DbCommon.rdr.Read()
                 newid = DbCommon.rdr("RecipeId")
+                DbCommon.rdr.Close()
 
                 ' insert category
                 If InsertRecipeCategory(newid, catid) = False Then Return False
@@ -511,6 +512,7 @@ Partial Public Class Import
             DbCommon.rdr = cmd.ExecuteReader()
             DbCommon.rdr.Read()
             cat1.categoriesid = DbCommon.rdr("CategoriesId")
+            DbCommon.rdr.Close()
             ' Added to the cached list so later AddCategory calls find it without another insert.
             Recipes.categorieslist.Add(cat1)
             cat1.parent = -1

@@ -53,6 +53,11 @@ Public Class OleDbDataReader
         Return cur < rows.Count
     End Function
 
+    ' the rows were read in full when it ran, so closing only ends the reading
+    Public Sub Close()
+        cur = rows.Count
+    End Sub
+
     ' by name: exact first, then ignoring case
     Default Public ReadOnly Property Item(name As String) As Object
         Get
