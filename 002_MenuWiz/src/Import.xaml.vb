@@ -312,7 +312,7 @@ Partial Public Class Import
     End Function
 
     ''' <summary>
-    ''' Copies the recipe's image from the archive's RecipeImages folder into the work directory.
+    ''' Copies the recipe's image from the archive's RecipeImages folder into the image directory.
     ''' Only the file name of imagesource is used, both for the zip entry and for the saved file.
     ''' </summary>
     Private Function AddRecipeImage() As Boolean
@@ -332,7 +332,8 @@ Partial Public Class Import
             End Using
         Catch ex As Exception
             importreport.Add("Image " & imagefile & " not found. " & ex.Message)
-            Exit Function
+            ' The recipe is in; a missing image does not stop the recipes after it.
+            Return True
         End Try
 
         savefilename = DbCommon.imagedirectory & imagefile
@@ -383,8 +384,8 @@ Partial Public Class Import
                 ring.ingredientid = ds.Tables.Item("RecipeIngredients").Rows(i).Item("IngredientId")
                 tmpqty = ds.Tables.Item("RecipeIngredients").Rows(i).Item("Quantity").ToString()
                 ring.quantity = DecimalToFraction(tmpqty)
-                ' -1 in the archive is stored as unit id 0.
-                If ds.Tables.Item("RecipeIngredients").Rows(i).Item("MeasurementUnitId") = -1 Then
+                ' -1 (or no value) in the archive is stored as unit id 0.
+                If ds.Tables.Item("RecipeIngredients").Rows(i).Item("MeasurementUnitId") Is DBNull.Value OrElse ds.Tables.Item("RecipeIngredients").Rows(i).Item("MeasurementUnitId") = -1 Then
                     ring.measurementunitid = 0
                 Else
                     ring.MeasurementUnitId = ds.Tables.Item("RecipeIngredients").Rows(i).Item("MeasurementUnitId")
