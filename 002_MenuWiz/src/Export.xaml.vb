@@ -65,7 +65,11 @@ Public Class Export
         rmessages.Text = ""
         ds = New DataSet
         ' Every query below joins on TempRecipes, so only recipe ids loaded here are exported.
-        UpdateTempTable()
+        If Not UpdateTempTable() Then
+            rmessages.Text = "Error creating the list of recipes to export. Nothing exported."
+            Beep()
+            Exit Sub
+        End If
 
         'Rx data adapters
         Dim recipes, rings, rmethods, ingredients, mu As OleDbDataAdapter
