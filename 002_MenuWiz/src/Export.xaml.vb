@@ -132,6 +132,8 @@ Public Class Export
         'for columns with expected data, we replace null values with "-1"
         'used since Xml treats a null value differently from ""
         For i As Integer = 0 To ds.Tables("Ingredients").Rows.Count - 1
+            If ds.Tables("Ingredients").Rows(i).Item("Plural") Is DBNull.Value Then _
+            ds.Tables("Ingredients").Rows(i).Item("Plural") = "-1"
             If ds.Tables("Ingredients").Rows(i).Item("PreferredBrand") Is DBNull.Value Then _
             ds.Tables("Ingredients").Rows(i).Item("PreferredBrand") = "-1"
 

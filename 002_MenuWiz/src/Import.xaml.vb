@@ -114,7 +114,7 @@ Partial Public Class Import
             If found = False Then
                 ingredientrec = New Ingredient
                 ingredientrec.ingredientname = ingname
-                ingredientrec.plural = ingplural
+                If ingplural <> "-1" Then ingredientrec.plural = ingplural
                 ingredientrec.appearsinshoppinglist = ds.Tables.Item("Ingredients").Rows(i).Item("appearsinshoppinglist")
                 ingredientrec.noningredient = ds.Tables.Item("Ingredients").Rows(i).Item("noningredient")
                 ' The archive writes "-1" for an empty value. This and the similar checks below
