@@ -108,8 +108,9 @@ Public Class Export
                     ' always read from imagedirectory (which ends with a separator).
                     fname = imagedirectory & System.IO.Path.GetFileName(fname)
                     ' Images go under the "RecipeImages" folder inside the archive. Their names
-                    ' match the bare file names written into recipes.xml.
-                    zip.AddFile(fname, "RecipeImages")
+                    ' match the bare file names written into recipes.xml. An image two recipes
+                    ' share goes in once; one deleted from the folder is left out.
+                    If File.Exists(fname) Then zip.UpdateFile(fname, "RecipeImages")
                 End If
             Next
             zip.Save(Me.fname.Text)
