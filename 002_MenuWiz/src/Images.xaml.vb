@@ -60,6 +60,9 @@ Partial Public Class Images
             imggrid.DataContext = Nothing
             imggrid.DataContext = imgrec
 
+        Else
+            ' A cancelled dialog changes nothing.
+            Return ok
         End If
         datahaschanged = True
 
@@ -97,6 +100,7 @@ Partial Public Class Images
             Case "iremove"
                 ' Only the recipe's reference is cleared; the file stays in the image folder.
                 mr.re.recipeheader.imagesource = ""
+                datahaschanged = True
                 mw.maintrecipe.DataContext = Nothing
                 mw.maintrecipe.DataContext = mr.re.recipeheader
             Case "idelete"

@@ -80,7 +80,7 @@ Partial Public Class LongtermPicker
         Dim trackpad As LongtermPicker = CType(sender, LongtermPicker)
         trackpad.Month = Int(newvalue / 30) ' full months
         ' The remainder is below 30, so it fits in Int16.
-        Dim itemp As Int16 = newvalue Mod 30 ' remainder from full month
+        Dim itemp As Int16 = Int(newvalue Mod 30) ' remainder from full month
         trackpad.Week = Int(itemp / 7) ' full weeks
         itemp = itemp Mod 7 ' remainder from full week
         trackpad.Day = Int(itemp) ' remaining days
