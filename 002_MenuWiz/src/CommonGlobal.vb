@@ -103,8 +103,8 @@ Public Class TimeConverter : Implements IValueConverter
         Dim newtimestring As String = CStr(value)
         If (targetType Is GetType(Date)) OrElse (targetType Is GetType(Nullable(Of Date))) Then
             ' Strips the three-letter day name and space that Convert puts in front, so "Tue 07:30
-            ' PM" leaves "07:30 PM".
-            newtimestring = newtimestring.Substring(4)
+            ' PM" leaves "07:30 PM"; a text shorter than that leaves "", an invalid time.
+            newtimestring = Mid(newtimestring, 5)
             If IsDate(newtimestring) Then
                 Dim d As Date = CDate(newtimestring)
                 ' Only the time of day is kept and the date is pinned to 1 Jan 2002, so "Tue 07:30
@@ -172,7 +172,7 @@ Public Class RecipeImageConverter : Implements IValueConverter
     Public Function ConvertBack(ByVal value As Object, ByVal targetType As System.Type, ByVal parameter As Object, ByVal culture As System.Globalization.CultureInfo) As Object Implements System.Windows.Data.IValueConverter.ConvertBack
         'To allow for designating the image file name 
         Dim filename As String = Path.GetFileName(value)
-        Return value
+        Return filename
     End Function
 
 End Class
