@@ -20,7 +20,8 @@ Partial Public Class Settings
         '
         ' Update general settings
         '
-        My.Settings.homestoreid = cyreTia.Shop.storelist(shname.SelectedIndex).storeid
+        ' With no store selected the home store stays as it was.
+        If shname.SelectedIndex <> -1 Then My.Settings.homestoreid = cyreTia.Shop.storelist(shname.SelectedIndex).storeid
         ' VerifySettings has already confirmed this text is numeric and between 1 and 20.
         My.Settings.defpeopleserved = noserved.Text
         My.Settings.printimages = withimage.IsChecked
@@ -92,6 +93,11 @@ Partial Public Class Settings
             Case "cancel"
                 Me.Close()
             Case "citry"
+                ' With no tune selected there is nothing to play.
+                If cicombo.SelectedIndex = -1 Then
+                    Beep()
+                    Exit Sub
+                End If
                 ' The combo is bound to this same list, so its selected index points at the
                 ' matching entry.
                 sndfile = wakeuptunes(cicombo.SelectedIndex).mp3name
