@@ -228,8 +228,8 @@ Partial Public Class MenuWiz
         mpick.mrd = mrd
     End Sub
     ''' <summary>
-    ''' Closing is never cancelled. Answering Yes saves through the same path as the Save command,
-    ''' and answering No discards the changes.
+    ''' Answering Yes saves through the same path as the Save command, and a failed save cancels
+    ''' the closing; answering No discards the changes.
     ''' </summary>
     Private Sub RibbonWindow_Closing(sender As Object, e As System.ComponentModel.CancelEventArgs) Handles Me.Closing
         If Application.baderror Then
@@ -238,7 +238,7 @@ Partial Public Class MenuWiz
         mw.messages.Text = ""
         If datahaschanged Then
             If MsgBox("You have unsaved data. Do you want to save?", MsgBoxStyle.YesNo, "Data was changed") = MsgBoxResult.Yes Then
-                OpenMWObject(3)
+                If Not OpenMWObject(3) Then e.Cancel = True
             End If
         End If
     End Sub
