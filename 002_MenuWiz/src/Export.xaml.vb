@@ -65,7 +65,11 @@ Public Class Export
         rmessages.Text = ""
         ds = New DataSet
         ' Every query below joins on TempRecipes, so only recipe ids loaded here are exported.
-        UpdateTempTable()
+        If Not UpdateTempTable() Then
+            rmessages.Text = "Error creating the list of recipes to export. Nothing exported."
+            Beep()
+            Exit Sub
+        End If
 
         'Rx data adapters
         Dim recipes, rings, rmethods, ingredients, mu As OleDbDataAdapter
@@ -104,8 +108,9 @@ Public Class Export
                     ' always read from imagedirectory (which ends with a separator).
                     fname = imagedirectory & System.IO.Path.GetFileName(fname)
                     ' Images go under the "RecipeImages" folder inside the archive. Their names
-                    ' match the bare file names written into recipes.xml.
-                    zip.AddFile(fname, "RecipeImages")
+                    ' match the bare file names written into recipes.xml. An image two recipes
+                    ' share goes in once; one deleted from the folder is left out.
+                    If File.Exists(fname) Then zip.UpdateFile(fname, "RecipeImages")
                 End If
             Next
             zip.Save(Me.fname.Text)
@@ -128,6 +133,8 @@ Public Class Export
         'for columns with expected data, we replace null values with "-1"
         'used since Xml treats a null value differently from ""
         For i As Integer = 0 To ds.Tables("Ingredients").Rows.Count - 1
+            If ds.Tables("Ingredients").Rows(i).Item("Plural") Is DBNull.Value Then _
+            ds.Tables("Ingredients").Rows(i).Item("Plural") = "-1"
             If ds.Tables("Ingredients").Rows(i).Item("PreferredBrand") Is DBNull.Value Then _
             ds.Tables("Ingredients").Rows(i).Item("PreferredBrand") = "-1"
 

@@ -114,7 +114,7 @@ Partial Public Class Import
             If found = False Then
                 ingredientrec = New Ingredient
                 ingredientrec.ingredientname = ingname
-                ingredientrec.plural = ingplural
+                If ingplural <> "-1" Then ingredientrec.plural = ingplural
                 ingredientrec.appearsinshoppinglist = ds.Tables.Item("Ingredients").Rows(i).Item("appearsinshoppinglist")
                 ingredientrec.noningredient = ds.Tables.Item("Ingredients").Rows(i).Item("noningredient")
                 ' The archive writes "-1" for an empty value. This and the similar checks below
@@ -286,6 +286,7 @@ Partial Public Class Import
                 DbCommon.rdr = cmd.ExecuteReader()
                 DbCommon.rdr.Read()
                 newid = DbCommon.rdr("RecipeId")
+                DbCommon.rdr.Close()
 
                 ' insert category
                 If InsertRecipeCategory(newid, catid) = False Then Return False
@@ -311,7 +312,7 @@ Partial Public Class Import
     End Function
 
     ''' <summary>
-    ''' Copies the recipe's image from the archive's RecipeImages folder into the work directory.
+    ''' Copies the recipe's image from the archive's RecipeImages folder into the image directory.
     ''' Only the file name of imagesource is used, both for the zip entry and for the saved file.
     ''' </summary>
     Private Function AddRecipeImage() As Boolean
@@ -331,7 +332,8 @@ Partial Public Class Import
             End Using
         Catch ex As Exception
             importreport.Add("Image " & imagefile & " not found. " & ex.Message)
-            Exit Function
+            ' The recipe is in; a missing image does not stop the recipes after it.
+            Return True
         End Try
 
         savefilename = DbCommon.imagedirectory & imagefile
@@ -382,8 +384,8 @@ Partial Public Class Import
                 ring.ingredientid = ds.Tables.Item("RecipeIngredients").Rows(i).Item("IngredientId")
                 tmpqty = ds.Tables.Item("RecipeIngredients").Rows(i).Item("Quantity").ToString()
                 ring.quantity = DecimalToFraction(tmpqty)
-                ' -1 in the archive is stored as unit id 0.
-                If ds.Tables.Item("RecipeIngredients").Rows(i).Item("MeasurementUnitId") = -1 Then
+                ' -1 (or no value) in the archive is stored as unit id 0.
+                If ds.Tables.Item("RecipeIngredients").Rows(i).Item("MeasurementUnitId") Is DBNull.Value OrElse ds.Tables.Item("RecipeIngredients").Rows(i).Item("MeasurementUnitId") = -1 Then
                     ring.measurementunitid = 0
                 Else
                     ring.MeasurementUnitId = ds.Tables.Item("RecipeIngredients").Rows(i).Item("MeasurementUnitId")
@@ -511,6 +513,7 @@ Partial Public Class Import
             DbCommon.rdr = cmd.ExecuteReader()
             DbCommon.rdr.Read()
             cat1.categoriesid = DbCommon.rdr("CategoriesId")
+            DbCommon.rdr.Close()
             ' Added to the cached list so later AddCategory calls find it without another insert.
             Recipes.categorieslist.Add(cat1)
             cat1.parent = -1
