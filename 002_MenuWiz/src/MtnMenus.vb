@@ -381,7 +381,8 @@ Public Class MtnMenus
             If result = MsgBoxResult.Cancel Then
                 Exit Function
             End If
-            GlobalData.datahaschanged = False
+            ' Yes leaves the flag to SaveMenu, so a failed save still counts as changed.
+            If result = MsgBoxResult.No Then GlobalData.datahaschanged = False
             If result = MsgBoxResult.Yes AndAlso Not SaveMenu() Then
                 Exit Function
             End If

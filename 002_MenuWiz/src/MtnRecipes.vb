@@ -82,7 +82,8 @@ Public Class MtnRecipes
             If rv = vbCancel Then
                 Exit Function
             End If
-            datahaschanged = False
+            ' Yes leaves the flag to SaveRecipe, so a failed save still counts as changed.
+            If rv = vbNo Then datahaschanged = False
             If rv = vbYes Then
                 'save
                 If SaveRecipe() = False Then

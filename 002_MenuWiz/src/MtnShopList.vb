@@ -36,9 +36,10 @@ Public Class MtnShopList
             If ans = MsgBoxResult.Cancel Then
                 Return rc
             End If
-            ' The flag is cleared for both Yes and No. On No, the edits are dropped. Cancel
-            ' returns early, so the list stays open and still marked as changed.
-            datahaschanged = False
+            ' On No the flag is cleared and the edits are dropped. Yes leaves the flag to
+            ' SaveShoppingList, so a failed save keeps the list open and still marked as changed,
+            ' as Cancel does.
+            If ans = MsgBoxResult.No Then datahaschanged = False
             If ans = MsgBoxResult.Yes Then
                 If SaveShoppingList() = False Then
                     Return rc

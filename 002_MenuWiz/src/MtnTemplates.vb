@@ -138,9 +138,10 @@ Public Class MtnTemplates
         mw.messages.Text = ""
         If datahaschanged Then
             userresp = MsgBox("Template was Changed. Do you want to save?", MsgBoxStyle.YesNoCancel, Title:="Data was changed")
-            ' MsgBox returns 2 for Cancel and 6 for Yes. On No the template closes without saving.
+            ' MsgBox returns 2 for Cancel, 6 for Yes and 7 for No. On No the template closes without
+            ' saving. Yes leaves the flag to SaveTemplate, so a failed save still counts as changed.
             If userresp = 2 Then Exit Function
-            datahaschanged = False
+            If userresp = 7 Then datahaschanged = False
             If userresp = 6 Then
                 If Not SaveTemplate() Then
                     Exit Function
