@@ -147,6 +147,8 @@ Public Class MtnRecipes
         Dim selectedindex As Integer
         Dim NewRecipeMethod As New RecipeMethod
         selectedindex = mw.methods.SelectedIndex
+        ' With no step selected there is no position to insert at.
+        If selectedindex < 0 Then Exit Sub
         re.recipemethodlist.Insert(selectedindex, NewRecipeMethod)
     End Sub
 
