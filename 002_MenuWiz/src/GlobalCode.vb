@@ -280,14 +280,14 @@ Module GlobalCode
     End Sub
 
     ''' <summary>
-    ''' Removes the recipe being deleted (mr.re.recipeheader) from each of its categories.
+    ''' Removes the recipe being deleted (recipeid) from each of its categories.
     ''' </summary>
-    Public Sub DeleteRecipeItem(cats As ObservableCollection(Of Recipes.Categories))
+    Public Sub DeleteRecipeItem(cats As ObservableCollection(Of Recipes.Categories), recipeid As Integer)
         For Each c In cats
             Dim ci As RibbonMenuItem = FindCategoryItem(c.categoriesid)
             If ci Is Nothing Then Continue For
             For i = ci.Items.Count - 1 To 0 Step -1
-                If Not IsCategoryItem(ci.Items(i)) AndAlso Equals(CType(ci.Items(i), FrameworkElement).Tag, mr.re.recipeheader.recipeid) Then ci.Items.RemoveAt(i)
+                If Not IsCategoryItem(ci.Items(i)) AndAlso Equals(CType(ci.Items(i), FrameworkElement).Tag, recipeid) Then ci.Items.RemoveAt(i)
             Next
             ShowPlaceholder(ci)
         Next

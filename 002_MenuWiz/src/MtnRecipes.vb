@@ -281,7 +281,7 @@ Public Class MtnRecipes
             mw.messages.Text = DbCommon.dberrormsg
             Exit Function
         End If
-        GlobalCode.DeleteRecipeItem(re.recipecategories)
+        GlobalCode.DeleteRecipeItem(re.recipecategories, re.recipeheader.recipeid)
         DeleteRecipe(re)
         ReadRecipeNameList()
         Return True
