@@ -51,6 +51,8 @@ Public Class MtnMenus
         bm.chosenrecipes.Add(CRec)
         Select Case adopt
             Case 0       'replace item
+                ' The replaced recipe no longer counts for the frequency rule.
+                DeleteFromChosenList(bm.MenuViewlist(insertidx).itemid)
                 ' For a replace, the new row goes in after the old one and the old row is then
                 ' removed, so the new row ends up at insertidx. With 5 rows and insertidx 4, the
                 ' new row is added at 5, and after RemoveAt(4) it sits at 4.
@@ -108,6 +110,11 @@ Public Class MtnMenus
 
         GlobalData.mw.messages.Text = ""
         insertidx = GlobalData.mw.menulb.SelectedIndex
+        If insertidx = -1 Then        'not selected then quit
+            GlobalData.mw.messages.Text = "Please select a row in the Meals list"
+            Beep()
+            Exit Function
+        End If
         ' Takes the date of the nearest date row at or above the selection.
         Dim itmdate As Date = FindItemDate(insertidx)
         Select Case itemtype
