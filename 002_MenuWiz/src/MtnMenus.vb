@@ -755,6 +755,11 @@ Public Class MtnMenus
         ' comparison ignores case and surrounding spaces, and skips the menu's own menuid.
         Dim mcode As String = GlobalData.mw.menuname.Text & " - " & newdate.ToShortDateString
         VerifyMenuFields = False
+        If Not IsNumeric(GlobalData.mw.numberofdays.Text) Or Not IsNumeric(GlobalData.mw.mnumberofpeople.Text) Then
+            GlobalData.mw.messages.Text = "Number of days and number of people served should be numbers"
+            Beep()
+            Exit Function
+        End If
         ' bm takes the dialog values before the duplicate check, so they are set even when the
         ' check fails.
         bm.menuname = GlobalData.mw.menuname.Text
