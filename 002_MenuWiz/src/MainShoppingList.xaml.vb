@@ -136,6 +136,8 @@ Partial Public Class MenuWiz
         Else
             Beep()
             messages.Text = "No categories"
+            ' A placeholder is nothing to copy; the current item is still an earlier one.
+            Return
         End If
         ' The item's image is compared by reference: the catbmi image marks a category (btype 1),
         ' anything else a recipe (btype 0).
