@@ -385,6 +385,9 @@ Partial Public Class MtnCookIns
                     additemafter.Click, _
                     deleteitem.Click
         Dim mnu As String = CType(sender, MenuItem).Name
+        ' The countdown thread reads the rows while it runs (Pause enabled), so they are added and
+        ' deleted only when it is stopped.
+        If pause.IsEnabled Then Exit Sub
 
         Select Case mnu
 
@@ -449,12 +452,13 @@ Partial Public Class MtnCookIns
         If initmethods Then Exit Sub
         curmethodidx = methodgrid.SelectedIndex
 
-        methodup.IsEnabled = True
-        methoddown.IsEnabled = True
-        If curmethodidx = 0 Then
+        ' While the countdown runs (Pause enabled) the rows stay where they are, as after Start.
+        methodup.IsEnabled = Not pause.IsEnabled
+        methoddown.IsEnabled = Not pause.IsEnabled
+        If curmethodidx <= 0 Then
             methodup.IsEnabled = False
         End If
-        If curmethodidx = ci.mealmethods.Count - 1 Then
+        If curmethodidx = ci.mealmethods.Count - 1 Or curmethodidx = -1 Then
             methoddown.IsEnabled = False
         End If
 
