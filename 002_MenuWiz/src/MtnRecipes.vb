@@ -82,7 +82,8 @@ Public Class MtnRecipes
             If rv = vbCancel Then
                 Exit Function
             End If
-            datahaschanged = False
+            ' Yes leaves the flag to SaveRecipe, so a failed save still counts as changed.
+            If rv = vbNo Then datahaschanged = False
             If rv = vbYes Then
                 'save
                 If SaveRecipe() = False Then
@@ -146,6 +147,8 @@ Public Class MtnRecipes
         Dim selectedindex As Integer
         Dim NewRecipeMethod As New RecipeMethod
         selectedindex = mw.methods.SelectedIndex
+        ' With no step selected there is no position to insert at.
+        If selectedindex < 0 Then Exit Sub
         re.recipemethodlist.Insert(selectedindex, NewRecipeMethod)
     End Sub
 
@@ -278,7 +281,7 @@ Public Class MtnRecipes
             mw.messages.Text = DbCommon.dberrormsg
             Exit Function
         End If
-        GlobalCode.DeleteRecipeItem(re.recipecategories)
+        GlobalCode.DeleteRecipeItem(re.recipecategories, re.recipeheader.recipeid)
         DeleteRecipe(re)
         ReadRecipeNameList()
         Return True
