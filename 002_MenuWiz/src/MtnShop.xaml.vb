@@ -748,8 +748,14 @@ Partial Public Class MtnShop
         Next
 
 
-        ' insert new record.
-        AddNewStore()
+        ' insert new record. A copy that is not saved gives way to the store it was copied from.
+        If Not AddNewStore() Then
+            sh = shschk
+            shsections.ItemsSource = sh.storesectionslist
+            Exit Sub
+        End If
+        ' The list shows the copy, so its edits and moves are what a later save writes.
+        shsections.ItemsSource = sh.storesectionslist
 
         'now select locations and insert each into the new record
         ' must get location for each new section
