@@ -122,8 +122,8 @@ Partial Public Class MtnShop
 
                 End If
             Case "shdelete"
-                DeleteSelectedShop()
-                ClearAllFields()
+                ' The form is cleared only when the store was deleted.
+                If DeleteSelectedShop() Then ClearAllFields()
             Case "shcopy"
                 ' prompt to save data if changed by end user
                 If datahaschanged Then
