@@ -318,6 +318,7 @@ Partial Public Class MtnShop
         With Me
             shname.SelectedItem = ""
             shname.Text = ""
+            shnewname.Text = ""
             ' ItemsSource must be cleared first. WPF does not allow Items.Clear while ItemsSource
             ' is set.
             shsections.ItemsSource = Nothing
