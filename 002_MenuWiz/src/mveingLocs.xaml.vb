@@ -253,8 +253,11 @@ Partial Public Class MveIngLocs
         StoreSelected()
     End Sub
     Private Sub Window_Closing(sender As Object, e As System.ComponentModel.CancelEventArgs) Handles Me.Closing
-        ' When saving fails, the position is not stored, and closing is not cancelled here.
-        If Not (HasDataChanged()) Then Exit Sub
+        ' When saving fails, closing is cancelled, so the moves stay on screen to be saved again.
+        If Not (HasDataChanged()) Then
+            e.Cancel = True
+            Exit Sub
+        End If
         'Save the current location into the settings object 
         My.Settings.miposx = CInt(Me.Left)
         My.Settings.miposy = CInt(Me.Top)
