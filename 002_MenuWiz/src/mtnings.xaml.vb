@@ -129,6 +129,9 @@ Class MaintainIngredients
                     If Not ingredientrec.InsertIngredientLocations(ingredientrec.ingredientid) Then
                         ingmsg.Text = "Database error. Error updating ingredient locations."
                         Beep()
+                        ' The stored locations are gone, so the ones on screen are offered again.
+                        datahaschanged = True
+                        Return ok
                     End If
                     Dim wkindx As Integer = 0
                     Dim wkingrec As New Ingredient
