@@ -223,6 +223,7 @@ Class MaintainIngredients
     Private Sub DeleteLocation()
         ' Needs a selected item in locations; the Remove button is disabled again until a new
         ' selection is made.
+        If locations.SelectedIndex = -1 Then Exit Sub
         ingredientrec.ingredientlocationlist.RemoveAt(locations.SelectedIndex)
         locations.ItemsSource = Nothing
         locations.ItemsSource = ingredientrec.ingredientlocationlist
