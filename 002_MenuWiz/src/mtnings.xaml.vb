@@ -71,13 +71,13 @@ Class MaintainIngredients
                     Beep()
                 Else
                     ' When opened from recipes the fields are kept and the dialog closes right
-                    ' after a successful add.
+                    ' after a successful add, unless the add was made while it was closing.
                     If Not calledfromrecipes Then
                         ClearIngredientDlgFields()
                     End If
                     datahaschanged = False
                     ingmsg.Text = "Ingredient added successfully."
-                    If calledfromrecipes Then
+                    If calledfromrecipes And Not DbCommon.ingdialogclosing Then
                         Me.Close()
                     End If
                     Return True
@@ -173,7 +173,7 @@ Class MaintainIngredients
     ''' <summary>
     ''' Returns False only when the user chose to save and the save failed. It returns True when
     ''' nothing changed, when the user declined, or when the save worked. The flag is cleared before
-    ''' asking, so a second call does not prompt again.
+    ''' asking, so a second call does not prompt again; a failed save sets it again.
     ''' </summary>
     Private Function CheckDataHasChanged() As Boolean
         Dim ok As Boolean = False
@@ -185,9 +185,11 @@ Class MaintainIngredients
                     If AddNewIngredient() Then
                         Return True
                     End If
+                    datahaschanged = True
                     Return ok
                 Else
                     If ChangeIngredient() Then Return True
+                    datahaschanged = True
                     Return ok
                 End If
             End If
@@ -494,8 +496,13 @@ Class MaintainIngredients
 
     Private Sub Window_Closing(sender As Object, e As System.ComponentModel.CancelEventArgs) Handles Me.Closing
         ' When the Close button has already asked, the flag is cleared, so closing does not prompt
-        ' a second time.
-        CheckDataHasChanged()
+        ' a second time. A failed save cancels the close, so the edits stay on screen.
+        DbCommon.ingdialogclosing = True
+        If Not CheckDataHasChanged() Then
+            DbCommon.ingdialogclosing = False
+            e.Cancel = True
+            Exit Sub
+        End If
         ingredientrec.ingredientid = -1
         My.Settings.inposx = Me.Left
         My.Settings.inposy = Me.Top
