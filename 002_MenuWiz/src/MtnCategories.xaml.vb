@@ -121,12 +121,14 @@ Public Class MtnCategories
                     GlobalCode.DeleteMenuItem(Me.oldparentcatname, categoryrec.categoriesid)
                 End If
             Case "caclear"
-                ' The user is offered a save before the fields are wiped.
-                CheckDataHasChanged()
+                ' The user is offered a save before the fields are wiped. A failed save keeps them.
+                If Not CheckDataHasChanged() Then Exit Sub
                 ClearDialog()
                 RefreshCategoriesList()
             Case "cacancel"
-                ' Closing also runs Window_Closing, which may prompt to save pending changes.
+                ' The save is offered before the tree is filled again, since that shows the stored
+                ' name again in place of the typed one. Window_Closing then does not ask again.
+                If Not CheckDataHasChanged() Then Exit Sub
                 RefreshCategoriesList()
                 Me.Close()
         End Select
@@ -640,8 +642,12 @@ e As System.Windows.Input.KeyboardFocusChangedEventArgs) Handles caname.PreviewL
 
     Private Sub Window_Closing(sender As Object, e As CancelEventArgs) Handles Me.Closing
 
-        ' Unsaved changes are offered for saving before the window position is stored.
-        CheckDataHasChanged()
+        ' Unsaved changes are offered for saving before the window position is stored. A failed
+        ' save cancels the close, so the changes stay on screen.
+        If Not CheckDataHasChanged() Then
+            e.Cancel = True
+            Exit Sub
+        End If
 
         ''  save window posistion
         My.Settings.caposx = CInt(Me.Left)
@@ -699,7 +705,11 @@ e As System.Windows.Input.KeyboardFocusChangedEventArgs) Handles caname.PreviewL
             datahaschanged = False
             Select Case MsgBox("Category was Changed. Do you want to save?", MsgBoxStyle.YesNo, "Data was changed")
                 Case MsgBoxResult.Yes
-                    SaveCategory()
+                    ' A failed save marks the data as changed again, so it is offered again.
+                    If Not SaveCategory() Then
+                        datahaschanged = True
+                        Return success
+                    End If
             End Select
         End If
 
