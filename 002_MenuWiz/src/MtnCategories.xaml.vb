@@ -325,23 +325,23 @@ e As System.Windows.Input.KeyboardFocusChangedEventArgs) Handles caname.PreviewL
             Return success
         End If
 
-        ' The menus change only after the table did, so they keep matching the stored
-        ' categories. The new or changed name is then in categoryrec.categoriesname (the insert
-        ' and UpdateExistingCategory set it from caname.Text, which the save then clears).
+        ' SaveCategory handles the two cases in different orders. A new category is inserted
+        ' first, because its id is only known after the insert and AddMenuItem needs it, so its
+        ' menu item is added only when the insert worked. An existing category has its menu items
+        ' rebuilt before ChangeCategory runs. That is why caname.Text is passed there:
+        ' categoryrec.categoriesname is only overwritten later, inside UpdateExistingCategory.
         If isnew Then
             NdxNew = AddNewCategory()
             ''   add category to maintenance and add dlg menus
             If NdxNew <> -1 Then GlobalCode.AddMenuItem(categoryrec.parentname, categoryrec.categoriesname, categoryrec.categoriesid)
         Else
+            ''    delete and add to menus
+            GlobalCode.DeleteMenuItem(oldparentcatname, categoryrec.categoriesid)
+            GlobalCode.AddMenuItem(categoryrec.parentname, Me.caname.Text, categoryrec.categoriesid)
+            GlobalCode.AddMenuRecipes(categoryrec.parentname, Me.caname.Text, categoryrec.categoriesid)
+
             ''   update maintenance table
             NdxNew = ChangeCategory()
-
-            ''    delete and add to menus
-            If NdxNew <> -1 Then
-                GlobalCode.DeleteMenuItem(oldparentcatname, categoryrec.categoriesid)
-                GlobalCode.AddMenuItem(categoryrec.parentname, categoryrec.categoriesname, categoryrec.categoriesid)
-                GlobalCode.AddMenuRecipes(categoryrec.parentname, categoryrec.categoriesname, categoryrec.categoriesid)
-            End If
         End If
 
         RefreshCategoriesList()

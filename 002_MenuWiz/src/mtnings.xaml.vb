@@ -498,8 +498,9 @@ Class MaintainIngredients
         ' When the Close button has already asked, the flag is cleared, so closing does not prompt
         ' a second time. A failed save cancels the close, so the edits stay on screen.
         DbCommon.ingdialogclosing = True
-        If Not CheckDataHasChanged() Then
-            DbCommon.ingdialogclosing = False
+        Dim saved As Boolean = CheckDataHasChanged()
+        DbCommon.ingdialogclosing = False
+        If Not saved Then
             e.Cancel = True
             Exit Sub
         End If
