@@ -121,12 +121,14 @@ Public Class MtnCategories
                     GlobalCode.DeleteMenuItem(Me.oldparentcatname, categoryrec.categoriesid)
                 End If
             Case "caclear"
-                ' The user is offered a save before the fields are wiped.
-                CheckDataHasChanged()
+                ' The user is offered a save before the fields are wiped. A failed save keeps them.
+                If Not CheckDataHasChanged() Then Exit Sub
                 ClearDialog()
                 RefreshCategoriesList()
             Case "cacancel"
-                ' Closing also runs Window_Closing, which may prompt to save pending changes.
+                ' The save is offered before the tree is filled again, since that shows the stored
+                ' name again in place of the typed one. Window_Closing then does not ask again.
+                If Not CheckDataHasChanged() Then Exit Sub
                 RefreshCategoriesList()
                 Me.Close()
         End Select
@@ -324,14 +326,14 @@ e As System.Windows.Input.KeyboardFocusChangedEventArgs) Handles caname.PreviewL
         End If
 
         ' SaveCategory handles the two cases in different orders. A new category is inserted
-        ' first, because its id is only known after the insert and AddMenuItem needs it. An
-        ' existing category has its menu items rebuilt before ChangeCategory runs. That is why
-        ' caname.Text is passed there: categoryrec.categoriesname is only overwritten later,
-        ' inside UpdateExistingCategory.
+        ' first, because its id is only known after the insert and AddMenuItem needs it, so its
+        ' menu item is added only when the insert worked. An existing category has its menu items
+        ' rebuilt before ChangeCategory runs. That is why caname.Text is passed there:
+        ' categoryrec.categoriesname is only overwritten later, inside UpdateExistingCategory.
         If isnew Then
             NdxNew = AddNewCategory()
             ''   add category to maintenance and add dlg menus
-            GlobalCode.AddMenuItem(categoryrec.parentname, categoryrec.categoriesname, categoryrec.categoriesid)
+            If NdxNew <> -1 Then GlobalCode.AddMenuItem(categoryrec.parentname, categoryrec.categoriesname, categoryrec.categoriesid)
         Else
             ''    delete and add to menus
             GlobalCode.DeleteMenuItem(oldparentcatname, categoryrec.categoriesid)
@@ -346,7 +348,7 @@ e As System.Windows.Input.KeyboardFocusChangedEventArgs) Handles caname.PreviewL
         ' The flag is cleared after a save, so clearing or closing does not prompt again.
         datahaschanged = False
 
-        Return success
+        Return NdxNew <> -1
 
     End Function
 
@@ -640,8 +642,12 @@ e As System.Windows.Input.KeyboardFocusChangedEventArgs) Handles caname.PreviewL
 
     Private Sub Window_Closing(sender As Object, e As CancelEventArgs) Handles Me.Closing
 
-        ' Unsaved changes are offered for saving before the window position is stored.
-        CheckDataHasChanged()
+        ' Unsaved changes are offered for saving before the window position is stored. A failed
+        ' save cancels the close, so the changes stay on screen.
+        If Not CheckDataHasChanged() Then
+            e.Cancel = True
+            Exit Sub
+        End If
 
         ''  save window posistion
         My.Settings.caposx = CInt(Me.Left)
@@ -699,7 +705,11 @@ e As System.Windows.Input.KeyboardFocusChangedEventArgs) Handles caname.PreviewL
             datahaschanged = False
             Select Case MsgBox("Category was Changed. Do you want to save?", MsgBoxStyle.YesNo, "Data was changed")
                 Case MsgBoxResult.Yes
-                    SaveCategory()
+                    ' A failed save marks the data as changed again, so it is offered again.
+                    If Not SaveCategory() Then
+                        datahaschanged = True
+                        Return success
+                    End If
             End Select
         End If
 

@@ -122,8 +122,8 @@ Partial Public Class MtnShop
 
                 End If
             Case "shdelete"
-                DeleteSelectedShop()
-                ClearAllFields()
+                ' The form is cleared only when the store was deleted.
+                If DeleteSelectedShop() Then ClearAllFields()
             Case "shcopy"
                 ' prompt to save data if changed by end user
                 If datahaschanged Then
@@ -318,6 +318,7 @@ Partial Public Class MtnShop
         With Me
             shname.SelectedItem = ""
             shname.Text = ""
+            shnewname.Text = ""
             ' ItemsSource must be cleared first. WPF does not allow Items.Clear while ItemsSource
             ' is set.
             shsections.ItemsSource = Nothing
@@ -748,8 +749,14 @@ Partial Public Class MtnShop
         Next
 
 
-        ' insert new record.
-        AddNewStore()
+        ' insert new record. A copy that is not saved gives way to the store it was copied from.
+        If Not AddNewStore() Then
+            sh = shschk
+            shsections.ItemsSource = sh.storesectionslist
+            Exit Sub
+        End If
+        ' The list shows the copy, so its edits and moves are what a later save writes.
+        shsections.ItemsSource = sh.storesectionslist
 
         'now select locations and insert each into the new record
         ' must get location for each new section

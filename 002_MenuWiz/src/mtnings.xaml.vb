@@ -71,13 +71,13 @@ Class MaintainIngredients
                     Beep()
                 Else
                     ' When opened from recipes the fields are kept and the dialog closes right
-                    ' after a successful add.
+                    ' after a successful add, unless the add was made while it was closing.
                     If Not calledfromrecipes Then
                         ClearIngredientDlgFields()
                     End If
                     datahaschanged = False
                     ingmsg.Text = "Ingredient added successfully."
-                    If calledfromrecipes Then
+                    If calledfromrecipes And Not DbCommon.ingdialogclosing Then
                         Me.Close()
                     End If
                     Return True
@@ -129,6 +129,9 @@ Class MaintainIngredients
                     If Not ingredientrec.InsertIngredientLocations(ingredientrec.ingredientid) Then
                         ingmsg.Text = "Database error. Error updating ingredient locations."
                         Beep()
+                        ' The stored locations are gone, so the ones on screen are offered again.
+                        datahaschanged = True
+                        Return ok
                     End If
                     Dim wkindx As Integer = 0
                     Dim wkingrec As New Ingredient
@@ -170,7 +173,7 @@ Class MaintainIngredients
     ''' <summary>
     ''' Returns False only when the user chose to save and the save failed. It returns True when
     ''' nothing changed, when the user declined, or when the save worked. The flag is cleared before
-    ''' asking, so a second call does not prompt again.
+    ''' asking, so a second call does not prompt again; a failed save sets it again.
     ''' </summary>
     Private Function CheckDataHasChanged() As Boolean
         Dim ok As Boolean = False
@@ -182,9 +185,11 @@ Class MaintainIngredients
                     If AddNewIngredient() Then
                         Return True
                     End If
+                    datahaschanged = True
                     Return ok
                 Else
                     If ChangeIngredient() Then Return True
+                    datahaschanged = True
                     Return ok
                 End If
             End If
@@ -220,6 +225,7 @@ Class MaintainIngredients
     Private Sub DeleteLocation()
         ' Needs a selected item in locations; the Remove button is disabled again until a new
         ' selection is made.
+        If locations.SelectedIndex = -1 Then Exit Sub
         ingredientrec.ingredientlocationlist.RemoveAt(locations.SelectedIndex)
         locations.ItemsSource = Nothing
         locations.ItemsSource = ingredientrec.ingredientlocationlist
@@ -490,8 +496,14 @@ Class MaintainIngredients
 
     Private Sub Window_Closing(sender As Object, e As System.ComponentModel.CancelEventArgs) Handles Me.Closing
         ' When the Close button has already asked, the flag is cleared, so closing does not prompt
-        ' a second time.
-        CheckDataHasChanged()
+        ' a second time. A failed save cancels the close, so the edits stay on screen.
+        DbCommon.ingdialogclosing = True
+        Dim saved As Boolean = CheckDataHasChanged()
+        DbCommon.ingdialogclosing = False
+        If Not saved Then
+            e.Cancel = True
+            Exit Sub
+        End If
         ingredientrec.ingredientid = -1
         My.Settings.inposx = Me.Left
         My.Settings.inposy = Me.Top
