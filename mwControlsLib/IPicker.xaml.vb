@@ -21,8 +21,6 @@ Partial Public Class IPicker
   Public Shared ReadOnly IngredientSelectedEvent As RoutedEvent = EventManager.RegisterRoutedEvent("IngredientSelected", RoutingStrategy.Bubble, GetType(RoutedPropertyChangedEventHandler(Of DbCommon.IngredientRD)), GetType(IPicker))
   Public Shared ReadOnly AddIngredientEvent As RoutedEvent = EventManager.RegisterRoutedEvent("AddIngredient", RoutingStrategy.Bubble, GetType(RoutedPropertyChangedEventHandler(Of DbCommon.IngredientRD)), GetType(IPicker))
 
-  Dim hitlist As List(Of Ingredient)
-
   Dim ingredientrec As New Ingredient
   Dim ingredienthitlist As New List(Of Ingredient)
 

@@ -11,7 +11,6 @@ Partial Public Class MPicker
     Private closethepopup As Boolean
     Dim popupselectioninprogress As Boolean = False
     Private mu As MeasurementUnit
-    Private hitlist As List(Of MeasurementUnit)
     Dim measurementunithitlist As List(Of MeasurementUnit)
     ''' <summary>
     ''' This one instance is reused for every MuSelected and AddMu event.
@@ -312,14 +311,12 @@ Partial Public Class MPicker
                         If mnametb.Text.ToLower = muitem.measurementunitname.ToLower Then
                             mu = muitem
                             mnametb.Text = mu.measurementunitname
-                            Dim ii As Integer = 0 'singular
                             foundmatch = True
                             Exit For
                         ElseIf mnametb.Text.ToLower = muitem.measurementunitplural.ToLower Then
                             mu = muitem
                             mnametb.Text = mu.measurementunitplural
                             foundmatch = True
-                            Dim ii As Integer = 1 'plural
                             Exit For
                         End If
                     Next
@@ -371,9 +368,6 @@ Partial Public Class MPicker
                         pmu.measurementunitdisplay = mu.measurementunitplural
                         measurementunithitlist.Add(pmu)
                     End If
-                End If
-                If lreturn = -1 And ip = 0 Then
-                    lreturn = measurementunithitlist.Count - 1
                 End If
             End If
         Next
