@@ -121,7 +121,7 @@ Partial Public Class IPicker
     'or the first word in an ingredient name
     Dim i As Integer
     Dim tind As Integer
-    Dim ing As New Ingredient
+    Dim ing As Ingredient
     Dim ci As Integer = -1
     Dim use As Boolean
     ingredienthitlist = New List(Of Ingredient)
@@ -152,8 +152,7 @@ Partial Public Class IPicker
             ' many entries as matched names.
             If IncludePlurals = True Then
               If ing.plural <> ing.ingredientname Then
-                Dim ing1 As New Ingredient
-                ing1 = ing.Clone
+                Dim ing1 As Ingredient = ing.Clone
                 ing1.displayname = ing.plural
                 ingredienthitlist.Add(ing1)
               End If

@@ -343,7 +343,7 @@ Partial Public Class MPicker
         Dim ip As Integer
         measurementunithitlist = New List(Of MeasurementUnit)
         Dim lreturn As Integer
-        Dim mu As New MeasurementUnit
+        Dim mu As MeasurementUnit
         lreturn = -1
         For i As Integer = 0 To MeasurementUnit.measurementunitlist.Count - 1
             mu = MeasurementUnit.measurementunitlist(i)
@@ -363,8 +363,7 @@ Partial Public Class MPicker
                     ' A separate plural row is added only when the plural differs from the name.
                     ' It is a clone so its display text does not overwrite the singular row's.
                     If mu.measurementunitplural <> mu.measurementunitname Then
-                        Dim pmu As New MeasurementUnit
-                        pmu = CType(mu.Clone, MeasurementUnit)
+                        Dim pmu As MeasurementUnit = mu.Clone
                         pmu.measurementunitdisplay = mu.measurementunitplural
                         measurementunithitlist.Add(pmu)
                     End If
