@@ -303,7 +303,7 @@ Partial Public Class IPicker
     End If
   End Sub
 
-  Private Sub lpicker_Loaded(ByVal sender As Object, ByVal e As RoutedEventArgs) Handles Me.Loaded
+  Private Sub ipicker_Loaded(ByVal sender As Object, ByVal e As RoutedEventArgs) Handles Me.Loaded
     inametb.BorderThickness = IngredientBorder
     ' Takes focus on load only when the border is exactly 1 on every side.
     If IngredientBorder = New Thickness(1) Then

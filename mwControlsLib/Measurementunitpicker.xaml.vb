@@ -44,7 +44,7 @@ Partial Public Class MPicker
     End Property
     Public Shared ReadOnly MuBorderProperty As DependencyProperty = _
     DependencyProperty.Register("MuBorder", GetType(Thickness), GetType(MPicker))
-    Public Property IngredientBorder() As Thickness
+    Public Property MuBorder() As Thickness
         Get
             Return GetValue(MuBorderProperty)
         End Get
@@ -277,7 +277,7 @@ Partial Public Class MPicker
         End If
     End Sub
 
-    Private Sub inametb_ContextMenuOpening(ByVal sender As System.Object, ByVal e As System.Windows.Controls.ContextMenuEventArgs) Handles mnametb.ContextMenuOpening
+    Private Sub mnametb_ContextMenuOpening(ByVal sender As System.Object, ByVal e As System.Windows.Controls.ContextMenuEventArgs) Handles mnametb.ContextMenuOpening
         ' In VB, a Nothing id compares unequal to "Recipes" here, so the items are hidden. Once
         ' collapsed, nothing in this control makes them visible again.
         If MPickerId <> "Recipes" Then
@@ -381,8 +381,8 @@ Partial Public Class MPicker
     End Sub
 
     Private Sub mpicker_Loaded(ByVal sender As System.Object, ByVal e As System.Windows.RoutedEventArgs) Handles Me.Loaded
-        ' The border is applied once at load. Later changes to IngredientBorder do not reach the
+        ' The border is applied once at load. Later changes to MuBorder do not reach the
         ' text box.
-        Me.mnametb.BorderThickness = IngredientBorder
+        Me.mnametb.BorderThickness = MuBorder
     End Sub
 End Class
