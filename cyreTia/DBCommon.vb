@@ -208,7 +208,7 @@ Public Class DbCommon
         System.Windows.Forms.Help.ShowHelp(Nothing, "file://" & exedirectory & "\MenuWiz.chm", System.Windows.Forms.HelpNavigator.Topic, helpfile)
     End Sub
     Shared Function FormatRecipe(ByRef flowdoc As System.Windows.Documents.FlowDocument, ByRef re As Recipes, imgwidth As Double, noserved As Integer) As Boolean
-        Dim f As New Floater
+        Dim f As Floater
         Dim p As Paragraph
         Dim i As Integer
         Dim b As BlockUIContainer
@@ -217,13 +217,7 @@ Public Class DbCommon
         Dim li As ListItem
 
         Dim bi As Bold
-        Dim fntsz As Single = 14
-        Dim ff As New FontFamily("Tahoma")
-        Dim boxtitle As Boolean = False
-        p = New Paragraph
-        Dim bmi As New System.Windows.Media.Imaging.BitmapImage
         img = New System.Windows.Controls.Image
-        boxtitle = False
         msg = ""
         Dim pm As Paragraph
         Dim newqty As Single
@@ -276,7 +270,6 @@ Public Class DbCommon
         l.MarkerStyle = TextMarkerStyle.None
         Dim ri As Recipes.RecipeIngredient
         For i = 0 To re.recipeingredientlist.Count - 2
-            ri = New Recipes.RecipeIngredient
             ri = re.recipeingredientlist.Item(i)
             If ri.realquantity <> 0.0 Then Recipes.ConvertToNewQuantity(ri, newqty)
             li = New ListItem
@@ -293,7 +286,6 @@ Public Class DbCommon
         l.Margin = New Thickness(25, 25, 20, 0)
         Dim m As Recipes.RecipeMethod
         For i = 0 To re.recipemethodlist.Count - 2
-            m = New Recipes.RecipeMethod
             m = re.recipemethodlist.Item(i)
             li = New ListItem
             pm = New Paragraph
