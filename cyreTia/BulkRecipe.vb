@@ -15,8 +15,6 @@ Public Class BulkRecipe
     ''' returns True, and nothing is caught, so errors propagate.
     ''' </summary>
     Public Function ReadRecipeList() As Boolean
-        Dim rc As Boolean = False
-
         Dim brec As BulkRecipe
         Dim cmd As New OleDbCommand(" ReadBulkRecipes", conn)
 

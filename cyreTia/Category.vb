@@ -95,7 +95,6 @@ exception:
         'this will populate the categories observable collection with all records of categories
         'create the sql command to read all categories
         Dim CMD As New OleDbCommand("ReadCategories", conn)
-        Dim Result As Boolean = False
         'create the categories collection
         Recipes.categorieslist = New ObjectModel.ObservableCollection(Of Recipes.Categories)
         CMD.CommandType = CommandType.StoredProcedure

@@ -339,7 +339,6 @@ exception:
         'INITIALIZE THE SQL COMMAND TO READ THE SELECTED COOKING INSTRUCTIONS
         Dim CMD As New OleDbCommand("ReadSelectedCookingInstructions", conn)
         cimsg = ""
-        Dim Result As Boolean = False 'set return value to false
         'initialise the collection to hold the meal recipe
         mealmethods = New List(Of MealRecipeMethod)
 

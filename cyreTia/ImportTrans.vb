@@ -42,7 +42,6 @@ Public Class ImportTrans
     Function GetImportTranslations(ByRef source As String, ByRef translatelist As List(Of ImportTrans.ImportTranslations)) As Boolean
         Dim cmd = New OleDbCommand("GetImportTranslations", DbCommon.conn)
         DbCommon.dberrormsg = ""
-        Dim rc As Boolean = False
         translatelist = New List(Of ImportTrans.ImportTranslations)
         cmd.Parameters.AddWithValue("@Source Val", source)
         cmd.CommandType = CommandType.StoredProcedure
@@ -120,7 +119,6 @@ Public Class ImportTrans
         Dim num As Integer
         Dim cmd = New OleDbCommand("InsertImportTranslation", DbCommon.conn)
         DbCommon.dberrormsg = ""
-        Dim rc = 0
         cmd.Parameters.AddWithValue("@Src", it.source)
         cmd.Parameters.AddWithValue("@MW Field", it.mwfield.Substring(0, 1))
         cmd.Parameters.AddWithValue("@Import Name", it.importname)
@@ -149,7 +147,6 @@ Public Class ImportTrans
         Dim num As Integer
         Dim cmd = New OleDbCommand("UpdateImportTranslation", DbCommon.conn)
         DbCommon.dberrormsg = ""
-        Dim rc = 0
         cmd.Parameters.AddWithValue("@Src", it.source)
         cmd.Parameters.AddWithValue("@MW Field", it.mwfield.Substring(0, 1))
         cmd.Parameters.AddWithValue("@Import Name", it.importname)

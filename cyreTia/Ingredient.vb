@@ -256,7 +256,6 @@ exit_point:
         Dim cmd As New OleDbCommand("ReadIngredientLocations", conn)
         cmd.Parameters.AddWithValue("@Ingredient Id", ingid.ToString)
         cmd.CommandType = CommandType.StoredProcedure
-        Dim bnsuccess As Boolean = False
         ' The list is replaced before reading, so locations from an earlier call are dropped.
         ingredientlocationlist = New ObservableCollection(Of IngredientLocation)
         rdr = cmd.ExecuteReader
@@ -280,7 +279,6 @@ exit_point:
     Public Shared Function ReadIngredients() As Boolean
         Dim cmd As New OleDbCommand("ReadAllIngredients", conn)
         Try
-            Dim bnsuccess As Boolean = False
             ' The list is replaced before reading. If an exception stops the loop, False is
             ' returned and the list keeps only the rows read so far.
             ingredientlist = New ObservableCollection(Of Ingredient)

@@ -50,7 +50,6 @@ Public Class MealType
     Public Shared Function ReadMealTypes() As Boolean
         Dim mt As MealType
         Dim selectcmd As OleDbCommand
-        Dim rtncode As Boolean = False
 
         selectcmd = New OleDbCommand("ReadMealTypes", DbCommon.conn)
         mealtypelist = New ObservableCollection(Of MealType)

@@ -87,7 +87,6 @@ Public Class RecipeByIngredient
                                            ByRef rcpid As Integer,
                                            ByRef oldid As Integer) As Boolean
         Dim rwcnt As Integer
-        Dim rtncode As Boolean = False
         Dim updatecmd As OleDbCommand
         DbCommon.dberrormsg = ""
         updatecmd = New OleDbCommand("UpdateRecipeIngredient", DbCommon.conn)
@@ -112,7 +111,6 @@ Public Class RecipeByIngredient
     Public Function UpdateShoppingListItem(ByRef newid As Integer,
                                            ByRef oldid As Integer) As Boolean
         Dim rwcnt As Integer
-        Dim rtncode As Boolean = False
         Dim updatecmd As OleDbCommand
         DbCommon.dberrormsg = ""
         updatecmd = New OleDbCommand("UpdateShoppingListItem", DbCommon.conn)
@@ -134,7 +132,6 @@ Public Class RecipeByIngredient
     Public Function UpdateImportTranslationId(ByRef newid As Integer,
                                            ByRef oldid As Integer) As Boolean
         Dim rwcnt As Integer
-        Dim rtncode As Boolean = False
         Dim updatecmd As OleDbCommand
         DbCommon.dberrormsg = ""
         updatecmd = New OleDbCommand("UpdateImportTranslationId", DbCommon.conn)

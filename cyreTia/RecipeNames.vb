@@ -14,7 +14,6 @@ Public Class RecipeNames
     ''' conn. It always returns True. Nothing is caught, so a failed read throws to the caller.
     ''' </summary>
     Public Shared Function ReadRecipeNames() As Boolean
-        Dim rc As Boolean = False
         Dim rnrec As RecipeNames
         Dim cmd As New OleDbCommand("ReadRecipeNames", conn)
 
