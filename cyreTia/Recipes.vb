@@ -10,7 +10,6 @@ Public Class Recipes
     Public changerecipecategories As ObservableCollection(Of Categories)
     Public recipeheader As RecipeHead
     Public recipemethodlist As ObservableCollection(Of RecipeMethod)
-    Dim recipemeth As RecipeMethod
     Public recipeingredientlist As ObservableCollection(Of RecipeIngredient)
     Public Shared categorieslist As ObservableCollection(Of Categories)
     Public Shared catdisplaylist As ObservableCollection(Of CategoriesDisplay)
@@ -231,7 +230,6 @@ Public Class Recipes
     End Function
 
     Public Function InsertRecipeCategories() As Boolean
-        Dim returnvalue As Boolean = False
         DbCommon.dberrormsg = ""
         Try
             For Each rci As Categories In recipecategories
@@ -260,7 +258,6 @@ Public Class Recipes
     Public Function InsertRecipeHeader() As Integer
         Dim cm As New OleDbCommand("InsertRecipeHeader", DbCommon.conn)
         DbCommon.dberrormsg = ""
-        Dim returnvalue As Integer = 0
         BuildRecipeHeaderFields(cm)
         Dim recs As Integer
         Try
@@ -274,7 +271,6 @@ Public Class Recipes
 
     Public Function InsertRecipeIngredients() As Boolean
         DbCommon.dberrormsg = ""
-        Dim returnvalue As Boolean = False
         Dim ri As RecipeIngredient
         ' Sequence numbers are renumbered 1, 2, 3 and so on over the rows actually stored.
         ' ingredientsequence is ignored, and skipped rows leave no gaps.
@@ -312,7 +308,6 @@ Public Class Recipes
 
     Public Function InsertRecipeMethods() As Boolean
         DbCommon.dberrormsg = ""
-        Dim returnvalue As Boolean = False
         Dim rm As RecipeMethod
         Dim sequence As Integer = 1
         For Each rm In recipemethodlist
@@ -477,7 +472,6 @@ Public Class Recipes
         Dim cm As New OleDbCommand("ReadRecipeCategories", DbCommon.conn)
         Dim returnvalue As Boolean = False
         DbCommon.dberrormsg = ""
-        returnvalue = False
         recipecategories = New ObservableCollection(Of Categories)
         oldrecipecategories = New ObservableCollection(Of Categories)
         cm.Parameters.AddWithValue("@Recipe Id", recipeid)
@@ -658,7 +652,6 @@ Public Class Recipes
         Dim cm As New OleDbCommand("UpdateRecipeHeader", DbCommon.conn)
         DbCommon.dberrormsg = ""
         Dim recs As Integer
-        Dim returnvalue As Integer = 0
         BuildRecipeHeaderFields(cm)
         ' Recipe Id is added after all the header fields, so it must be the last parameter of
         ' UpdateRecipeHeader.

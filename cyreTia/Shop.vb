@@ -210,10 +210,8 @@ Public Class Shop
     ''' matches, reading the column after a failed Read throws.
     ''' </summary>
     Public Function GetStoreId() As Boolean
-        Dim rc As Boolean
         Dim cmd As OleDbCommand
 
-        rc = False
         cmd = New OleDbCommand("GetStoreId", conn)
         cmd.Parameters.AddWithValue("@Store Name", storename)
         cmd.CommandType = CommandType.StoredProcedure
@@ -227,10 +225,8 @@ Public Class Shop
     ''' is written back into storesectionrec.
     ''' </summary>
     Public Function GetStoreAisleId() As Boolean
-        Dim rc As Boolean
         Dim cmd As OleDbCommand
 
-        rc = False
         cmd = New OleDbCommand("GetStoreIsleId", conn)
         cmd.Parameters.AddWithValue("@Isle Name", storesectionrec.storeislename)
         cmd.Parameters.AddWithValue("@Store Id", storeid)
@@ -245,10 +241,8 @@ Public Class Shop
     ''' first.
     ''' </summary>
     Public Function GetStoreSectionId() As Boolean
-        Dim rc As Boolean
         Dim cmd As OleDbCommand
 
-        rc = False
         cmd = New OleDbCommand("GetStoreSectionId", conn)
         cmd.Parameters.AddWithValue("@Section Name", storesectionrec.sectionname)
         cmd.Parameters.AddWithValue("@Store Id", storeid)
@@ -290,10 +284,8 @@ Public Class Shop
 
     Public Function InsertStoreAisle() As Boolean
         Dim rowcount As Integer
-        Dim rc As Boolean
         Dim cmd As OleDbCommand
 
-        rc = False
         stmsg = ""
         ' An empty name skips the insert and reports success. In VB a Nothing string also equals
         ' "", so it is skipped too.
@@ -318,10 +310,8 @@ Public Class Shop
 
     Public Function InsertStoreSection() As Boolean
         Dim rowcount As Integer
-        Dim rc As Boolean
         Dim cmd As OleDbCommand
 
-        rc = False
         stmsg = ""
         ' An empty or Nothing section name skips the insert and reports success.
         If storesectionrec.sectionname = "" Then
@@ -349,7 +339,6 @@ Public Class Shop
     ''' afterwards, the first store becomes home.
     ''' </summary>
     Public Shared Function ReadAllStores() As Boolean
-        Dim rc As Boolean = False
         Dim shoprec As Shop
         Dim cmd As New OleDbCommand("ReadAllStores", conn)
 
@@ -392,7 +381,6 @@ Public Class Shop
         stmsg = ""
         ' Starting at -1 makes the first row always produce a header, even for aisle id 0.
         storeisleid = -1
-        Dim rc As Boolean = False
         storesectionslist = New ObservableCollection(Of StoreSection)
         cmd.CommandType = CommandType.StoredProcedure
         cmd.Parameters.AddWithValue("@Store Id", storeid)
@@ -446,12 +434,10 @@ Public Class Shop
     ''' Always returns True. A failure only sets stmsg.
     ''' </summary>
     Public Function UpdateStoreDb() As Boolean
-        Dim rc As Boolean
         Dim rowcount As Integer
         Dim cmd As OleDbCommand
         Dim exp As Exception
 
-        rc = False
         stmsg = ""
         cmd = New OleDbCommand("UpdateStore", conn)
         cmd.CommandType = CommandType.StoredProcedure
@@ -472,10 +458,8 @@ Public Class Shop
     ''' </summary>
     Public Function UpdateStoreAisle() As Boolean
         Dim rowcount As Integer
-        Dim rc As Boolean
         Dim cmd As OleDbCommand
 
-        rc = False
         stmsg = ""
         cmd = New OleDbCommand("UpdateStoreIsle", conn)
         cmd.CommandType = CommandType.StoredProcedure
@@ -498,10 +482,8 @@ Public Class Shop
     ''' </summary>
     Public Function UpdateStoreSection() As Boolean
         Dim rowcount As Integer
-        Dim rc As Boolean
         Dim cmd As OleDbCommand
 
-        rc = False
         stmsg = ""
         cmd = New OleDbCommand("UpdateStoreSection", conn)
         cmd.CommandType = CommandType.StoredProcedure
@@ -572,7 +554,6 @@ Public Class Shop
             Dim cmd As OleDbCommand
             Dim sslrec As StoreSectionIngredient
 
-            Dim rc As Boolean = False
             cmd = New OleDbCommand("ReadSelectedIngredientLocations", conn)
             cmd.Parameters.AddWithValue("@Store Section Id", storesectionid)
             sectioningredientlist = New ObservableCollection(Of StoreSectionIngredient)
@@ -599,7 +580,6 @@ Public Class Shop
             Dim rowcount As Integer
             Dim cmd As OleDbCommand
 
-            Dim rc As Boolean = False
             cmd = New OleDbCommand("UpdateIngredientLocation", conn)
             cmd.CommandType = CommandType.StoredProcedure
             cmd.Parameters.AddWithValue("@Store Section Id", storesectionid)

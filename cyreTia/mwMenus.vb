@@ -215,7 +215,6 @@ Public Class mwMenus
     ''' returns False and leaves later steps undone. A failure in DeleteMenu leaves bmmsg empty.
     ''' </summary>
     Function DeleteMenuDb() As Boolean
-        Dim delsuccess As Boolean = False
         bmmsg = ""
         If Not Me.DeleteMealRecipes() Then
             bmmsg = "Database error while deleting meal recipes"
@@ -266,7 +265,6 @@ Public Class mwMenus
         Dim mealint As Integer
         Dim insert As Integer
         Dim addrec As OleDbCommand
-        Dim status = False
         mealint = 0
         For Each menuitem In MenuViewlist
             Select Case menuitem.listlevel
@@ -285,7 +283,6 @@ Public Class mwMenus
                     addrec.Parameters.AddWithValue("@Recipe Id", menuitem.itemid)
                     insert = addrec.ExecuteNonQuery
                     If insert <> 1 Then
-                        status = False
                         Exit Function
                     End If
             End Select
@@ -299,14 +296,11 @@ Public Class mwMenus
     ''' </summary>
     Function InsertMenuMeals(ByVal newdate As Date) As Boolean
         Dim tempdate = newdate.AddDays(-1)
-        Dim tempmeal As String = ""
-        Dim status = False
         For Each menuitem In MenuViewlist
             Select Case menuitem.listlevel
                 Case mwMenus.levelno.lvldate
                     tempdate = CDate(menuitem.itemname)
                 Case mwMenus.levelno.lvlmeal
-                    tempmeal = menuitem.itemname
                     Dim addmenumeal As OleDbCommand
                     Dim insert As Integer
                     addmenumeal = New OleDbCommand("InsertMenuMeal", conn)
@@ -316,7 +310,6 @@ Public Class mwMenus
                     addmenumeal.Parameters.AddWithValue("@Meal Name", menuitem.itemname)
                     insert = addmenumeal.ExecuteNonQuery
                     If insert <> 1 Then
-                        status = False
                         Exit Function
                     End If
                     ' Looks up the new id by menu, date and meal name. Two meals with the same
@@ -430,7 +423,6 @@ Public Class mwMenus
         Dim datetext As Date
         Dim update As Integer
         Dim recipeupdate As OleDbCommand
-        Dim status = False
         For Each menuitem In MenuViewlist
             Select Case menuitem.listlevel
                 Case 0
@@ -443,7 +435,6 @@ Public Class mwMenus
                     recipeupdate.Parameters.AddWithValue("@Recipe Id", menuitem.itemid)
                     update = recipeupdate.ExecuteNonQuery
                     If update <> 1 Then
-                        status = False
                         Exit Function
                     End If
             End Select
@@ -456,7 +447,6 @@ Public Class mwMenus
     ''' </summary>
     Public Shared Function ReadMenus() As Boolean
         Dim readrecs As New OleDbCommand("ReadMenus", conn)
-        Dim menurecordexists As Boolean = False
         menulist = New ObservableCollection(Of mwMenus)
         readrecs.CommandType = CommandType.StoredProcedure
         rdr = readrecs.ExecuteReader

@@ -301,7 +301,6 @@ ExitPoint:
     Public Function ReadTemplates() As Boolean
 
         Dim cmd As OleDbCommand = New OleDbCommand("ReadTemplates", DbCommon.conn)
-        Dim rtncode As Boolean = False
         Dim mt As mwTemplates
         templatelist = New ObservableCollection(Of mwTemplates)
         cmd.CommandType = CommandType.StoredProcedure
@@ -324,7 +323,6 @@ ExitPoint:
         updatecmd = New OleDbCommand("UpdateTemplate", DbCommon.conn)
         updatecmd.CommandType = CommandType.StoredProcedure
         Dim rwcnt As Integer
-        Dim rtncode As Boolean = False
         ' Parameters are bound by position, so Name, Days, Id must stay in this order to match the
         ' stored query.
         updatecmd.Parameters.AddWithValue("@Template Name", templatename)
