@@ -154,7 +154,6 @@ Public Class Migrate
             curstep = "Drop CategoriesMealDishes relationship"
             sql = New Text.StringBuilder(2000)
             sql.Append("Alter Table MealDishes Drop Constraint CategoriesMealDishes")
-            cm = New OleDb.OleDbCommand(sql.ToString, conn)
             If Not DoMigrateCommand(validrc.zero) Then GoTo errorexit
             ' 
             curstep = "Drop MenusMenuMeals relationship"
@@ -257,7 +256,6 @@ Public Class Migrate
             sql.Append("Drop Table BMealRecipes")
             If Not DoMigrateCommand(validrc.zero) Then GoTo errorexit
 
-            cm = New OleDb.OleDbCommand(sql.ToString, conn)
             curstep = "Drop BMenuMealMethods table"
             sql = New Text.StringBuilder(2000)
             sql.Append("Drop Table BMenuMealMethods")
@@ -1122,9 +1120,6 @@ errorexit:
         ' stored 1.0 runs the 2.0 routine and then the 2.1 routine.
         For uptodate = 0 To vlist.Length - 1
             If vlist(uptodate).databaseversion > currentdbversion Then
-                Dim updatemethod As UpdateRoutine
-                ' get method to update
-                updatemethod = vlist(uptodate).updatemethod
                 ' The first routine that returns False ends the upgrade with False. Later routines
                 ' do not run, and the stored version is left as it was.
                 If Not vlist(uptodate).updatemethod() Then Exit Function
