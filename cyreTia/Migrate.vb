@@ -75,7 +75,7 @@ Public Class Migrate
     ''' </summary>
     Public Function CheckVersion() As Integer
 
-        Dim rc As Integer = 2
+        Dim rc As Integer = migraterc.dberror
 
         pgmversion = versioninfo.ToString
         currentdbversion = ReadVersion()
@@ -86,12 +86,12 @@ Public Class Migrate
         Else
             ' version of database = programversion or backlevel
             If currentdbversion = vlist(vlist.Length - 1).databaseversion Then
-                Return 0
+                Return migraterc.noupdateneeded
             ElseIf currentdbversion > vlist(vlist.Length - 1).databaseversion Then
                 ' cannot run pgm against higher versioned database
-                Return 3
+                Return migraterc.oldprogram
             Else
-                Return 1
+                Return migraterc.updateneeded
             End If
         End If
         Return rc
