@@ -128,7 +128,7 @@ Public Class Migrate
         ' this routine is run only for databases with a version prior to 2.0.0.0
         ' and will upgrade its tables to the new structure etc
 
-        Dim vqueries As String() = {"Breakfast", "Morning Tea", "Lunch", _
+        Dim mealtypenames As String() = {"Breakfast", "Morning Tea", "Lunch", _
                                        "Afternoon Coffee", "Dinner", "Supper"}
 
         Version2pt0000 = False
@@ -909,8 +909,8 @@ Public Class Migrate
             insertstrt = "INSERT INTO MealType ( MealTypeName ) VALUES (" + Chr(34)
             ' Array order sets the ids. On the table just created, Counter values start at 1, so
             ' Breakfast gets 1 and Supper gets 6.
-            For i As Integer = 0 To vqueries.GetUpperBound(0)
-                cm = New OleDb.OleDbCommand(insertstrt + vqueries(i) + Chr(34) + ")", conn)
+            For i As Integer = 0 To mealtypenames.GetUpperBound(0)
+                cm = New OleDb.OleDbCommand(insertstrt + mealtypenames(i) + Chr(34) + ")", conn)
                 rc = cm.ExecuteNonQuery
                 ' Each INSERT must report exactly one row; any other count ends the routine with
                 ' False.
