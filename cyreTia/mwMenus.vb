@@ -122,7 +122,7 @@ Public Class mwMenus
                 ' under the previous day.
                 While item.dateofmeal > tempdate
                     MenuViewrec = New MenuView
-                    MenuViewrec.listlevel = 0
+                    MenuViewrec.listlevel = mwMenus.levelno.lvldate
                     ' Date rows use the running day count as itemid, not a database id. i counts
                     ' only date rows, which is what the padding loop below compares with nodays.
                     MenuViewrec.itemid = i
@@ -165,7 +165,7 @@ Public Class mwMenus
         ' is added.
         While i < nodays
             MenuViewrec = New MenuView
-            MenuViewrec.listlevel = 0
+            MenuViewrec.listlevel = mwMenus.levelno.lvldate
             MenuViewrec.itemid = i
             i += 1
             tempdate = tempdate.AddDays(1)
@@ -268,11 +268,11 @@ Public Class mwMenus
         mealint = 0
         For Each menuitem In MenuViewlist
             Select Case menuitem.listlevel
-                Case 0
+                Case mwMenus.levelno.lvldate
                     datetext = CDate(menuitem.itemname)
-                Case 1
+                Case mwMenus.levelno.lvlmeal
                     mealint = menuitem.itemid
-                Case 2
+                Case mwMenus.levelno.lvlrecipe
                     ' An itemid of -1 marks a recipe row with no recipe, and it is not saved.
                     If menuitem.itemid = -1 Then Continue For
                     addrec = New OleDbCommand("InsertMealRecipe", conn)
@@ -425,9 +425,9 @@ Public Class mwMenus
         Dim recipeupdate As OleDbCommand
         For Each menuitem In MenuViewlist
             Select Case menuitem.listlevel
-                Case 0
+                Case mwMenus.levelno.lvldate
                     datetext = CDate(menuitem.itemname)
-                Case 2
+                Case mwMenus.levelno.lvlrecipe
                     If menuitem.itemid = -1 Then Continue For
                     recipeupdate = New OleDbCommand("UpdateRecipeLastUsed", conn)
                     recipeupdate.CommandType = CommandType.StoredProcedure
