@@ -17,7 +17,7 @@ Public Class mwTemplates
     ''' </summary>
     Public templatemeallist As ObservableCollection(Of TemplateMeal)
     ''' <summary>
-    ''' The values 0 to 3 are stored in TemplateMeal.templatetype. InsertTemplateMeals matches the
+    ''' The values 0 to 3 are stored in TemplateMeal.templatetype. Callers match the
     ''' raw numbers, so reordering these members changes their meaning.
     ''' </summary>
     Public Enum templatetype
@@ -112,18 +112,18 @@ Public Class mwTemplates
         ' comes before any Day entry is written with day 0 and meal type -1.
         For Each mm As TemplateMeal In templatemeallist
             Select Case mm.templatetype
-                Case 0
+                Case templatetype.Day
                     daynumber = mm.itemid
                     mealtypeid = -1
                     ' Meal numbers restart on each day. For example, Day 2, Breakfast, r1, Lunch,
                     ' r2, r3 gives rows (2,1,r1), (2,2,r2) and (2,2,r3).
                     mealcounter = 0
-                Case 1
+                Case templatetype.Meal
                     mealtypeid = mm.itemid
                     ' Every Meal entry advances the counter, even when the meal type repeats, so
                     ' two lunches on one day get meal numbers 1 and 2.
                     mealcounter += 1
-                Case 2, 3
+                Case templatetype.Recipe, templatetype.Category
                     ' OleDb binds parameters by position, not by name, so the order of these Add
                     ' calls must match the stored query.
                     insertcmd = New OleDbCommand("InsertTemplateMeal", DbCommon.conn)
@@ -134,7 +134,7 @@ Public Class mwTemplates
                     insertcmd.Parameters.AddWithValue("@Meal Type Id", mealtypeid.ToString)
                     ' Exactly one of Category Id and Recipe Id is set and the other is DBNull.
                     ' ReadTemplateMeals tells the two apart by a null CategoryId.
-                    If mm.templatetype = 3 Then
+                    If mm.templatetype = templatetype.Category Then
                         insertcmd.Parameters.AddWithValue("@Category Id", mm.itemid.ToString)
                         insertcmd.Parameters.AddWithValue("@Recipe Id", DBNull.Value)
                     Else
