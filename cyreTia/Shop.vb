@@ -403,13 +403,13 @@ Public Class Shop
                 Else
                     ssrec.storeislename = rdr("StoreIsleName")
                 End If
-                ssrec.rectype = 1 'section record type
+                ssrec.rectype = storerectype.section
                 If includeisles = True Then
                     If Not ssrec.storeisleid = storeisleid Then
                         ' The header is a shallow copy of the section row, with its section fields
                         ' kept and rectype set to 0.
                         storesectioncopy = ssrec.Clone
-                        storesectioncopy.rectype = 0 'isle record type
+                        storesectioncopy.rectype = storerectype.isle
                         storeisleid = ssrec.storeisleid
                         storesectionslist.Add(storesectioncopy)
                     End If
