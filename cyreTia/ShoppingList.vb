@@ -56,8 +56,8 @@ Public Class ShoppingList
                     shoppingitemslist((shoppingitemslist.Count - 1)).isselected = 0
                 End If
                 ' Origin 1 wins if any copy came from the menu.
-                If shopitem.origin = 1 Then
-                    shoppingitemslist((shoppingitemslist.Count - 1)).origin = 1
+                If shopitem.origin = originenum.menu Then
+                    shoppingitemslist((shoppingitemslist.Count - 1)).origin = originenum.menu
                 End If
             End If
         Next
@@ -345,7 +345,7 @@ Public Class ShoppingList
             ' isselected -1 marks an item built from a section lookup rather than read from a list
             ' or a menu.
             si = New ShoppingItem
-            si.origin = 0
+            si.origin = originenum.manual
             si.ingredientid = ingredientrec.ingredientid
             si.ingredientname = ingredientrec.ingredientname
             si.isselected = -1
@@ -453,7 +453,7 @@ Public Class ShoppingList
                 Else
                     si.defaultquantity = Nothing
                 End If
-                si.origin = 1
+                si.origin = originenum.menu
                 newshoppingitemslist.Add(si)
             Loop
 
