@@ -29,7 +29,7 @@ Public Class ShoppingList
         ' sequence and name, those sort ahead of these copies with 1, so the located entry is the
         ' one kept.
         For Each shopitem In shoppingitemslist
-            shopitem.newitem = 1
+            shopitem.newitem = newitemenum.olditem
             newshoppingitemslist.Add(shopitem)
         Next
         'N.B. At this point newshoppinglist contains copies of shoppingitemslist
@@ -44,7 +44,7 @@ Public Class ShoppingList
             ' sort, which needs them to share the same sequence and name. The first copy in sort
             ' order is kept; later copies only pass on their flags.
             If lastingredientid <> shopitem.ingredientid Then
-                shopitem.newitem = 1
+                shopitem.newitem = newitemenum.olditem
                 shoppingitemslist.Add(shopitem) ' Add the one from newshoppingitemslist so that newitem and other fields can be set there
                 lastingredientid = shopitem.ingredientid
             Else
@@ -82,7 +82,7 @@ Public Class ShoppingList
             End If
             shopitem.shoppingsequence = si.shoppingsequence
             shopitem.storename = si.storename
-            shopitem.newitem = 0
+            shopitem.newitem = newitemenum.newitem
         Next
         AddLocationInfo = True
     End Function
