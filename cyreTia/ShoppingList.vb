@@ -262,7 +262,7 @@ Public Class ShoppingList
         End Try
 
         ' Rows affected, or -1 if the insert throws.
-        Return CInt(numrecs)
+        Return numrecs
 
     End Function
     Public Function InsertShoppingListItems() As Boolean
@@ -333,7 +333,7 @@ Public Class ShoppingList
     Public Function ReadIngredientSection() As Boolean
         ReadIngredientSection = False
         slmsg = ""
-        Dim getcmd As New OleDb.OleDbCommand
+        Dim getcmd As OleDb.OleDbCommand
         getcmd = New OleDb.OleDbCommand("ReadIngredientSection", conn)
         getcmd.Parameters.AddWithValue("@Ingredient Id", ingredientrec.ingredientid.ToString)
         getcmd.Parameters.AddWithValue("@Store Id", curstore.storeid.ToString)
@@ -427,7 +427,7 @@ Public Class ShoppingList
     End Function
     Public Function ReadMenuShoppingListIngredients() As Boolean
         ReadMenuShoppingListIngredients = False
-        Dim getcmd As New OleDb.OleDbCommand
+        Dim getcmd As OleDb.OleDbCommand
         slmsg = ""
 
         getcmd = New OleDb.OleDbCommand("ReadMenuShoppingListIngredients", conn)
@@ -471,7 +471,6 @@ Public Class ShoppingList
         slmsg = ""
 
         getcmd = New OleDb.OleDbCommand("ReadShoppingListIngredients", conn)
-        slmsg = ""
 
         Dim resx As ShoppingListIngredient
         shoppinglistingredients = New ObservableCollection(Of ShoppingListIngredient)
