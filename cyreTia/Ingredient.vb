@@ -180,7 +180,7 @@ exit_point:
         If plural = Nothing Then
             cmd.Parameters.AddWithValue("@IPlural", DBNull.Value)
         Else
-            cmd.Parameters.AddWithValue("@IPlural", plural.ToString)
+            cmd.Parameters.AddWithValue("@IPlural", plural)
         End If
         cmd.Parameters.AddWithValue("@Shopping list", appearsinshoppinglist)
         cmd.Parameters.AddWithValue("@Non ingredient", noningredient)
@@ -314,7 +314,7 @@ exit_point:
         If plural = Nothing Then
             cmd.Parameters.AddWithValue("@IPlural", DBNull.Value)
         Else
-            cmd.Parameters.AddWithValue("@IPlural", plural.ToString)
+            cmd.Parameters.AddWithValue("@IPlural", plural)
         End If
         cmd.Parameters.AddWithValue("@Shopping list", appearsinshoppinglist)
         cmd.Parameters.AddWithValue("@Non ingredient", noningredient)
@@ -350,7 +350,7 @@ exit_point:
             imsg = "Ingredient Plural not entered."
             GoTo exit_point
         End If
-        Dim nrd As New returndata
+        Dim nrd As returndata
         '   check if name has changed
         If iname.ToLower <> ingredientname.ToLower Then
             '   name has changed, so look for duplicate name

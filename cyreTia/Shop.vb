@@ -59,7 +59,6 @@ Public Class Shop
         newshop = MemberwiseClone()
         newshop.storesectionslist = New ObservableCollection(Of StoreSection)
         For Each newsection In Me.storesectionslist
-            newecopy = New Shop.StoreSection
             newecopy = newsection.Clone
             newshop.storesectionslist.Add(newecopy)
         Next
