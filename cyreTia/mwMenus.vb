@@ -2,7 +2,6 @@ Option Strict On
 Imports System.Collections.ObjectModel
 Imports System.Data.OleDb
 Public Class mwMenus
-    Inherits Object
     Implements ICloneable
 
     ''' <summary>
