@@ -486,12 +486,12 @@ Public Class ShoppingList
 
             Dim db_quantity As Single
             Dim db_quantitystr As String
-            Dim quantityasdate As Date
+            Dim mealdate As Date
             Do While rdr.Read()
                 resx = New ShoppingListIngredient
-                quantityasdate = rdr("DateOfMeal")
+                mealdate = rdr("DateOfMeal")
                 ' In a custom date format, "/" is replaced by the culture's date separator.
-                resx.dateofmeal = String.Format("{0:dd/MM}", quantityasdate)
+                resx.dateofmeal = String.Format("{0:dd/MM}", mealdate)
                 resx.recipename = rdr("RecipeName")
                 If rdr("Quantity") IsNot DBNull.Value Then
                     db_quantity = CSng(rdr("Quantity"))
