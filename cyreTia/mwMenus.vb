@@ -181,30 +181,30 @@ Public Class mwMenus
     End Function
 
     Function DeleteMealRecipes() As Boolean
-        Dim deletecnt As OleDbCommand
-        Dim menuiddelete As Integer
+        Dim deletecmd As OleDbCommand
+        Dim rwcnt As Integer
         Dim delrec = False
-        deletecnt = New OleDbCommand("DeleteMealRecipes", conn)
-        deletecnt.Parameters.AddWithValue("@Menu Id", Me.menuid.ToString)
-        deletecnt.CommandType = CommandType.StoredProcedure
-        menuiddelete = deletecnt.ExecuteNonQuery()
+        deletecmd = New OleDbCommand("DeleteMealRecipes", conn)
+        deletecmd.Parameters.AddWithValue("@Menu Id", Me.menuid.ToString)
+        deletecmd.CommandType = CommandType.StoredProcedure
+        rwcnt = deletecmd.ExecuteNonQuery()
         ' Zero rows deleted still counts as success, because a menu may have no recipes.
-        If menuiddelete > -1 Then
+        If rwcnt > -1 Then
             Return True
         End If
 
         Return delrec
     End Function
     Function DeleteMenu() As Boolean
-        Dim deletecnt As OleDbCommand
-        Dim menuiddelete As Integer
+        Dim deletecmd As OleDbCommand
+        Dim rwcnt As Integer
         Dim delrec = False
-        deletecnt = New OleDbCommand("DeleteMenu", conn)
-        deletecnt.Parameters.AddWithValue("@Menu Id", Me.menuid.ToString)
-        deletecnt.CommandType = CommandType.StoredProcedure
-        menuiddelete = deletecnt.ExecuteNonQuery()
+        deletecmd = New OleDbCommand("DeleteMenu", conn)
+        deletecmd.Parameters.AddWithValue("@Menu Id", Me.menuid.ToString)
+        deletecmd.CommandType = CommandType.StoredProcedure
+        rwcnt = deletecmd.ExecuteNonQuery()
         ' Succeeds only when exactly one menu row is deleted.
-        If menuiddelete = 1 Then
+        If rwcnt = 1 Then
             Return True
         End If
         Return delrec
@@ -240,13 +240,13 @@ Public Class mwMenus
         Return True
     End Function
     Function DeleteMenuMeals() As Boolean
-        Dim deletecnt As OleDbCommand
+        Dim deletecmd As OleDbCommand
         Dim delete As Integer
         Dim delrec = False
-        deletecnt = New OleDbCommand("DeleteMenuMeals", conn)
-        deletecnt.Parameters.AddWithValue("@Menu Id", Me.menuid.ToString)
-        deletecnt.CommandType = CommandType.StoredProcedure
-        delete = deletecnt.ExecuteNonQuery()
+        deletecmd = New OleDbCommand("DeleteMenuMeals", conn)
+        deletecmd.Parameters.AddWithValue("@Menu Id", Me.menuid.ToString)
+        deletecmd.CommandType = CommandType.StoredProcedure
+        delete = deletecmd.ExecuteNonQuery()
         ' Zero rows counts as success, because a menu may have no meals.
         If delete > -1 Then
             Return True
