@@ -214,7 +214,7 @@ ExitPoint:
         Dim mealtypeid As Integer = -1
         Dim mealcounter As Integer = 0
         Dim mm As TemplateMeal
-        Dim mm1 As TemplateMeal
+        Dim mealentry As TemplateMeal
         Dim daynumber As Integer
         Dim mealnumber As Integer = 0
         Dim mealtype As Integer
@@ -251,13 +251,13 @@ ExitPoint:
                 ' split by number.
                 If mealtype <> mealtypeid Or mealnumber > mealcounter Then
                     'meal type
-                    mm1 = New TemplateMeal
-                    With mm1
+                    mealentry = New TemplateMeal
+                    With mealentry
                         .itemid = mealtype
                         .itemname = mealtypename
                         .templatetype = templatetype.Meal
                     End With
-                    templatemeallist.Add(mm1)
+                    templatemeallist.Add(mealentry)
                     mealtypeid = mealtype
                     mealcounter = mealnumber
                 End If
