@@ -203,12 +203,12 @@ exit_point:
             GoTo exit_point
         End If
         'get the id of the new ingredient
-        Dim cmd1 As New OleDbCommand("GetIngredientId", conn)
+        Dim getidcmd As New OleDbCommand("GetIngredientId", conn)
         ' The new id is looked up by name, so names must be unique, and the first row returned is
         ' taken. On success this instance itself, not a copy, is added to ingredientlist.
-        cmd1.Parameters.AddWithValue("@Name", ingredientname)
-        cmd1.CommandType = CommandType.StoredProcedure
-        rdr = cmd1.ExecuteReader()
+        getidcmd.Parameters.AddWithValue("@Name", ingredientname)
+        getidcmd.CommandType = CommandType.StoredProcedure
+        rdr = getidcmd.ExecuteReader()
         rdr.Read()
         ingredientid = rdr("IngredientId")
         rdr.Close()

@@ -201,10 +201,10 @@ exit_point:
         ' unique, and this instance is added to measurementunitlist. Otherwise -1 is returned.
         If rv = 1 Then
             'get the id of the new measurementunit
-            Dim cmd1 As New OleDbCommand("GetMeasurementUnitId", conn)
-            cmd1.Parameters.AddWithValue("@Name", measurementunitname)
-            cmd1.CommandType = CommandType.StoredProcedure
-            rdr = cmd1.ExecuteReader()
+            Dim getidcmd As New OleDbCommand("GetMeasurementUnitId", conn)
+            getidcmd.Parameters.AddWithValue("@Name", measurementunitname)
+            getidcmd.CommandType = CommandType.StoredProcedure
+            rdr = getidcmd.ExecuteReader()
             rdr.Read()
             measurementunitid = rdr("MeasurementUnitId")
             rdr.Close()
