@@ -472,7 +472,7 @@ Public Class ShoppingList
 
         getcmd = New OleDb.OleDbCommand("ReadShoppingListIngredients", conn)
 
-        Dim resx As ShoppingListIngredient
+        Dim slingredient As ShoppingListIngredient
         shoppinglistingredients = New ObservableCollection(Of ShoppingListIngredient)
 
 
@@ -488,49 +488,49 @@ Public Class ShoppingList
             Dim db_quantitystr As String
             Dim mealdate As Date
             Do While rdr.Read()
-                resx = New ShoppingListIngredient
+                slingredient = New ShoppingListIngredient
                 mealdate = rdr("DateOfMeal")
                 ' In a custom date format, "/" is replaced by the culture's date separator.
-                resx.dateofmeal = String.Format("{0:dd/MM}", mealdate)
-                resx.recipename = rdr("RecipeName")
+                slingredient.dateofmeal = String.Format("{0:dd/MM}", mealdate)
+                slingredient.recipename = rdr("RecipeName")
                 If rdr("Quantity") IsNot DBNull.Value Then
                     db_quantity = CSng(rdr("Quantity"))
 
                     db_quantitystr = db_quantity.ToString
-                    resx.quantity = DecimalToFraction(db_quantitystr)
+                    slingredient.quantity = DecimalToFraction(db_quantitystr)
 
                 Else
-                    resx.quantity = ""
+                    slingredient.quantity = ""
                 End If
                 If rdr("NumberOfPeople") IsNot DBNull.Value Then
-                    resx.numberofpeople = CInt(rdr("NumberOfPeople"))
+                    slingredient.numberofpeople = CInt(rdr("NumberOfPeople"))
                 Else
-                    resx.numberofpeople = 0
+                    slingredient.numberofpeople = 0
                 End If
 
                 ' A recipe with 0 diners, or a quantity that is empty or missing, is left
                 ' unscaled.
-                If resx.numberofpeople <> 0 And Not (resx.quantity = Nothing) Then
-                    If menurec.numberofpeople <> resx.numberofpeople Then
+                If slingredient.numberofpeople <> 0 And Not (slingredient.quantity = Nothing) Then
+                    If menurec.numberofpeople <> slingredient.numberofpeople Then
                         ' Multiply before divide to scale the recipe quantity to the menu's
                         ' diners. For example, 200 for 4 people on a menu for 6 gives 200 * 6 / 4
                         ' = 300.
                         db_quantity = db_quantity * menurec.numberofpeople
-                        db_quantity = db_quantity / resx.numberofpeople
+                        db_quantity = db_quantity / slingredient.numberofpeople
                         ' N3 adds group separators in the current culture, so 1500 becomes
                         ' "1,500.000" before DecimalToFraction sees it.
                         db_quantitystr = db_quantity.ToString("N3")
-                        resx.quantity = DecimalToFraction(db_quantitystr)
+                        slingredient.quantity = DecimalToFraction(db_quantitystr)
                     End If
                 End If
 
                 If rdr("MeasurementUnitName") IsNot DBNull.Value Then
                     ' The unit is appended only after scaling, so the numeric conversion sees the
                     ' number alone.
-                    resx.quantity += " " + rdr("MeasurementUnitName")
+                    slingredient.quantity += " " + rdr("MeasurementUnitName")
                 End If
 
-                shoppinglistingredients.Add(resx)
+                shoppinglistingredients.Add(slingredient)
             Loop
 
         Catch thisException As Exception
