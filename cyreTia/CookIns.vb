@@ -85,15 +85,15 @@ Public Class CookIns
     Public Function GetCiId() As Boolean
         'Requires meal name and menu meal id to be populated
 
-        Dim cookins As OleDbCommand
+        Dim CMD As OleDbCommand
         GetCiId = False
-        cookins = New OleDbCommand("GetCiId", conn)
-        cookins.Parameters.AddWithValue("@Ci Meal Name", ciheaderrec.cimealname)
-        cookins.Parameters.AddWithValue("@Ci Menu Meal Id", ciheaderrec.cimenumealid)
+        CMD = New OleDbCommand("GetCiId", conn)
+        CMD.Parameters.AddWithValue("@Ci Meal Name", ciheaderrec.cimealname)
+        CMD.Parameters.AddWithValue("@Ci Menu Meal Id", ciheaderrec.cimenumealid)
 
 
-        cookins.CommandType = CommandType.StoredProcedure
-        rdr = cookins.ExecuteReader 'create a new data reader and execute the cookins command
+        CMD.CommandType = CommandType.StoredProcedure
+        rdr = CMD.ExecuteReader 'create a new data reader and execute the command
         rdr.Read()
         ciheaderrec.ciid = rdr.Item("CiId")
         GetCiId = True
