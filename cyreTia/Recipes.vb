@@ -485,7 +485,7 @@ Public Class Recipes
                     If cat.categoriesid = lookupid Then
                         ' The same clone is added to both collections, so a change to an item
                         ' through one collection is seen in the other.
-                        Dim newcat As Categories = CType(cat.Clone, Categories)
+                        Dim newcat As Categories = cat.Clone
                         ' A parent of -1 marks a top-level category. Child categories are shown as
                         ' "Parent - Child".
                         If cat.parent <> -1 Then
