@@ -180,7 +180,7 @@ exit_point:
         If plural = Nothing Then
             cmd.Parameters.AddWithValue("@IPlural", DBNull.Value)
         Else
-            cmd.Parameters.AddWithValue("@IPlural", plural.ToString)
+            cmd.Parameters.AddWithValue("@IPlural", plural)
         End If
         cmd.Parameters.AddWithValue("@Shopping list", appearsinshoppinglist)
         cmd.Parameters.AddWithValue("@Non ingredient", noningredient)
@@ -203,12 +203,12 @@ exit_point:
             GoTo exit_point
         End If
         'get the id of the new ingredient
-        Dim cmd1 As New OleDbCommand("GetIngredientId", conn)
+        Dim getidcmd As New OleDbCommand("GetIngredientId", conn)
         ' The new id is looked up by name, so names must be unique, and the first row returned is
         ' taken. On success this instance itself, not a copy, is added to ingredientlist.
-        cmd1.Parameters.AddWithValue("@Name", ingredientname)
-        cmd1.CommandType = CommandType.StoredProcedure
-        rdr = cmd1.ExecuteReader()
+        getidcmd.Parameters.AddWithValue("@Name", ingredientname)
+        getidcmd.CommandType = CommandType.StoredProcedure
+        rdr = getidcmd.ExecuteReader()
         rdr.Read()
         ingredientid = rdr("IngredientId")
         rdr.Close()
@@ -256,7 +256,6 @@ exit_point:
         Dim cmd As New OleDbCommand("ReadIngredientLocations", conn)
         cmd.Parameters.AddWithValue("@Ingredient Id", ingid.ToString)
         cmd.CommandType = CommandType.StoredProcedure
-        Dim bnsuccess As Boolean = False
         ' The list is replaced before reading, so locations from an earlier call are dropped.
         ingredientlocationlist = New ObservableCollection(Of IngredientLocation)
         rdr = cmd.ExecuteReader
@@ -280,7 +279,6 @@ exit_point:
     Public Shared Function ReadIngredients() As Boolean
         Dim cmd As New OleDbCommand("ReadAllIngredients", conn)
         Try
-            Dim bnsuccess As Boolean = False
             ' The list is replaced before reading. If an exception stops the loop, False is
             ' returned and the list keeps only the rows read so far.
             ingredientlist = New ObservableCollection(Of Ingredient)
@@ -316,7 +314,7 @@ exit_point:
         If plural = Nothing Then
             cmd.Parameters.AddWithValue("@IPlural", DBNull.Value)
         Else
-            cmd.Parameters.AddWithValue("@IPlural", plural.ToString)
+            cmd.Parameters.AddWithValue("@IPlural", plural)
         End If
         cmd.Parameters.AddWithValue("@Shopping list", appearsinshoppinglist)
         cmd.Parameters.AddWithValue("@Non ingredient", noningredient)
@@ -352,7 +350,7 @@ exit_point:
             imsg = "Ingredient Plural not entered."
             GoTo exit_point
         End If
-        Dim nrd As New returndata
+        Dim nrd As returndata
         '   check if name has changed
         If iname.ToLower <> ingredientname.ToLower Then
             '   name has changed, so look for duplicate name

@@ -75,7 +75,7 @@ Public Class Migrate
     ''' </summary>
     Public Function CheckVersion() As Integer
 
-        Dim rc As Integer = 2
+        Dim rc As Integer = migraterc.dberror
 
         pgmversion = versioninfo.ToString
         currentdbversion = ReadVersion()
@@ -86,12 +86,12 @@ Public Class Migrate
         Else
             ' version of database = programversion or backlevel
             If currentdbversion = vlist(vlist.Length - 1).databaseversion Then
-                Return 0
+                Return migraterc.noupdateneeded
             ElseIf currentdbversion > vlist(vlist.Length - 1).databaseversion Then
                 ' cannot run pgm against higher versioned database
-                Return 3
+                Return migraterc.oldprogram
             Else
-                Return 1
+                Return migraterc.updateneeded
             End If
         End If
         Return rc
@@ -128,7 +128,7 @@ Public Class Migrate
         ' this routine is run only for databases with a version prior to 2.0.0.0
         ' and will upgrade its tables to the new structure etc
 
-        Dim vqueries As String() = {"Breakfast", "Morning Tea", "Lunch", _
+        Dim mealtypenames As String() = {"Breakfast", "Morning Tea", "Lunch", _
                                        "Afternoon Coffee", "Dinner", "Supper"}
 
         Version2pt0000 = False
@@ -154,7 +154,6 @@ Public Class Migrate
             curstep = "Drop CategoriesMealDishes relationship"
             sql = New Text.StringBuilder(2000)
             sql.Append("Alter Table MealDishes Drop Constraint CategoriesMealDishes")
-            cm = New OleDb.OleDbCommand(sql.ToString, conn)
             If Not DoMigrateCommand(validrc.zero) Then GoTo errorexit
             ' 
             curstep = "Drop MenusMenuMeals relationship"
@@ -257,7 +256,6 @@ Public Class Migrate
             sql.Append("Drop Table BMealRecipes")
             If Not DoMigrateCommand(validrc.zero) Then GoTo errorexit
 
-            cm = New OleDb.OleDbCommand(sql.ToString, conn)
             curstep = "Drop BMenuMealMethods table"
             sql = New Text.StringBuilder(2000)
             sql.Append("Drop Table BMenuMealMethods")
@@ -911,8 +909,8 @@ Public Class Migrate
             insertstrt = "INSERT INTO MealType ( MealTypeName ) VALUES (" + Chr(34)
             ' Array order sets the ids. On the table just created, Counter values start at 1, so
             ' Breakfast gets 1 and Supper gets 6.
-            For i As Integer = 0 To vqueries.GetUpperBound(0)
-                cm = New OleDb.OleDbCommand(insertstrt + vqueries(i) + Chr(34) + ")", conn)
+            For i As Integer = 0 To mealtypenames.GetUpperBound(0)
+                cm = New OleDb.OleDbCommand(insertstrt + mealtypenames(i) + Chr(34) + ")", conn)
                 rc = cm.ExecuteNonQuery
                 ' Each INSERT must report exactly one row; any other count ends the routine with
                 ' False.
@@ -1122,9 +1120,6 @@ errorexit:
         ' stored 1.0 runs the 2.0 routine and then the 2.1 routine.
         For uptodate = 0 To vlist.Length - 1
             If vlist(uptodate).databaseversion > currentdbversion Then
-                Dim updatemethod As UpdateRoutine
-                ' get method to update
-                updatemethod = vlist(uptodate).updatemethod
                 ' The first routine that returns False ends the upgrade with False. Later routines
                 ' do not run, and the stored version is left as it was.
                 If Not vlist(uptodate).updatemethod() Then Exit Function

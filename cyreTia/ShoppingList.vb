@@ -29,7 +29,7 @@ Public Class ShoppingList
         ' sequence and name, those sort ahead of these copies with 1, so the located entry is the
         ' one kept.
         For Each shopitem In shoppingitemslist
-            shopitem.newitem = 1
+            shopitem.newitem = newitemenum.olditem
             newshoppingitemslist.Add(shopitem)
         Next
         'N.B. At this point newshoppinglist contains copies of shoppingitemslist
@@ -44,7 +44,7 @@ Public Class ShoppingList
             ' sort, which needs them to share the same sequence and name. The first copy in sort
             ' order is kept; later copies only pass on their flags.
             If lastingredientid <> shopitem.ingredientid Then
-                shopitem.newitem = 1
+                shopitem.newitem = newitemenum.olditem
                 shoppingitemslist.Add(shopitem) ' Add the one from newshoppingitemslist so that newitem and other fields can be set there
                 lastingredientid = shopitem.ingredientid
             Else
@@ -56,8 +56,8 @@ Public Class ShoppingList
                     shoppingitemslist((shoppingitemslist.Count - 1)).isselected = 0
                 End If
                 ' Origin 1 wins if any copy came from the menu.
-                If shopitem.origin = 1 Then
-                    shoppingitemslist((shoppingitemslist.Count - 1)).origin = 1
+                If shopitem.origin = originenum.menu Then
+                    shoppingitemslist((shoppingitemslist.Count - 1)).origin = originenum.menu
                 End If
             End If
         Next
@@ -82,7 +82,7 @@ Public Class ShoppingList
             End If
             shopitem.shoppingsequence = si.shoppingsequence
             shopitem.storename = si.storename
-            shopitem.newitem = 0
+            shopitem.newitem = newitemenum.newitem
         Next
         AddLocationInfo = True
     End Function
@@ -262,7 +262,7 @@ Public Class ShoppingList
         End Try
 
         ' Rows affected, or -1 if the insert throws.
-        Return CInt(numrecs)
+        Return numrecs
 
     End Function
     Public Function InsertShoppingListItems() As Boolean
@@ -333,7 +333,7 @@ Public Class ShoppingList
     Public Function ReadIngredientSection() As Boolean
         ReadIngredientSection = False
         slmsg = ""
-        Dim getcmd As New OleDb.OleDbCommand
+        Dim getcmd As OleDb.OleDbCommand
         getcmd = New OleDb.OleDbCommand("ReadIngredientSection", conn)
         getcmd.Parameters.AddWithValue("@Ingredient Id", ingredientrec.ingredientid.ToString)
         getcmd.Parameters.AddWithValue("@Store Id", curstore.storeid.ToString)
@@ -345,7 +345,7 @@ Public Class ShoppingList
             ' isselected -1 marks an item built from a section lookup rather than read from a list
             ' or a menu.
             si = New ShoppingItem
-            si.origin = 0
+            si.origin = originenum.manual
             si.ingredientid = ingredientrec.ingredientid
             si.ingredientname = ingredientrec.ingredientname
             si.isselected = -1
@@ -427,7 +427,7 @@ Public Class ShoppingList
     End Function
     Public Function ReadMenuShoppingListIngredients() As Boolean
         ReadMenuShoppingListIngredients = False
-        Dim getcmd As New OleDb.OleDbCommand
+        Dim getcmd As OleDb.OleDbCommand
         slmsg = ""
 
         getcmd = New OleDb.OleDbCommand("ReadMenuShoppingListIngredients", conn)
@@ -453,7 +453,7 @@ Public Class ShoppingList
                 Else
                     si.defaultquantity = Nothing
                 End If
-                si.origin = 1
+                si.origin = originenum.menu
                 newshoppingitemslist.Add(si)
             Loop
 
@@ -471,9 +471,8 @@ Public Class ShoppingList
         slmsg = ""
 
         getcmd = New OleDb.OleDbCommand("ReadShoppingListIngredients", conn)
-        slmsg = ""
 
-        Dim resx As ShoppingListIngredient
+        Dim slingredient As ShoppingListIngredient
         shoppinglistingredients = New ObservableCollection(Of ShoppingListIngredient)
 
 
@@ -487,51 +486,51 @@ Public Class ShoppingList
 
             Dim db_quantity As Single
             Dim db_quantitystr As String
-            Dim quantityasdate As Date
+            Dim mealdate As Date
             Do While rdr.Read()
-                resx = New ShoppingListIngredient
-                quantityasdate = rdr("DateOfMeal")
+                slingredient = New ShoppingListIngredient
+                mealdate = rdr("DateOfMeal")
                 ' In a custom date format, "/" is replaced by the culture's date separator.
-                resx.dateofmeal = String.Format("{0:dd/MM}", quantityasdate)
-                resx.recipename = rdr("RecipeName")
+                slingredient.dateofmeal = String.Format("{0:dd/MM}", mealdate)
+                slingredient.recipename = rdr("RecipeName")
                 If rdr("Quantity") IsNot DBNull.Value Then
                     db_quantity = CSng(rdr("Quantity"))
 
                     db_quantitystr = db_quantity.ToString
-                    resx.quantity = DecimalToFraction(db_quantitystr)
+                    slingredient.quantity = DecimalToFraction(db_quantitystr)
 
                 Else
-                    resx.quantity = ""
+                    slingredient.quantity = ""
                 End If
                 If rdr("NumberOfPeople") IsNot DBNull.Value Then
-                    resx.numberofpeople = CInt(rdr("NumberOfPeople"))
+                    slingredient.numberofpeople = CInt(rdr("NumberOfPeople"))
                 Else
-                    resx.numberofpeople = 0
+                    slingredient.numberofpeople = 0
                 End If
 
                 ' A recipe with 0 diners, or a quantity that is empty or missing, is left
                 ' unscaled.
-                If resx.numberofpeople <> 0 And Not (resx.quantity = Nothing) Then
-                    If menurec.numberofpeople <> resx.numberofpeople Then
+                If slingredient.numberofpeople <> 0 And Not (slingredient.quantity = Nothing) Then
+                    If menurec.numberofpeople <> slingredient.numberofpeople Then
                         ' Multiply before divide to scale the recipe quantity to the menu's
                         ' diners. For example, 200 for 4 people on a menu for 6 gives 200 * 6 / 4
                         ' = 300.
                         db_quantity = db_quantity * menurec.numberofpeople
-                        db_quantity = db_quantity / resx.numberofpeople
+                        db_quantity = db_quantity / slingredient.numberofpeople
                         ' N3 adds group separators in the current culture, so 1500 becomes
                         ' "1,500.000" before DecimalToFraction sees it.
                         db_quantitystr = db_quantity.ToString("N3")
-                        resx.quantity = DecimalToFraction(db_quantitystr)
+                        slingredient.quantity = DecimalToFraction(db_quantitystr)
                     End If
                 End If
 
                 If rdr("MeasurementUnitName") IsNot DBNull.Value Then
                     ' The unit is appended only after scaling, so the numeric conversion sees the
                     ' number alone.
-                    resx.quantity += " " + rdr("MeasurementUnitName")
+                    slingredient.quantity += " " + rdr("MeasurementUnitName")
                 End If
 
-                shoppinglistingredients.Add(resx)
+                shoppinglistingredients.Add(slingredient)
             Loop
 
         Catch thisException As Exception

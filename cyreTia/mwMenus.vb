@@ -2,7 +2,6 @@ Option Strict On
 Imports System.Collections.ObjectModel
 Imports System.Data.OleDb
 Public Class mwMenus
-    Inherits Object
     Implements ICloneable
 
     ''' <summary>
@@ -122,7 +121,7 @@ Public Class mwMenus
                 ' under the previous day.
                 While item.dateofmeal > tempdate
                     MenuViewrec = New MenuView
-                    MenuViewrec.listlevel = 0
+                    MenuViewrec.listlevel = mwMenus.levelno.lvldate
                     ' Date rows use the running day count as itemid, not a database id. i counts
                     ' only date rows, which is what the padding loop below compares with nodays.
                     MenuViewrec.itemid = i
@@ -165,7 +164,7 @@ Public Class mwMenus
         ' is added.
         While i < nodays
             MenuViewrec = New MenuView
-            MenuViewrec.listlevel = 0
+            MenuViewrec.listlevel = mwMenus.levelno.lvldate
             MenuViewrec.itemid = i
             i += 1
             tempdate = tempdate.AddDays(1)
@@ -182,30 +181,30 @@ Public Class mwMenus
     End Function
 
     Function DeleteMealRecipes() As Boolean
-        Dim deletecnt As OleDbCommand
-        Dim menuiddelete As Integer
+        Dim deletecmd As OleDbCommand
+        Dim rwcnt As Integer
         Dim delrec = False
-        deletecnt = New OleDbCommand("DeleteMealRecipes", conn)
-        deletecnt.Parameters.AddWithValue("@Menu Id", Me.menuid.ToString)
-        deletecnt.CommandType = CommandType.StoredProcedure
-        menuiddelete = deletecnt.ExecuteNonQuery()
+        deletecmd = New OleDbCommand("DeleteMealRecipes", conn)
+        deletecmd.Parameters.AddWithValue("@Menu Id", Me.menuid.ToString)
+        deletecmd.CommandType = CommandType.StoredProcedure
+        rwcnt = deletecmd.ExecuteNonQuery()
         ' Zero rows deleted still counts as success, because a menu may have no recipes.
-        If menuiddelete > -1 Then
+        If rwcnt > -1 Then
             Return True
         End If
 
         Return delrec
     End Function
     Function DeleteMenu() As Boolean
-        Dim deletecnt As OleDbCommand
-        Dim menuiddelete As Integer
+        Dim deletecmd As OleDbCommand
+        Dim rwcnt As Integer
         Dim delrec = False
-        deletecnt = New OleDbCommand("DeleteMenu", conn)
-        deletecnt.Parameters.AddWithValue("@Menu Id", Me.menuid.ToString)
-        deletecnt.CommandType = CommandType.StoredProcedure
-        menuiddelete = deletecnt.ExecuteNonQuery()
+        deletecmd = New OleDbCommand("DeleteMenu", conn)
+        deletecmd.Parameters.AddWithValue("@Menu Id", Me.menuid.ToString)
+        deletecmd.CommandType = CommandType.StoredProcedure
+        rwcnt = deletecmd.ExecuteNonQuery()
         ' Succeeds only when exactly one menu row is deleted.
-        If menuiddelete = 1 Then
+        If rwcnt = 1 Then
             Return True
         End If
         Return delrec
@@ -215,7 +214,6 @@ Public Class mwMenus
     ''' returns False and leaves later steps undone. A failure in DeleteMenu leaves bmmsg empty.
     ''' </summary>
     Function DeleteMenuDb() As Boolean
-        Dim delsuccess As Boolean = False
         bmmsg = ""
         If Not Me.DeleteMealRecipes() Then
             bmmsg = "Database error while deleting meal recipes"
@@ -242,13 +240,13 @@ Public Class mwMenus
         Return True
     End Function
     Function DeleteMenuMeals() As Boolean
-        Dim deletecnt As OleDbCommand
+        Dim deletecmd As OleDbCommand
         Dim delete As Integer
         Dim delrec = False
-        deletecnt = New OleDbCommand("DeleteMenuMeals", conn)
-        deletecnt.Parameters.AddWithValue("@Menu Id", Me.menuid.ToString)
-        deletecnt.CommandType = CommandType.StoredProcedure
-        delete = deletecnt.ExecuteNonQuery()
+        deletecmd = New OleDbCommand("DeleteMenuMeals", conn)
+        deletecmd.Parameters.AddWithValue("@Menu Id", Me.menuid.ToString)
+        deletecmd.CommandType = CommandType.StoredProcedure
+        delete = deletecmd.ExecuteNonQuery()
         ' Zero rows counts as success, because a menu may have no meals.
         If delete > -1 Then
             Return True
@@ -266,15 +264,14 @@ Public Class mwMenus
         Dim mealint As Integer
         Dim insert As Integer
         Dim addrec As OleDbCommand
-        Dim status = False
         mealint = 0
         For Each menuitem In MenuViewlist
             Select Case menuitem.listlevel
-                Case 0
+                Case mwMenus.levelno.lvldate
                     datetext = CDate(menuitem.itemname)
-                Case 1
+                Case mwMenus.levelno.lvlmeal
                     mealint = menuitem.itemid
-                Case 2
+                Case mwMenus.levelno.lvlrecipe
                     ' An itemid of -1 marks a recipe row with no recipe, and it is not saved.
                     If menuitem.itemid = -1 Then Continue For
                     addrec = New OleDbCommand("InsertMealRecipe", conn)
@@ -285,7 +282,6 @@ Public Class mwMenus
                     addrec.Parameters.AddWithValue("@Recipe Id", menuitem.itemid)
                     insert = addrec.ExecuteNonQuery
                     If insert <> 1 Then
-                        status = False
                         Exit Function
                     End If
             End Select
@@ -299,14 +295,11 @@ Public Class mwMenus
     ''' </summary>
     Function InsertMenuMeals(ByVal newdate As Date) As Boolean
         Dim tempdate = newdate.AddDays(-1)
-        Dim tempmeal As String = ""
-        Dim status = False
         For Each menuitem In MenuViewlist
             Select Case menuitem.listlevel
                 Case mwMenus.levelno.lvldate
                     tempdate = CDate(menuitem.itemname)
                 Case mwMenus.levelno.lvlmeal
-                    tempmeal = menuitem.itemname
                     Dim addmenumeal As OleDbCommand
                     Dim insert As Integer
                     addmenumeal = New OleDbCommand("InsertMenuMeal", conn)
@@ -316,7 +309,6 @@ Public Class mwMenus
                     addmenumeal.Parameters.AddWithValue("@Meal Name", menuitem.itemname)
                     insert = addmenumeal.ExecuteNonQuery
                     If insert <> 1 Then
-                        status = False
                         Exit Function
                     End If
                     ' Looks up the new id by menu, date and meal name. Two meals with the same
@@ -430,12 +422,11 @@ Public Class mwMenus
         Dim datetext As Date
         Dim update As Integer
         Dim recipeupdate As OleDbCommand
-        Dim status = False
         For Each menuitem In MenuViewlist
             Select Case menuitem.listlevel
-                Case 0
+                Case mwMenus.levelno.lvldate
                     datetext = CDate(menuitem.itemname)
-                Case 2
+                Case mwMenus.levelno.lvlrecipe
                     If menuitem.itemid = -1 Then Continue For
                     recipeupdate = New OleDbCommand("UpdateRecipeLastUsed", conn)
                     recipeupdate.CommandType = CommandType.StoredProcedure
@@ -443,7 +434,6 @@ Public Class mwMenus
                     recipeupdate.Parameters.AddWithValue("@Recipe Id", menuitem.itemid)
                     update = recipeupdate.ExecuteNonQuery
                     If update <> 1 Then
-                        status = False
                         Exit Function
                     End If
             End Select
@@ -456,7 +446,6 @@ Public Class mwMenus
     ''' </summary>
     Public Shared Function ReadMenus() As Boolean
         Dim readrecs As New OleDbCommand("ReadMenus", conn)
-        Dim menurecordexists As Boolean = False
         menulist = New ObservableCollection(Of mwMenus)
         readrecs.CommandType = CommandType.StoredProcedure
         rdr = readrecs.ExecuteReader

@@ -17,7 +17,7 @@ Public Class mwTemplates
     ''' </summary>
     Public templatemeallist As ObservableCollection(Of TemplateMeal)
     ''' <summary>
-    ''' The values 0 to 3 are stored in TemplateMeal.templatetype. InsertTemplateMeals matches the
+    ''' The values 0 to 3 are stored in TemplateMeal.templatetype. Callers match the
     ''' raw numbers, so reordering these members changes their meaning.
     ''' </summary>
     Public Enum templatetype
@@ -112,18 +112,18 @@ Public Class mwTemplates
         ' comes before any Day entry is written with day 0 and meal type -1.
         For Each mm As TemplateMeal In templatemeallist
             Select Case mm.templatetype
-                Case 0
+                Case templatetype.Day
                     daynumber = mm.itemid
                     mealtypeid = -1
                     ' Meal numbers restart on each day. For example, Day 2, Breakfast, r1, Lunch,
                     ' r2, r3 gives rows (2,1,r1), (2,2,r2) and (2,2,r3).
                     mealcounter = 0
-                Case 1
+                Case templatetype.Meal
                     mealtypeid = mm.itemid
                     ' Every Meal entry advances the counter, even when the meal type repeats, so
                     ' two lunches on one day get meal numbers 1 and 2.
                     mealcounter += 1
-                Case 2, 3
+                Case templatetype.Recipe, templatetype.Category
                     ' OleDb binds parameters by position, not by name, so the order of these Add
                     ' calls must match the stored query.
                     insertcmd = New OleDbCommand("InsertTemplateMeal", DbCommon.conn)
@@ -134,7 +134,7 @@ Public Class mwTemplates
                     insertcmd.Parameters.AddWithValue("@Meal Type Id", mealtypeid.ToString)
                     ' Exactly one of Category Id and Recipe Id is set and the other is DBNull.
                     ' ReadTemplateMeals tells the two apart by a null CategoryId.
-                    If mm.templatetype = 3 Then
+                    If mm.templatetype = templatetype.Category Then
                         insertcmd.Parameters.AddWithValue("@Category Id", mm.itemid.ToString)
                         insertcmd.Parameters.AddWithValue("@Recipe Id", DBNull.Value)
                     Else
@@ -214,7 +214,7 @@ ExitPoint:
         Dim mealtypeid As Integer = -1
         Dim mealcounter As Integer = 0
         Dim mm As TemplateMeal
-        Dim mm1 As TemplateMeal
+        Dim mealentry As TemplateMeal
         Dim daynumber As Integer
         Dim mealnumber As Integer = 0
         Dim mealtype As Integer
@@ -251,13 +251,13 @@ ExitPoint:
                 ' split by number.
                 If mealtype <> mealtypeid Or mealnumber > mealcounter Then
                     'meal type
-                    mm1 = New TemplateMeal
-                    With mm1
+                    mealentry = New TemplateMeal
+                    With mealentry
                         .itemid = mealtype
                         .itemname = mealtypename
                         .templatetype = templatetype.Meal
                     End With
-                    templatemeallist.Add(mm1)
+                    templatemeallist.Add(mealentry)
                     mealtypeid = mealtype
                     mealcounter = mealnumber
                 End If
@@ -301,7 +301,6 @@ ExitPoint:
     Public Function ReadTemplates() As Boolean
 
         Dim cmd As OleDbCommand = New OleDbCommand("ReadTemplates", DbCommon.conn)
-        Dim rtncode As Boolean = False
         Dim mt As mwTemplates
         templatelist = New ObservableCollection(Of mwTemplates)
         cmd.CommandType = CommandType.StoredProcedure
@@ -324,7 +323,6 @@ ExitPoint:
         updatecmd = New OleDbCommand("UpdateTemplate", DbCommon.conn)
         updatecmd.CommandType = CommandType.StoredProcedure
         Dim rwcnt As Integer
-        Dim rtncode As Boolean = False
         ' Parameters are bound by position, so Name, Days, Id must stay in this order to match the
         ' stored query.
         updatecmd.Parameters.AddWithValue("@Template Name", templatename)
