@@ -12,6 +12,11 @@ Imports WF = System.Windows.Forms
 Imports System.Windows.Controls.Ribbon
 Imports System.Windows.Controls.Ribbon.Primitives
 Imports System.Windows.Markup
+Imports System.Windows.Threading
+Imports System.IO.Path
+Imports System.Data.SqlClient
+Imports Ionic.Zip
+Imports cyretia
 
 
 #End Region
