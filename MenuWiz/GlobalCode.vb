@@ -484,7 +484,7 @@ Module GlobalCode
         End If
 
         ' A meal row carries its meal id only once the menu is saved.
-        If GlobalData.datahaschanged AndAlso Not OpenMWObject(3) Then Exit Sub
+        If GlobalData.datahaschanged AndAlso Not OpenMWObject(functiontype.fsave) Then Exit Sub
         Dim mv As MenuView = GlobalData.mb.bm.MenuViewlist(idx)
         GlobalData.mmdlg = New MtnCookIns(mv.itemid, mv.itemname, GlobalData.mb.bm.numberofpeople, GlobalData.mb.FindItemDate(idx))
         With GlobalData.mmdlg

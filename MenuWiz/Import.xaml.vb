@@ -1671,7 +1671,7 @@ Partial Public Class Import
                 Me.Close()
             Case "rimport"
                 ' The import writes into mr.re, so an open item is closed first.
-                If appbodyopen AndAlso Not OpenMWObject(4) Then Exit Sub
+                If appbodyopen AndAlso Not OpenMWObject(functiontype.fclose) Then Exit Sub
                 If ProccessImports() = False Then Exit Sub
             Case "browse"
                 GetInputFilename()

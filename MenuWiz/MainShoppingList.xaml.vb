@@ -70,7 +70,7 @@ Partial Public Class MenuWiz
         If GlobalData.appbodyopen Then
             ' While an item is open in the app body, OpenMWObject(4) must return True before
             ' anything else is loaded. False abandons the click.
-            If Not GlobalCode.OpenMWObject(4) Then Return
+            If Not GlobalCode.OpenMWObject(functiontype.fclose) Then Return
         End If
         ' A Tag of 0 or less marks the placeholder entry shown when there are no recipes. A
         ' positive Tag is the recipe id.
@@ -96,7 +96,7 @@ Partial Public Class MenuWiz
         Select Case cn
             Case "nrecipe"
                 If GlobalData.appbodyopen Then
-                    If Not GlobalCode.OpenMWObject(4) Then Return
+                    If Not GlobalCode.OpenMWObject(functiontype.fclose) Then Return
                 End If
                 GlobalData.mr.InitRecipeFields()
         End Select
@@ -112,14 +112,14 @@ Partial Public Class MenuWiz
     Private Sub rmenumenu_MouseDoubleClick(sender As Object, e As System.Windows.Input.MouseButtonEventArgs) Handles rmenumenu.MouseDoubleClick
 
         If GlobalData.appbodyopen Then
-            If Not GlobalCode.OpenMWObject(4) Then Return
+            If Not GlobalCode.OpenMWObject(functiontype.fclose) Then Return
         End If
         GlobalData.mb.DisplayNewMenu()
 
     End Sub
     Private Sub rmenu_MouseDoubleClick(sender As Object, e As System.Windows.Input.MouseButtonEventArgs) Handles rmenu.MouseDoubleClick
         If GlobalData.appbodyopen Then
-            If Not GlobalCode.OpenMWObject(4) Then Return
+            If Not GlobalCode.OpenMWObject(functiontype.fclose) Then Return
         End If
         GlobalData.mr.InitRecipeFields()
     End Sub
@@ -188,7 +188,7 @@ Partial Public Class MenuWiz
     Private Sub rmmenu_Click(sender As Object, e As RoutedEventArgs)
 
         If GlobalData.appbodyopen Then
-            If Not GlobalCode.OpenMWObject(4) Then Return
+            If Not GlobalCode.OpenMWObject(functiontype.fclose) Then Return
         End If
         GlobalData.mb.DisplayNewMenu()
 
@@ -328,7 +328,7 @@ Partial Public Class MenuWiz
     Private Sub slcontext_Click(sender As Object, e As RoutedEventArgs)
 
         If GlobalData.appbodyopen Then
-            If Not GlobalCode.OpenMWObject(4) Then Return
+            If Not GlobalCode.OpenMWObject(functiontype.fclose) Then Return
         End If
         GlobalData.sl.DisplayNewShopList()
 
@@ -350,7 +350,7 @@ Partial Public Class MenuWiz
 
     Private Sub rslist_MouseDoubleClick(sender As Object, e As System.Windows.Input.MouseButtonEventArgs) Handles rslist.MouseDoubleClick
         If GlobalData.appbodyopen Then
-            If Not GlobalCode.OpenMWObject(4) Then Return
+            If Not GlobalCode.OpenMWObject(functiontype.fclose) Then Return
         End If
         GlobalData.sl.DisplayNewShopList()
 
@@ -397,7 +397,7 @@ Partial Public Class MenuWiz
         Dim shl As ShoppingList = CType(slistitems.SelectedItem, ShoppingList)
         If shl IsNot Nothing Then
             If GlobalData.appbodyopen Then
-                If Not GlobalCode.OpenMWObject(4) Then Return
+                If Not GlobalCode.OpenMWObject(functiontype.fclose) Then Return
             End If
             GlobalData.sl.ReadSelectedSList(shl)
         End If

@@ -238,7 +238,7 @@ Partial Public Class MenuWiz
         mw.messages.Text = ""
         If datahaschanged Then
             If MsgBox("You have unsaved data. Do you want to save?", MsgBoxStyle.YesNo, "Data was changed") = MsgBoxResult.Yes Then
-                If Not OpenMWObject(3) Then e.Cancel = True
+                If Not OpenMWObject(functiontype.fsave) Then e.Cancel = True
             End If
         End If
     End Sub
@@ -342,13 +342,13 @@ Partial Public Class MenuWiz
         e.CanExecute = True
     End Sub
     Private Sub SaveItem_Executed(sender As Object, e As System.Windows.Input.ExecutedRoutedEventArgs)
-        OpenMWObject(3)
+        OpenMWObject(functiontype.fsave)
     End Sub
     Private Sub CloseItem_Executed(sender As Object, e As System.Windows.Input.ExecutedRoutedEventArgs)
-        OpenMWObject(4)
+        OpenMWObject(functiontype.fclose)
     End Sub
     Private Sub ImageItem_Executed(sender As Object, e As System.Windows.Input.ExecutedRoutedEventArgs)
-        OpenMWObject(5)
+        OpenMWObject(functiontype.fimage)
     End Sub
     Private Sub HelpItem_Executed(sender As Object, e As System.Windows.Input.ExecutedRoutedEventArgs)
         Dim functionname As String = currentfunctionname
@@ -470,7 +470,7 @@ Partial Public Class MenuWiz
             ' An open body is closed first. If OpenMWObject(4) returns False, the template is not
             ' read and the selection is left as it was.
             If appbodyopen = True Then
-                If Not OpenMWObject(4) Then
+                If Not OpenMWObject(functiontype.fclose) Then
                     Exit Sub
                 End If
             End If

@@ -65,14 +65,14 @@ Partial Public Class MenuWiz
         If appbodyopen = True Then
             ' While an object body is open, the new template is shown only if OpenMWObject(4)
             ' returns True.
-            If OpenMWObject(4) = False Then Exit Sub
+            If OpenMWObject(functiontype.fclose) = False Then Exit Sub
         End If
         mt.DisplayNewTemplate()
     End Sub
 
     Private Sub rmenutemplate_MouseDoubleClick(ByVal sender As Object, ByVal e As System.Windows.Input.MouseButtonEventArgs) Handles rmenutemplate.MouseDoubleClick
         If appbodyopen = True Then
-            If OpenMWObject(4) = False Then Exit Sub
+            If OpenMWObject(functiontype.fclose) = False Then Exit Sub
         End If
         mt.DisplayNewTemplate()
     End Sub
@@ -154,7 +154,7 @@ Partial Public Class MenuWiz
                 DisplayRecipe(mb.bm.MenuViewlist(origpos).itemid)
             Case "cmethods"
                 ' A meal row carries its meal id only once the menu is saved.
-                If datahaschanged AndAlso Not OpenMWObject(3) Then Exit Sub
+                If datahaschanged AndAlso Not OpenMWObject(functiontype.fsave) Then Exit Sub
                 Dim dt As Date = mb.FindItemDate(origpos)
                 mmdlg = New MtnCookIns(mb.bm.MenuViewlist(origpos).itemid, mb.bm.MenuViewlist(origpos).itemname, mb.bm.numberofpeople, dt)
                 With mmdlg
@@ -204,7 +204,7 @@ Partial Public Class MenuWiz
         Dim m As mwMenus = CType(Me.menuitems.SelectedItem, mwMenus)
         If m IsNot Nothing Then
             If appbodyopen = True Then
-                If OpenMWObject(4) = False Then Exit Sub
+                If OpenMWObject(functiontype.fclose) = False Then Exit Sub
             End If
             mb.ReadSelectedMenu(m)
         End If
