@@ -57,8 +57,8 @@ Partial Public Class MenuWiz
         ' An active copy function turns this click into a cancel. The flag is reset and nothing
         ' opens. With no copy active, only clicks raised by a RibbonMenuItem go on; clicks from
         ' the split button itself are ignored.
-        If GlobalData.currentcopyfunction <> 0 Then
-            GlobalData.currentcopyfunction = 0
+        If GlobalData.currentcopyfunction <> currentcopy.none Then
+            GlobalData.currentcopyfunction = currentcopy.none
             Return
         Else
             If s <> "RibbonMenuItem" Then
@@ -106,7 +106,7 @@ Partial Public Class MenuWiz
     ''' Closing the recipe dropdown cancels any copy that is still pending.
     ''' </summary>
     Private Sub rmenu_DropDownClosed(sender As Object, e As EventArgs) Handles rmenu.DropDownClosed
-        GlobalData.currentcopyfunction = 0
+        GlobalData.currentcopyfunction = currentcopy.none
     End Sub
 
     Private Sub rmenumenu_MouseDoubleClick(sender As Object, e As System.Windows.Input.MouseButtonEventArgs) Handles rmenumenu.MouseDoubleClick
@@ -150,7 +150,7 @@ Partial Public Class MenuWiz
         ' the function to 0, closes the dropdown and marks the event handled. With any other value
         ' the click is left alone, so the dropdown stays open.
         Select Case currentcopyfunction
-            Case 1      'template handling
+            Case currentcopy.template      'template handling
                 Select Case copyoption
                     Case "addaftermeal", "addafteritem"
                         ' The second argument gives the position: 2 adds after the selection and 0
@@ -160,10 +160,10 @@ Partial Public Class MenuWiz
                     Case "replaceitem"
                         GlobalData.mt.AddSelectedDish(btype, 0)
                 End Select
-                currentcopyfunction = 0
+                currentcopyfunction = currentcopy.none
                 CType(rmenu, RibbonMenuButton).IsDropDownOpen = False
                 e.Handled = True
-            Case 2      'menu handling
+            Case currentcopy.menu      'menu handling
                 Select Case copyoption
                     Case "caddrecipe"
                         ' The first argument passed on is the same 0/1 value as btype.
@@ -179,7 +179,7 @@ Partial Public Class MenuWiz
                             GlobalData.mb.AddSelectedItem(1, 0)
                         End If
                 End Select
-                currentcopyfunction = 0
+                currentcopyfunction = currentcopy.none
                 CType(rmenu, RibbonMenuButton).IsDropDownOpen = False
                 e.Handled = True
         End Select

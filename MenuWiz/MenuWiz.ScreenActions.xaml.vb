@@ -34,7 +34,7 @@ Partial Public Class MenuWiz
             ' a recipe is picked. A copy function of 1 marks the action as targeting templates.
             Case "addaftermeal", "addafteritem", "replaceitem"
                 copyoption = m.Name
-                currentcopyfunction = 1
+                currentcopyfunction = currentcopy.template
                 Home.IsSelected = True
                 CType(Me.rmenu, Ribbon.RibbonMenuButton).IsDropDownOpen = True
                 datahaschanged = True
@@ -138,7 +138,7 @@ Partial Public Class MenuWiz
                 Home.IsSelected = True
                 ' A copy function of 2 marks the pending add or replace as targeting the built
                 ' menu, not a template.
-                currentcopyfunction = 2
+                currentcopyfunction = currentcopy.menu
                 CType(rmenu, Ribbon.RibbonMenuButton).IsDropDownOpen = True
                 datahaschanged = True
             Case "creplacefromsource"
@@ -574,7 +574,7 @@ Partial Public Class MenuWiz
     Public Sub rCatContext_Click(ByVal sender As Object, ByVal e As System.Windows.RoutedEventArgs)
         'Called when a choice was made in context menu
         'Name is the name of the called popup item from context menu
-        If currentcopyfunction = 0 Then
+        If currentcopyfunction = currentcopy.none Then
             Exit Sub 'do nothing if nothing selected
         End If
         Dim mnuname As String = CType(sender, MenuItem).Name
