@@ -142,9 +142,9 @@ Partial Public Class MenuWiz
         ' The item's image is compared by reference: the catbmi image marks a category (btype 1),
         ' anything else a recipe (btype 0).
         If b.ImageSource Is catbmi Then
-            btype = 1
+            btype = itmtype.category
         Else
-            btype = 0
+            btype = itmtype.recipe
         End If
         ' Copy function 1 copies into a template and 2 copies into a menu. Either branch resets
         ' the function to 0, closes the dropdown and marks the event handled. With any other value
@@ -156,9 +156,9 @@ Partial Public Class MenuWiz
                         ' The second argument gives the position: 2 adds after the selection and 0
                         ' replaces it. This matches the replace/before/after codes 0/1/2 used in
                         ' rRecipe_Click.
-                        GlobalData.mt.AddSelectedDish(btype, 2)
+                        GlobalData.mt.AddSelectedDish(btype, addoption.after)
                     Case "replaceitem"
-                        GlobalData.mt.AddSelectedDish(btype, 0)
+                        GlobalData.mt.AddSelectedDish(btype, addoption.replace)
                 End Select
                 currentcopyfunction = currentcopy.none
                 CType(rmenu, RibbonMenuButton).IsDropDownOpen = False
@@ -167,16 +167,16 @@ Partial Public Class MenuWiz
                 Select Case copyoption
                     Case "caddrecipe"
                         ' The first argument passed on is the same 0/1 value as btype.
-                        If btype = 0 Then
-                            GlobalData.mb.AddSelectedItem(0, 2)
+                        If btype = itmtype.recipe Then
+                            GlobalData.mb.AddSelectedItem(itmtype.recipe, addoption.after)
                         Else
-                            GlobalData.mb.AddSelectedItem(1, 2)
+                            GlobalData.mb.AddSelectedItem(itmtype.category, addoption.after)
                         End If
                     Case "creplacerecipe"
-                        If btype = 0 Then
-                            GlobalData.mb.AddSelectedItem(0, 0)
+                        If btype = itmtype.recipe Then
+                            GlobalData.mb.AddSelectedItem(itmtype.recipe, addoption.replace)
                         Else
-                            GlobalData.mb.AddSelectedItem(1, 0)
+                            GlobalData.mb.AddSelectedItem(itmtype.category, addoption.replace)
                         End If
                 End Select
                 currentcopyfunction = currentcopy.none
@@ -214,11 +214,11 @@ Partial Public Class MenuWiz
                 reportwin = New PrintDlg With {.Owner = GlobalData.mw, .ShowInTaskbar = False, .WindowStyle = System.Windows.WindowStyle.SingleBorderWindow}
             ' The second argument gives the position: 0 replace, 1 before, 2 after.
             Case "recreplacemenuitem"
-                GlobalData.mb.AddSelectedItem(0, 0)
+                GlobalData.mb.AddSelectedItem(itmtype.recipe, addoption.replace)
             Case "recbeforemenuitem"
-                GlobalData.mb.AddSelectedItem(0, 1)
+                GlobalData.mb.AddSelectedItem(itmtype.recipe, addoption.before)
             Case "recaftermenuitem"
-                GlobalData.mb.AddSelectedItem(0, 2)
+                GlobalData.mb.AddSelectedItem(itmtype.recipe, addoption.after)
             Case "exportrecipe"
                 GlobalData.ex.AddRecipe()
         End Select

@@ -146,7 +146,7 @@ Partial Public Class MenuWiz
                 ' the row from it. These are the same arguments as the "catreplacemenuitem"
                 ' choice.
                 currentitemid = mb.bm.MenuViewlist(origpos).categoryid
-                mb.AddSelectedItem(1, 0)
+                mb.AddSelectedItem(itmtype.category, addoption.replace)
             Case "cdeleterecipe", "cdeletemealtype"
                 mb.DeleteSelectedItem()
                 datahaschanged = True
@@ -585,11 +585,11 @@ Partial Public Class MenuWiz
             Case "catreplacemenuitem"
                 ' The second argument selects the placement: 0 replaces, 1 inserts before, and 2
                 ' inserts after.
-                mb.AddSelectedItem(1, 0)
+                mb.AddSelectedItem(itmtype.category, addoption.replace)
             Case "catbeforemenuitem"
-                mb.AddSelectedItem(1, 1)
+                mb.AddSelectedItem(itmtype.category, addoption.before)
             Case "cataftermenuitem"
-                mb.AddSelectedItem(1, 2)
+                mb.AddSelectedItem(itmtype.category, addoption.after)
         End Select
 
     End Sub
