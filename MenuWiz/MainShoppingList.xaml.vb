@@ -210,7 +210,7 @@ Partial Public Class MenuWiz
             Case "printrecipe"      'print selected recipe
                 ' printcandidate tells PrintDlg what to print: 2 recipe, 3 shopping list, 5
                 ' cooking instructions. It is set before the dialog is constructed.
-                GlobalData.printcandidate = 2
+                GlobalData.printcandidate = printenum.recipe
                 reportwin = New PrintDlg With {.Owner = GlobalData.mw, .ShowInTaskbar = False, .WindowStyle = System.Windows.WindowStyle.SingleBorderWindow}
             ' The second argument gives the position: 0 replace, 1 before, 2 after.
             Case "recreplacemenuitem"
@@ -365,7 +365,7 @@ Partial Public Class MenuWiz
             Case "sldelete"     'delete selected shopping list
                 GlobalData.sl.DeleteSelectedShoppingList()
             Case "slprint"
-                GlobalData.printcandidate = 3
+                GlobalData.printcandidate = printenum.shoppinglist
                 reportwin = New PrintDlg With {.Owner = GlobalData.mw, .ShowInTaskbar = False, .WindowStyle = System.Windows.WindowStyle.SingleBorderWindow}
         End Select
 
@@ -435,7 +435,7 @@ Partial Public Class MenuWiz
             Case "cidelete"     'delete selected cooking instructions
                 GlobalCode.DeleteSelectedCi()
             Case "ciprint"
-                GlobalData.printcandidate = 5
+                GlobalData.printcandidate = printenum.cookinginstructions
                 reportwin = New PrintDlg With {.Owner = GlobalData.mw, .ShowInTaskbar = False, .WindowStyle = System.Windows.WindowStyle.SingleBorderWindow}
         End Select
 

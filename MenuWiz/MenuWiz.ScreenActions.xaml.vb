@@ -110,7 +110,7 @@ Partial Public Class MenuWiz
             Case "menudelete"
                 mb.DeleteSelectedMenu()
             Case "menuprint"
-                printcandidate = 0
+                printcandidate = printenum.menu
                 pdlg = New PrintDlg()
                 With pdlg
                     .Owner = mw
