@@ -253,15 +253,15 @@ Partial Public Class MenuWiz
         ' Closed skip saving.
         Dim result As Integer = InitMenuWiz()
         Select Case result
-            Case 2 'db error
+            Case initrc.dberror 'db error
                 Application.baderror = True
                 Beep()
                 MsgBox("Database Error. MenuWiz cannot continue.", MsgBoxStyle.OkOnly, "Critical Error")
                 Exit Sub
-            Case 0
+            Case initrc.migratecancelled
                 Application.baderror = True
                 Exit Sub
-            Case 1 ' Upgrade error
+            Case initrc.migratefailed ' Upgrade error
                 Application.baderror = True
                 Beep()
                 MsgBox("Upgrade failed.  Please restore your database and revert to old MenuWiz version", MsgBoxStyle.OkOnly, "Critical Error")
