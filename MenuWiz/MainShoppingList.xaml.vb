@@ -161,7 +161,7 @@ Partial Public Class MenuWiz
                         GlobalData.mt.AddSelectedDish(btype, addoption.replace)
                 End Select
                 currentcopyfunction = currentcopy.none
-                CType(rmenu, RibbonMenuButton).IsDropDownOpen = False
+                rmenu.IsDropDownOpen = False
                 e.Handled = True
             Case currentcopy.menu      'menu handling
                 Select Case copyoption
@@ -180,7 +180,7 @@ Partial Public Class MenuWiz
                         End If
                 End Select
                 currentcopyfunction = currentcopy.none
-                CType(rmenu, RibbonMenuButton).IsDropDownOpen = False
+                rmenu.IsDropDownOpen = False
                 e.Handled = True
         End Select
 
@@ -201,7 +201,7 @@ Partial Public Class MenuWiz
 
         cn = CType(sender, MenuItem).Name
         ' The dropdown is closed before the chosen action runs.
-        CType(rmenu, RibbonMenuButton).IsDropDownOpen = False
+        rmenu.IsDropDownOpen = False
         Select Case cn
             Case "delrecipe"        'delete selected recipe
                 GlobalData.mr.DeleteSelectedRecipe()

@@ -36,7 +36,7 @@ Partial Public Class MenuWiz
                 copyoption = m.Name
                 currentcopyfunction = currentcopy.template
                 Home.IsSelected = True
-                CType(Me.rmenu, Ribbon.RibbonMenuButton).IsDropDownOpen = True
+                rmenu.IsDropDownOpen = True
                 datahaschanged = True
             Case "deletedaymeals"
                 mt.DeleteDayMeals()
@@ -79,7 +79,7 @@ Partial Public Class MenuWiz
     Private Sub rmenutemplatecontext_Click(ByVal sender As Object, ByVal e As System.Windows.RoutedEventArgs)
         ' The drop-down is closed before the delete so the template list is not left open on an
         ' entry being removed.
-        CType(Me.rmenutemplate, Ribbon.RibbonMenuButton).IsDropDownOpen = False
+        rmenutemplate.IsDropDownOpen = False
         mt.DeleteSelectedTemplate()
     End Sub
 #End Region
@@ -101,7 +101,7 @@ Partial Public Class MenuWiz
         cm = CType(sender, MenuItem)
         ' The drop-down is closed first so the menu list is not left open over the action that
         ' follows.
-        CType(Me.rmenumenu, Ribbon.RibbonMenuButton).IsDropDownOpen = False
+        rmenumenu.IsDropDownOpen = False
 
 
         Dim pdlg As PrintDlg
@@ -139,7 +139,7 @@ Partial Public Class MenuWiz
                 ' A copy function of 2 marks the pending add or replace as targeting the built
                 ' menu, not a template.
                 currentcopyfunction = currentcopy.menu
-                CType(rmenu, Ribbon.RibbonMenuButton).IsDropDownOpen = True
+                rmenu.IsDropDownOpen = True
                 datahaschanged = True
             Case "creplacefromsource"
                 ' The row's category becomes the current item, and AddSelectedItem(1, 0) replaces
