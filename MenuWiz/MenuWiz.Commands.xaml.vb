@@ -246,7 +246,6 @@ Partial Public Class MenuWiz
         Dim tvi As TreeViewItem = tvcategories.SelectedItem
         mr.AddCategory(tvi)
     End Sub
-    Private insertinprogress As Boolean = False
     Private Sub Window_Loaded(sender As System.Object, e As System.Windows.RoutedEventArgs) Handles Me.Loaded
         ' Result 2 means a database error and 1 an upgrade error. Result 0 stops without a
         ' message. Any other value continues startup. Setting baderror also makes Closing and
@@ -464,7 +463,6 @@ Partial Public Class MenuWiz
         Next
     End Sub
     Private Sub templateitems_SelectionChanged(sender As Object, e As System.Windows.RoutedPropertyChangedEventArgs(Of Object)) Handles templateitems.SelectionChanged
-        Dim gllist As RibbonGallery = e.OriginalSource
         Dim template As mwTemplates = templateitems.SelectedItem
         If Not template Is Nothing Then
             ' An open body is closed first. If OpenMWObject(4) returns False, the template is not

@@ -200,7 +200,6 @@ Partial Public Class MenuWiz
     End Sub
 
     Private Sub menuitems_SelectionChanged(sender As Object, e As System.Windows.RoutedPropertyChangedEventArgs(Of Object)) Handles menuitems.SelectionChanged
-        Dim cg As Ribbon.RibbonGallery = CType(e.OriginalSource, Ribbon.RibbonGallery)
         Dim m As mwMenus = CType(Me.menuitems.SelectedItem, mwMenus)
         If m IsNot Nothing Then
             If appbodyopen = True Then
