@@ -99,11 +99,10 @@ Partial Public Class MenuWiz
             Me.CommandBindings.Add(openrepingbinding)
             Me.Focus()
         Catch exc As Exception
-            Dim errmsg As String = exc.Message.ToString
             ' The window is not whole, so the start stops (Application_Startup reads baderror).
             Application.baderror = True
             Beep()
-            MsgBox(errmsg, MsgBoxStyle.OkOnly, "Critical Error")
+            MsgBox(exc.Message, MsgBoxStyle.OkOnly, "Critical Error")
         End Try
     End Sub
     Private Sub Window_Closed(sender As Object, e As EventArgs) Handles Me.Closed

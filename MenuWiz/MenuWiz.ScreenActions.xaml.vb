@@ -28,7 +28,7 @@ Partial Public Class MenuWiz
             currentitemname = tm.itemname
         End If
 
-        Select Case CType(sender, MenuItem).Name
+        Select Case m.Name
             ' These three options do not change anything yet. They record the chosen option and
             ' open the recipe menu, and the add or replace happens later in rCatContext_Click when
             ' a recipe is picked. A copy function of 1 marks the action as targeting templates.
@@ -97,8 +97,7 @@ Partial Public Class MenuWiz
     End Sub
 
     Private Sub menucatcontext_Click(ByVal sender As Object, ByVal e As System.Windows.RoutedEventArgs)
-        Dim cm As MenuItem
-        cm = CType(sender, MenuItem)
+        Dim cm As MenuItem = sender
         ' The drop-down is closed first so the menu list is not left open over the action that
         ' follows.
         rmenumenu.IsDropDownOpen = False
@@ -247,8 +246,7 @@ Partial Public Class MenuWiz
                         ' A row with category -1 has no source category, so "replace from source"
                         ' stays hidden for it.
                         If ctv <> -1 Then 'if a recipe then enable replace from source
-                            Dim cat As New cyreTia.Recipes.Categories
-                            cat = mc.FindCategory(ctv)
+                            Dim cat As cyreTia.Recipes.Categories = mc.FindCategory(ctv)
                             Dim mnutitle As String = cat.categoriesname
                             If cat.parent <> -1 Then
                                 ' A subcategory is shown with its parent, for example "Replace
@@ -577,8 +575,7 @@ Partial Public Class MenuWiz
             Exit Sub 'do nothing if nothing selected
         End If
         Dim mnuname As String = CType(sender, MenuItem).Name
-        Dim tx As Ribbon.RibbonMenuButton = Me.rmenu
-        tx.IsDropDownOpen = False
+        rmenu.IsDropDownOpen = False
 
         Select Case mnuname
             Case "catreplacemenuitem"
