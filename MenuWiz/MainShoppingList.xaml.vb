@@ -50,8 +50,7 @@ Partial Public Class MenuWiz
     Public Sub rmenu_Click(sender As Object, e As RoutedEventArgs)
 
         messages.Text = ""
-        Dim rmn As RibbonMenuItem, s As String, d As RibbonGalleryItem
-        Dim rc As RecipeNames
+        Dim rmn As RibbonMenuItem, s As String
 
         s = sender.GetType.Name
         ' An active copy function turns this click into a cancel. The flag is reset and nothing
@@ -75,7 +74,6 @@ Partial Public Class MenuWiz
         ' A Tag of 0 or less marks the placeholder entry shown when there are no recipes. A
         ' positive Tag is the recipe id.
         If rmn.Tag > 0 Then
-            rc = New RecipeNames
             ' The fresh header gets its id and name before ReadRecipe is called.
             GlobalData.mr.re.recipeheader = New cyreTia.Recipes.RecipeHead
             GlobalData.mr.re.recipeheader.recipeid = rmn.Tag
@@ -197,7 +195,6 @@ Partial Public Class MenuWiz
     Public Sub rRecipe_Click(sender As Object, e As RoutedEventArgs)
 
         Dim cn As String, reportwin As PrintDlg
-        Dim rmn As RibbonMenuItem, s As String, d As RibbonGalleryItem
 
         cn = CType(sender, MenuItem).Name
         ' The dropdown is closed before the chosen action runs.
@@ -393,7 +390,6 @@ Partial Public Class MenuWiz
 
     End Sub
     Private Sub slistitems_SelectionChanged(ByVal sender As Object, ByVal e As System.Windows.RoutedPropertyChangedEventArgs(Of Object)) Handles slistitems.SelectionChanged
-        Dim tx As RibbonGallery = CType(e.OriginalSource, RibbonGallery)
         Dim shl As ShoppingList = CType(slistitems.SelectedItem, ShoppingList)
         If shl IsNot Nothing Then
             If GlobalData.appbodyopen Then
@@ -461,7 +457,6 @@ Partial Public Class MenuWiz
     End Sub
 
     Private Sub rcitems_SelectionChanged(ByVal sender As Object, ByVal e As System.Windows.RoutedPropertyChangedEventArgs(Of Object)) Handles rcitems.SelectionChanged
-        Dim tx As RibbonGallery = CType(e.OriginalSource, RibbonGallery)
         Dim ci As CiHeader = CType(rcitems.SelectedItem, CiHeader)
         If ci IsNot Nothing Then
             GlobalData.mmdlg = New MtnCookIns(ci.cimenumealid, ci.cimealname, ci.cinoserved, ci.cimealdate)
