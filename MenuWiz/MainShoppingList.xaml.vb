@@ -357,7 +357,7 @@ Partial Public Class MenuWiz
         Dim cn As String, reportwin As PrintDlg
 
         cn = CType(sender, MenuItem).Name
-        CType(rslist, RibbonMenuButton).IsDropDownOpen = False
+        rslist.IsDropDownOpen = False
         Select Case cn
             Case "sldelete"     'delete selected shopping list
                 GlobalData.sl.DeleteSelectedShoppingList()
@@ -426,7 +426,7 @@ Partial Public Class MenuWiz
         Dim cn As String, reportwin As PrintDlg
 
         cn = CType(sender, MenuItem).Name
-        CType(rcinstr, RibbonMenuButton).IsDropDownOpen = False
+        rcinstr.IsDropDownOpen = False
         Select Case cn
             Case "cidelete"     'delete selected cooking instructions
                 GlobalCode.DeleteSelectedCi()
