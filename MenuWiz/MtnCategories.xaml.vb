@@ -146,8 +146,7 @@ Public Class MtnCategories
         ''' </remarks>
         '''	<returns>    True / False</returns>
         '''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''
-        Dim rowcount As Integer = False        ''    Error
-        Dim cnt, ndx As Integer
+        Dim cnt As Integer
         Dim template As mwTemplates
 
         ''  Is category a parent?
@@ -259,8 +258,6 @@ Public Class MtnCategories
 
     Private Sub caname_PreviewLostKeyboardFocus(sender As Object, _
 e As System.Windows.Input.KeyboardFocusChangedEventArgs) Handles caname.PreviewLostKeyboardFocus
-
-        Dim catname As String = Trim(caname.Text)
 
         ' Only an existing category can already have children. For a new one the parent field's
         ' visibility is left as it is.
