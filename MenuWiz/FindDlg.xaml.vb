@@ -62,7 +62,6 @@ Partial Public Class FindDlg
     Private Sub recipebuttons_Click(sender As Object, e As RoutedEventArgs) Handles findrecipes1.Click, and1.Click
         Dim btn As String = CType(sender, Button).Name
         Dim i, count As Integer
-        Dim ingname As String
 
         Select Case btn
             Case "findrecipes1"
@@ -70,7 +69,6 @@ Partial Public Class FindDlg
                 ' Picks of 12, 0 and 7 give sqlids {12, 7} with count 2.
                 For i = 0 To 2
                     If ingredientids(i) > 0 Then
-                        ingname = ipick1.ird.ingredientname
                         sqlids(count) = ingredientids(i)
                         count += 1
                     End If

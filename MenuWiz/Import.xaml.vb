@@ -1501,12 +1501,11 @@ Partial Public Class Import
 
         ' use dialog to get file name
         Dim oFD As New System.Windows.Forms.OpenFileDialog()
-        Dim result As System.Windows.Forms.DialogResult
 
         oFD.InitialDirectory = workdirectory & "\"
         oFD.Filter = "All Files |*.*"
         ' A cancelled dialog leaves FileName empty, which also clears fname.
-        result = oFD.ShowDialog()
+        oFD.ShowDialog()
         fname.Text = oFD.FileName
 
         Return True

@@ -10,7 +10,6 @@ Partial Public Class MenuWiz
 
     Public Sub rCatContext_Opening(sender As Object, e As RoutedEventArgs)
         Dim ctx As ContextMenu
-        Dim n As String = CType(sender, MenuItem).Name
         ctx = CType(GlobalData.mw.FindResource("rCatContextMenu"), ContextMenu)
         Dim coll As Object, mi As MenuItem
         Dim p As Integer

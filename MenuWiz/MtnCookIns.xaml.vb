@@ -255,7 +255,6 @@ Partial Public Class MtnCookIns
     End Sub
 
     Private Function CheckSequence() As Boolean
-        Dim result As Boolean = False
         For idx As Integer = 0 To ci.mealmethods.Count - 2
             ' Equal times are allowed. Only a later step timed before an earlier one stops the
             ' start.
@@ -685,7 +684,6 @@ SkipSort:
     End Function
 
     Private Function VerifyFields() As Boolean
-        Dim checktime As DateTime
         Dim result As Boolean = False
 
         If Not VerifyNoServed() Then Return result
@@ -694,7 +692,6 @@ SkipSort:
         Try
             idx = 0
             For Each el As MealRecipeMethod In ci.mealmethods
-                checktime = el.servetime
                 With el
                     ' Rebuilding from the components drops fractions of a second. An unreadable
                     ' time lands in the Catch.

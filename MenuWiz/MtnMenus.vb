@@ -601,8 +601,6 @@ Public Class MtnMenus
         If readingbmenurecord Then
             Exit Function
         End If
-        Dim cb As ComboBox = sender
-        Dim cbname As String = cb.Name
         menutemplate = GlobalData.mw.menutemplateused.SelectedItem
         If menutemplate IsNot Nothing Then
             GlobalData.mw.menuname.Text = menutemplate.templatename

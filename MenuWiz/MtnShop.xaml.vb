@@ -234,10 +234,8 @@ Partial Public Class MtnShop
     Private Function VerifyStore() As Boolean
         Dim i As Integer
         Dim ii As Integer
-        Dim szstore As String
 
         VerifyStore = False
-        szstore = shname.Text
         sh.storename = Trim(sh.storename)
 
         If sh.storename = "" Then

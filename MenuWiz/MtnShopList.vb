@@ -15,7 +15,6 @@ Public Class MtnShopList
     Public shl As ShoppingList
 
     Public Function ClearAllFields() As Boolean
-        Dim rc As Boolean = False
         shl.shoppingitemslist = Nothing
         GlobalData.mw.slitemgrid.ItemsSource = Nothing
         GlobalData.mw.slmanualqty.Text = ""
@@ -78,7 +77,6 @@ Public Class MtnShopList
     End Function
 
     Public Function DisplayNewShopList() As Boolean
-        Dim rc As Boolean = False
         ' False means the first save of a new list inserts rather than updates.
         insertorupdate = False
         currentfunctionname = "shoppinglist"
@@ -174,7 +172,6 @@ Public Class MtnShopList
     End Function
 
     Private Function MergeShoppingLists() As Boolean
-        Dim rc As Boolean = False
         ' Every load, store change, staples add, menu add or manual add goes through here, so it
         ' always marks the list as changed. The view is rebuilt over shoppingitemslist each time.
         shl.CreateShoppingItemsList()

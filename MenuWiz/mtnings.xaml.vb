@@ -235,7 +235,6 @@ Class MaintainIngredients
 
     Private Function DisplayIngredient() As Boolean
         Dim ok As Boolean = False
-        Dim indx As Integer = 0
         ' Setting Nothing first makes the bindings re-read even when the same record is assigned
         ' again.
         Grid1.DataContext = Nothing

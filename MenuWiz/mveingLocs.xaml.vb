@@ -63,7 +63,6 @@ Partial Public Class MveIngLocs
     ''' Choosing No clears the flag, so the in-memory moves are no longer offered for saving.
     ''' </summary>
     Private Function HasDataChanged() As Boolean
-        Dim success As Boolean = False
 
         If datahaschanged Then
             If MsgBox("Locations were moved between Sections. Do you want to save?", MsgBoxStyle.YesNo, "Locations were changed") = MsgBoxResult.Yes Then
@@ -164,7 +163,6 @@ Partial Public Class MveIngLocs
     ''' keep their new id.
     ''' </summary>
     Private Function SaveLocations() As Boolean
-        Dim success As Boolean = False
         Dim si As Shop.StoreSection.StoreSectionIngredient
 
         If Not (datahaschanged) Then Return True
