@@ -68,9 +68,8 @@ Partial Public Class LongtermPicker
     ''' example, 47 gives Month 1 and a remainder of 17, which gives Week 2 and Day 3.
     ''' </summary>
     Private Shared Sub OnDurationChanged(sender As DependencyObject, e As DependencyPropertyChangedEventArgs)
-        Dim newvalue As Single, oldvalue As Single
+        Dim newvalue As Single
         newvalue = CType(e.NewValue, Single)
-        oldvalue = CType(e.OldValue, Single)
 
         ' The flag is raised before any field is written, so the field callbacks do not write a
         ' partly updated total back into Duration. The flag is Shared, so it holds for every

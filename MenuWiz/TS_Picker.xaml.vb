@@ -95,7 +95,7 @@ Partial Public Class TimeSpanPicker
 
     Private Shared Sub OnTimeChanged(sender As DependencyObject, e As DependencyPropertyChangedEventArgs)
         Dim trackpad As TimeSpanPicker = CType(sender, TimeSpanPicker)
-        Dim newduration As Single = trackpad.Duration
+        Dim newduration As Single
         If TimeSpanPicker.durationchanging Then Exit Sub
         ' Duration is in minutes, and seconds become a fraction of a minute. For example, 1 day, 2
         ' hours, 3 minutes and 30 seconds gives 1440 + 120 + 3 + 0.5 = 1563.5.
@@ -104,9 +104,8 @@ Partial Public Class TimeSpanPicker
     End Sub
 
     Private Shared Sub OnDurationChanged(sender As DependencyObject, e As DependencyPropertyChangedEventArgs)
-        Dim Newvalue As Single, oldvalue As Single
+        Dim Newvalue As Single
         Newvalue = CType(e.NewValue, Single)
-        oldvalue = CType(e.OldValue, Single)
         durationchanging = True
         ' Any exception during the split is caught so that the flag below is always cleared.
         ' Fields written before the failure keep their new values.
@@ -127,7 +126,6 @@ Partial Public Class TimeSpanPicker
             trackpad.Minute = Int(itemp)
         Catch ex As Exception
             Dim tempstring As String = ex.Message
-            tempstring = ex.Message
         End Try
         durationchanging = False
     End Sub
