@@ -285,7 +285,7 @@ Partial Public Class MaintainMeasurementUnits
         End Select
     End Sub
     Public Sub MuSelected(Sender As Object, e As RoutedPropertyChangedEventArgs(Of cyreTia.DbCommon.MuRD))
-        Dim mu As New MeasurementUnit
+        Dim mu As MeasurementUnit
         Dim murd As cyreTia.DbCommon.MuRD = e.NewValue
 
         mu = murd.mur

@@ -119,7 +119,7 @@ Public Class MtnMenus
         Dim itmdate As Date = FindItemDate(insertidx)
         Select Case itemtype
             Case 0        'recipe
-                Dim rn As New RecipeNames
+                Dim rn As RecipeNames
                 rn = GlobalCode.FindRecipeNamesRec(GlobalData.currentitemid)
                 ' -1 marks a recipe picked by name rather than drawn from a category, as template
                 ' recipe rows are marked.

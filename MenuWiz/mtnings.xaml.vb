@@ -134,11 +134,10 @@ Class MaintainIngredients
                         Return ok
                     End If
                     Dim wkindx As Integer = 0
-                    Dim wkingrec As New Ingredient
+                    Dim wkingrec As Ingredient
                     ' Keeps the shared Ingredient.ingredientlist in step by swapping in the
                     ' updated record with the same id.
                     For wkindx = 0 To Ingredient.ingredientlist.Count - 1
-                        wkingrec = New Ingredient
                         wkingrec = Ingredient.ingredientlist(wkindx)
                         If ingredientrec.ingredientid = wkingrec.ingredientid Then
                             Ingredient.ingredientlist(wkindx) = ingredientrec
