@@ -663,7 +663,7 @@ e As System.Windows.Input.KeyboardFocusChangedEventArgs) Handles caname.PreviewL
         caname.Focus()
     End Sub
 
-    Private Sub parentame_DropDownClosed(sender As Object, e As System.EventArgs) Handles caparent.DropDownClosed
+    Private Sub caparent_DropDownClosed(sender As Object, e As System.EventArgs) Handles caparent.DropDownClosed
 
         Dim crec As Recipes.Categories
 
@@ -857,7 +857,7 @@ e As System.Windows.Input.KeyboardFocusChangedEventArgs) Handles caname.PreviewL
 
         If catrec Is Nothing = False Then
             ' A selected item only replaces the parent when the category already has one. A
-            ' top-level category gets a parent only through parentame_DropDownClosed.
+            ' top-level category gets a parent only through caparent_DropDownClosed.
             If categoryrec.parent <> -1 Then
                 categoryrec.parent = catrec.categoriesid
                 categoryrec.parentname = catrec.categoriesname
