@@ -719,7 +719,7 @@ e As System.Windows.Input.KeyboardFocusChangedEventArgs) Handles caname.PreviewL
 
 #Region "Input Control"
 
-    Private Sub Window_KeyUp(sender As Object, _
+    Private Sub Window_KeyDown(sender As Object, _
     e As System.Windows.Input.KeyEventArgs) Handles Me.KeyDown
         ''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''
         '''	<summary>

@@ -527,7 +527,7 @@ Class MaintainIngredients
     ''' Any key pressed without Ctrl as the only modifier, including Tab or arrows, marks the data
     ''' as changed. Ctrl shortcuts such as copy do not.
     ''' </summary>
-    Private Sub Window_KeyUp(sender As Object, e As KeyEventArgs) Handles Me.KeyDown
+    Private Sub Window_KeyDown(sender As Object, e As KeyEventArgs) Handles Me.KeyDown
         If System.Windows.Input.Keyboard.Modifiers <> ModifierKeys.Control Then
             datahaschanged = True
         End If
