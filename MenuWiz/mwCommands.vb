@@ -19,7 +19,7 @@ Public Class mwCommands
   Private Shared categoryopen As RoutedUICommand
   Private Shared measurementunitopen As RoutedUICommand
   Private Shared storeopen As RoutedUICommand
-  Private Shared mealdisplay As RoutedUICommand
+  Private Shared recipebulk As RoutedUICommand
   Private Shared settingsopen As RoutedUICommand
   Private Shared translateopen As RoutedUICommand
   ''' <summary>
@@ -54,8 +54,7 @@ Public Class mwCommands
     categoryopen = New RoutedUICommand("OpenCategory", "OpenCategory", GetType(mwCommands))
     measurementunitopen = New RoutedUICommand("OpenMeasurementUnit", "OpenMeasurementUnit", GetType(mwCommands))
     storeopen = New RoutedUICommand("OpenStore", "OpenStore", GetType(mwCommands))
-    ' Backs the BulkRecipe property despite the field name.
-    mealdisplay = New RoutedUICommand("BulkRecipe", "BulkRecipe", GetType(mwCommands))
+    recipebulk = New RoutedUICommand("BulkRecipe", "BulkRecipe", GetType(mwCommands))
     settingsopen = New RoutedUICommand("OpenSettings", "OpenSettings", GetType(mwCommands))
     translateopen = New RoutedUICommand("OpenTranslate", "OpenTranslate", GetType(mwCommands))
     ' Its Name is OpenRepIng, matching the property, while its text is OpenReIng.
@@ -149,7 +148,7 @@ Public Class mwCommands
 
   Public Shared ReadOnly Property BulkRecipe() As RoutedUICommand
     Get
-      Return mealdisplay
+      Return recipebulk
     End Get
   End Property
 
