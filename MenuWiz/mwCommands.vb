@@ -6,7 +6,6 @@ Imports System.Windows.Input
 Public Class mwCommands
   Private Shared recipedisplay As RoutedUICommand
   Private Shared recipefind As RoutedUICommand
-  Private Shared recipemenu As RoutedUICommand
   Private Shared recipeexport As RoutedUICommand
   Private Shared recipeimport As RoutedUICommand
   Private Shared itemsave As RoutedUICommand
@@ -22,11 +21,7 @@ Public Class mwCommands
   Private Shared recipebulk As RoutedUICommand
   Private Shared settingsopen As RoutedUICommand
   Private Shared translateopen As RoutedUICommand
-  ''' <summary>
-  ''' Typed as RoutedCommand although it is assigned a RoutedUICommand; the getter below casts it
-  ''' back.
-  ''' </summary>
-  Private Shared repingopen As RoutedCommand
+  Private Shared repingopen As RoutedUICommand
 
   ''' <summary>
   ''' Runs before the first shared property is read, so none of the getters below returns Nothing.
@@ -166,9 +161,7 @@ Public Class mwCommands
 
   Public Shared ReadOnly Property OpenRepIng() As RoutedUICommand
     Get
-      ' DirectCast succeeds because the shared constructor stores a RoutedUICommand; assigning a
-      ' plain RoutedCommand would make this throw InvalidCastException.
-      Return DirectCast(repingopen, RoutedUICommand)
+      Return repingopen
     End Get
   End Property
 
