@@ -27,7 +27,7 @@ Partial Public Class MenuWiz
                 If p <> -1 Then
                     ' Only rows at listlevel 2 can be replace, before or after targets. A selected
                     ' row at any other level counts as no selection.
-                    If GlobalData.mb.bm.MenuViewlist.Item(p).listlevel <> 2 Then p = -1
+                    If GlobalData.mb.bm.MenuViewlist.Item(p).listlevel <> mwMenus.levelno.lvlrecipe Then p = -1
                 End If
                 For Each mi In ctx.Items
                     If p <> -1 Then

@@ -41,7 +41,7 @@ Public Class MtnMenus
     Private Sub AddItemToMenuView(ByVal rn As RecipeNames, ByVal insertidx As Integer, ByVal itmdate As Date, ByVal adopt As Integer)
         'add recipe to list
         bm.MenuViewrec = New MenuView
-        bm.MenuViewrec.listlevel = 2
+        bm.MenuViewrec.listlevel = mwMenus.levelno.lvlrecipe
         bm.MenuViewrec.itemid = rn.recipeid
         bm.MenuViewrec.itemname = rn.recipename
         bm.MenuViewrec.categoryid = rn.categoriesid
@@ -99,7 +99,7 @@ Public Class MtnMenus
         ' The menu item's header serves as both the meal type's lookup key and its displayed name.
         mv.itemid = GetMealTypeId(m3.Header)
         mv.itemname = m3.Header
-        mv.listlevel = 1
+        mv.listlevel = mwMenus.levelno.lvlmeal
         bm.MenuViewlist.Insert(insertidx, mv)
     End Sub
 
@@ -228,23 +228,23 @@ Public Class MtnMenus
             bm.MenuViewrec = New MenuView
             Select Case tm.templatetype
                 Case 0        'date
-                    bm.MenuViewrec.listlevel = 0
+                    bm.MenuViewrec.listlevel = mwMenus.levelno.lvldate
                     ' numberofmeals counts date rows, that is days, not meals.
                     bm.MenuViewrec.itemid = tm.itemid - 1            'index to date items in menu record, zero based
                     itmdate = itmdate.AddDays(1)
                     bm.MenuViewrec.itemname = itmdate.ToLongDateString
                     numberofmeals += 1
                 Case 1       'mealtype
-                    bm.MenuViewrec.listlevel = 1
+                    bm.MenuViewrec.listlevel = mwMenus.levelno.lvlmeal
                     bm.MenuViewrec.itemid = tm.itemid
                     bm.MenuViewrec.itemname = tm.itemname
                 Case 2        'recipe
-                    bm.MenuViewrec.listlevel = 2
+                    bm.MenuViewrec.listlevel = mwMenus.levelno.lvlrecipe
                     bm.MenuViewrec.itemid = tm.itemid
                     bm.MenuViewrec.itemname = tm.itemname
                     bm.MenuViewrec.categoryid = -1
                 Case 3        'category
-                    bm.MenuViewrec.listlevel = 2
+                    bm.MenuViewrec.listlevel = mwMenus.levelno.lvlrecipe
                     Dim rn As RecipeNames
                     ' A category row is filled for the date of the most recent date row above it.
                     rn = ChooseRecipe(tm.itemid, itmdate)
@@ -272,7 +272,7 @@ Public Class MtnMenus
         'loop to end of noofdays
         While numberofmeals < bm.numberofdays
             bm.MenuViewrec = New MenuView
-            bm.MenuViewrec.listlevel = 0
+            bm.MenuViewrec.listlevel = mwMenus.levelno.lvldate
             bm.MenuViewrec.itemid = numberofmeals
 
             numberofmeals += 1
@@ -472,12 +472,12 @@ Public Class MtnMenus
         End If
 
         ' Date rows carry zero-based day indexes, so they are never deleted here.
-        If bm.MenuViewlist(insertatidx).listlevel = 0 Then      'cannot delete dates
+        If bm.MenuViewlist(insertatidx).listlevel = mwMenus.levelno.lvldate Then      'cannot delete dates
             GlobalData.mw.messages.Text = "Please select a recipe or meal from the Meals list"
             Beep()
             Exit Function
         End If
-        If bm.MenuViewlist(insertatidx).listlevel = 2 Then
+        If bm.MenuViewlist(insertatidx).listlevel = mwMenus.levelno.lvlrecipe Then
             DeleteFromChosenList(bm.MenuViewlist(insertatidx).itemid)
             bm.MenuViewlist.RemoveAt(insertatidx)
         Else
@@ -486,7 +486,7 @@ Public Class MtnMenus
             ' After each RemoveAt the next row shifts into insertatidx, so the index is not
             ' advanced. The count test comes first so AndAlso never reads past the end. Removal
             ' stops at the first row that is not a recipe.
-            While insertatidx <> bm.MenuViewlist.Count AndAlso bm.MenuViewlist(insertatidx).listlevel = 2
+            While insertatidx <> bm.MenuViewlist.Count AndAlso bm.MenuViewlist(insertatidx).listlevel = mwMenus.levelno.lvlrecipe
                 DeleteFromChosenList(bm.MenuViewlist(insertatidx).itemid)
                 bm.MenuViewlist.RemoveAt(insertatidx)
             End While
@@ -503,7 +503,7 @@ Public Class MtnMenus
     Public Function FindItemDate(ByVal startidx As Integer) As Date
         FindItemDate = Nothing
         For ii As Integer = startidx To 0 Step -1
-            If bm.MenuViewlist(ii).listlevel = 0 Then
+            If bm.MenuViewlist(ii).listlevel = mwMenus.levelno.lvldate Then
                 FindItemDate = CDate(bm.MenuViewlist(ii).itemname)
                 Exit For
             End If
@@ -666,7 +666,7 @@ Public Class MtnMenus
         Dim mi As MenuItem = sender
         mv.itemid = GetMealTypeId(mi.Header)
         mv.itemname = mi.Header
-        mv.listlevel = 1
+        mv.listlevel = mwMenus.levelno.lvlmeal
         ' Removing and then inserting at the same index swaps the meal row in place. The recipe
         ' rows under it stay.
         bm.MenuViewlist.RemoveAt(insertatidx)
