@@ -95,8 +95,7 @@ Public Class TimeConverter : Implements IValueConverter
             Return "*** Early Start ***"
         End If
         ' Weekday, 12-hour time and AM/PM, e.g. "Tue 07:30 PM"; ConvertBack relies on this shape.
-        Dim builder As New System.Text.StringBuilder(Format(value, "ddd hh:mm tt"))
-        Return builder.ToString
+        Return Format(value, "ddd hh:mm tt")
     End Function
 
     Public Overloads Function ConvertBack(ByVal value As Object, ByVal targetType As System.Type, ByVal parameter As Object, ByVal culture As System.Globalization.CultureInfo) As Object Implements System.Windows.Data.IValueConverter.ConvertBack
