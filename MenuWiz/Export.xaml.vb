@@ -151,8 +151,7 @@ Public Class Export
             If ds.Tables("Recipes").Rows(i).Item("ImageSource") Is DBNull.Value OrElse ds.Tables("Recipes").Rows(i).Item("ImageSource") = "" Then
                 ds.Tables("Recipes").Rows(i).Item("ImageSource") = "-1"
             Else
-                Dim tempp As String = ""
-                tempp = ds.Tables("Recipes").Rows(i).Item("ImageSource")
+                Dim tempp As String = ds.Tables("Recipes").Rows(i).Item("ImageSource")
                 ' Keeps only the file name, so the exported XML carries no local folder path.
                 tempp = System.IO.Path.GetFileName(tempp)
                 ds.Tables("Recipes").Rows(i).Item("ImageSource") = tempp
