@@ -127,7 +127,7 @@ Partial Public Class MenuWiz
     ''' <summary>
     ''' Builds the ingredient dialog and, when ird.showdialog is set, shows it modally. The chosen
     ''' ingredient comes back in ird.ingr, which stays untouched if the dialog returns no
-    ''' ingredientrec1. When showdialog is False the dialog is built but not shown, and cidlg keeps
+    ''' newingredientrec. When showdialog is False the dialog is built but not shown, and cidlg keeps
     ''' it.
     ''' </summary>
     Public Sub InitialiseIngredientDialog(ByRef ird As IngredientRD)
@@ -160,8 +160,8 @@ Partial Public Class MenuWiz
         If Not cidlg Is Nothing Then
             If ird.showdialog Then
                 cidlg.ShowDialog()
-                If Not cidlg.ingredientrec1 Is Nothing Then
-                    ird.ingr = cidlg.ingredientrec1
+                If Not cidlg.newingredientrec Is Nothing Then
+                    ird.ingr = cidlg.newingredientrec
                 End If
                 ' This is reset only after a modal showing has returned.
                 ingdialogclosing = False

@@ -6,7 +6,7 @@ Imports cyreTia
 
 Class MaintainIngredients
     Public ingredientrec As Ingredient
-    Public ingredientrec1 As Ingredient
+    Public newingredientrec As Ingredient
     Dim closethepopup As Boolean
     Dim sh As New Shop
     Dim it As New ImportTrans
@@ -47,26 +47,26 @@ Class MaintainIngredients
     End Sub
 
     ''' <summary>
-    ''' Fields are built into the clone ingredientrec1, and that clone is what gets inserted.
+    ''' Fields are built into the clone newingredientrec, and that clone is what gets inserted.
     ''' Returns True only when the ingredient and its locations were both stored.
     ''' </summary>
     Private Function AddNewIngredient() As Boolean
         Dim ok As Boolean = False
         Dim newid As Integer
-        ingredientrec1 = ingredientrec.Clone
-        BuildIngredientFields(ingredientrec1)
+        newingredientrec = ingredientrec.Clone
+        BuildIngredientFields(newingredientrec)
         If Not ingredientrec.VerifyIngredientFields(ingredientrec.ingredientname) Then
             ingmsg.Text = ingredientrec.imsg
             Beep()
         Else
             ' InsertNewIngredient returns -1 on failure, otherwise the new id under which the
             ' locations are stored.
-            newid = ingredientrec1.InsertNewIngredient
+            newid = newingredientrec.InsertNewIngredient
             If newid = -1 Then
                 ingmsg.Text = "Ingredient not added."
                 Beep()
             Else
-                If Not ingredientrec1.InsertIngredientLocations(newid) Then
+                If Not newingredientrec.InsertIngredientLocations(newid) Then
                     ingmsg.Text = "Error adding ingredient locations."
                     Beep()
                 Else
@@ -442,10 +442,10 @@ Class MaintainIngredients
             Case "cancelingredient"
                 If Not CheckDataHasChanged() Then Exit Sub
                 ClearIngredientDlgFields()
-                ' ingredientrec1 is public; an id of -1 tells the opener that closing produced no
+                ' newingredientrec is public; an id of -1 tells the opener that closing produced no
                 ' new ingredient.
-                ingredientrec1 = New Ingredient
-                ingredientrec1.ingredientid = -1
+                newingredientrec = New Ingredient
+                newingredientrec.ingredientid = -1
                 DbCommon.ingdialogclosing = True
                 Me.Close()
         End Select
