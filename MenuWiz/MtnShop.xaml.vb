@@ -17,8 +17,6 @@ Partial Public Class MtnShop
     Private cursectionidx As Integer
     Private notomove As Integer
 
-    Public Delegate Sub SampleDelegate()
-
     Sub New()
 
         ' This call is required by the designer.
@@ -42,7 +40,7 @@ Partial Public Class MtnShop
     End Sub
 
     Public Sub onStatusChanged(ByVal sender As Object, ByVal e As EventArgs)
-        Dim dispDelegate As New SampleDelegate(AddressOf RefreshStateInList)
+        Dim dispDelegate As New Action(AddressOf RefreshStateInList)
         ' Only once the row containers exist. Background priority lets layout finish before
         ' RefreshStateInList moves keyboard focus into the selected row.
         If shsections.ItemContainerGenerator.Status = Primitives.GeneratorStatus.ContainersGenerated Then
