@@ -23,7 +23,6 @@ Public Class MtnCategories
     Dim opencats As New List(Of String)    '' open categories
     Dim parentcatname As String
     Dim oldparentcatname As String
-    Dim prevcatname As String
     Dim isnew As Boolean = True
     Dim datahaschanged As Boolean = False
 

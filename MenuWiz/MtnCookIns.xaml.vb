@@ -20,7 +20,6 @@ Partial Public Class MtnCookIns
         Dim length As TimeSpan
     End Structure
 
-    Private bm As mwMenus
     Private ci As CookIns
     Private se As New Settings
 
@@ -40,7 +39,6 @@ Partial Public Class MtnCookIns
     Private gaplist As List(Of GapStruct)
     Private player As New System.Windows.Media.MediaPlayer
     Private currentstep As Integer                          'current step being processed
-    Private stayinstep As Boolean = False
     Private stepspan As TimeSpan                            'time to the start of the step after the current step
     Private checkspan As TimeSpan                           'time until the next checkpoint
     Private endspan As TimeSpan                             'time to the end of the cook

@@ -12,7 +12,6 @@ Imports cyreTia.Recipes
 Public Class MtnRecipes
     Inherits DependencyObject
     Public re As New Recipes
-    Private firstindex As Integer = 0
     Private ratio As Single
     Private insertorupdate As Boolean
 

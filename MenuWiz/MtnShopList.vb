@@ -8,7 +8,6 @@ Imports System.Windows.Controls
 
 Public Class MtnShopList
     Dim collection As ListCollectionView
-    Dim closethepopup As Boolean
 
     Public maningid As Integer
     Dim insertorupdate As Boolean

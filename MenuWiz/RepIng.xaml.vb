@@ -17,8 +17,6 @@ Partial Public Class RepIng
     Private rbi As New RecipeByIngredient
     Private currtick As Boolean = True  'use to toggle tick all/untick all
 
-    Private isrecipesloading As Boolean
-
     Public Sub New()
         InitializeComponent()
 

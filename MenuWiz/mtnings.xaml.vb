@@ -7,7 +7,6 @@ Imports cyreTia
 Class MaintainIngredients
     Public ingredientrec As Ingredient
     Public newingredientrec As Ingredient
-    Dim closethepopup As Boolean
     Dim sh As New Shop
     Dim it As New ImportTrans
     Dim sl As New ShoppingList

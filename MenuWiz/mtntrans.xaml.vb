@@ -8,7 +8,6 @@ Imports cyreTia.DbCommon
 Partial Public Class MtnTrans
 
     Private currtrans As Integer
-    Private importsource As String
 
 
     Private it1 As New cyreTia.ImportTrans.ImportTranslations
