@@ -11,7 +11,6 @@ Partial Public Class Import
 
     Dim tmpptr, htmlptr, endmu As Integer
     Dim tmpstring, tmpstring2 As String
-    Dim htmlend As Integer
     Dim tmpptr2 As Integer
     Dim tmpptr3 As Integer
     Dim importsource As String
@@ -27,7 +26,6 @@ Partial Public Class Import
     Dim totrecipesimported As Integer
     Dim importreport As New List(Of String)
     Dim ingredientrec As New Ingredient
-    Dim webrc As Boolean
     Dim html As String = ""
     Dim it = New ImportTrans
 
@@ -604,7 +602,6 @@ Partial Public Class Import
         mr.InitRecipeFields()
         SetRecipeExpanders()
         BOBuildRecord = False
-        htmlend = html.Length - 1
         mr.re.recipeheader = New Recipes.RecipeHead
 
         If BOBuildHeader() = False Then Exit Function
@@ -877,7 +874,6 @@ Partial Public Class Import
         SetRecipeExpanders()
         BRBuildRecord = False
 
-        htmlend = html.Length - 1
         mr.re.recipeheader = New Recipes.RecipeHead
 
         If BRBuildHeader() = False Then Exit Function
@@ -1134,7 +1130,6 @@ Partial Public Class Import
         SetRecipeExpanders()
         WWBuildRecord = False
 
-        htmlend = html.Length - 1
         mr.re.recipeheader = New Recipes.RecipeHead
 
         If WWBuildHeader() = False Then Exit Function
@@ -1515,8 +1510,6 @@ Partial Public Class Import
     Public Function GetResults() As Boolean
 
         Dim client As WebClient
-        webrc = False
-
         Try
             client = New WebClient()
             client.Proxy = GetEmptyWebProxy()
