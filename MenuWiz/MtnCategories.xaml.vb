@@ -21,7 +21,6 @@ Public Class MtnCategories
     Public categoryindex As Integer = -1
     Public categoryrec As New cyreTia.Recipes.Categories
     Dim opencats As New List(Of String)    '' open categories
-    Dim parentcatname As String
     Dim oldparentcatname As String
     Dim isnew As Boolean = True
     Dim datahaschanged As Boolean = False
@@ -673,7 +672,6 @@ e As System.Windows.Input.KeyboardFocusChangedEventArgs) Handles caname.PreviewL
             caparent.Text = crec.categoriesname
             categoryrec.parent = crec.categoriesid
             categoryrec.parentname = crec.categoriesname
-            parentcatname = categoryrec.parentname
             datahaschanged = True
         End If
 

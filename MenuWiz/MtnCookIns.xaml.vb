@@ -23,7 +23,6 @@ Partial Public Class MtnCookIns
     Private ci As CookIns
     Private se As New Settings
 
-    Private methodhasmoved As Boolean
     Private canstandtime As TimeSpan
     Private nextactivitystart As DateTime
     Private activityindex As Integer
@@ -549,7 +548,6 @@ Partial Public Class MtnCookIns
         ' Merges all recipes into one list, ordered by CompareMethodTimes.
         ci.mealmethods.Sort(New CompareMethodTimes)
 
-        methodhasmoved = False
         AdjustMethods()
         methodgrid.ItemsSource = ci.mealmethods
 SkipSort:
@@ -943,7 +941,6 @@ SkipSort:
         move.servetime = gp.start
         ci.mealmethods.RemoveAt(activityindex)
         ci.mealmethods.Insert(gp.gapmethodid + 1, move)
-        methodhasmoved = True
     End Sub
 #End Region
 
