@@ -21,9 +21,7 @@ Public Class MtnCategories
     Public categoryindex As Integer = -1
     Public categoryrec As New cyreTia.Recipes.Categories
     Dim opencats As New List(Of String)    '' open categories
-    Dim parentcatname As String
     Dim oldparentcatname As String
-    Dim prevcatname As String
     Dim isnew As Boolean = True
     Dim datahaschanged As Boolean = False
 
@@ -146,8 +144,7 @@ Public Class MtnCategories
         ''' </remarks>
         '''	<returns>    True / False</returns>
         '''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''
-        Dim rowcount As Integer = False        ''    Error
-        Dim cnt, ndx As Integer
+        Dim cnt As Integer
         Dim template As mwTemplates
 
         ''  Is category a parent?
@@ -259,8 +256,6 @@ Public Class MtnCategories
 
     Private Sub caname_PreviewLostKeyboardFocus(sender As Object, _
 e As System.Windows.Input.KeyboardFocusChangedEventArgs) Handles caname.PreviewLostKeyboardFocus
-
-        Dim catname As String = Trim(caname.Text)
 
         ' Only an existing category can already have children. For a new one the parent field's
         ' visibility is left as it is.
@@ -666,7 +661,7 @@ e As System.Windows.Input.KeyboardFocusChangedEventArgs) Handles caname.PreviewL
         caname.Focus()
     End Sub
 
-    Private Sub parentame_DropDownClosed(sender As Object, e As System.EventArgs) Handles caparent.DropDownClosed
+    Private Sub caparent_DropDownClosed(sender As Object, e As System.EventArgs) Handles caparent.DropDownClosed
 
         Dim crec As Recipes.Categories
 
@@ -677,7 +672,6 @@ e As System.Windows.Input.KeyboardFocusChangedEventArgs) Handles caname.PreviewL
             caparent.Text = crec.categoriesname
             categoryrec.parent = crec.categoriesid
             categoryrec.parentname = crec.categoriesname
-            parentcatname = categoryrec.parentname
             datahaschanged = True
         End If
 
@@ -722,7 +716,7 @@ e As System.Windows.Input.KeyboardFocusChangedEventArgs) Handles caname.PreviewL
 
 #Region "Input Control"
 
-    Private Sub Window_KeyUp(sender As Object, _
+    Private Sub Window_KeyDown(sender As Object, _
     e As System.Windows.Input.KeyEventArgs) Handles Me.KeyDown
         ''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''''
         '''	<summary>
@@ -860,7 +854,7 @@ e As System.Windows.Input.KeyboardFocusChangedEventArgs) Handles caname.PreviewL
 
         If catrec Is Nothing = False Then
             ' A selected item only replaces the parent when the category already has one. A
-            ' top-level category gets a parent only through parentame_DropDownClosed.
+            ' top-level category gets a parent only through caparent_DropDownClosed.
             If categoryrec.parent <> -1 Then
                 categoryrec.parent = catrec.categoriesid
                 categoryrec.parentname = catrec.categoriesname

@@ -20,11 +20,9 @@ Partial Public Class MtnCookIns
         Dim length As TimeSpan
     End Structure
 
-    Private bm As mwMenus
     Private ci As CookIns
     Private se As New Settings
 
-    Private methodhasmoved As Boolean
     Private canstandtime As TimeSpan
     Private nextactivitystart As DateTime
     Private activityindex As Integer
@@ -40,7 +38,6 @@ Partial Public Class MtnCookIns
     Private gaplist As List(Of GapStruct)
     Private player As New System.Windows.Media.MediaPlayer
     Private currentstep As Integer                          'current step being processed
-    Private stayinstep As Boolean = False
     Private stepspan As TimeSpan                            'time to the start of the step after the current step
     Private checkspan As TimeSpan                           'time until the next checkpoint
     Private endspan As TimeSpan                             'time to the end of the cook
@@ -255,7 +252,6 @@ Partial Public Class MtnCookIns
     End Sub
 
     Private Function CheckSequence() As Boolean
-        Dim result As Boolean = False
         For idx As Integer = 0 To ci.mealmethods.Count - 2
             ' Equal times are allowed. Only a later step timed before an earlier one stops the
             ' start.
@@ -552,7 +548,6 @@ Partial Public Class MtnCookIns
         ' Merges all recipes into one list, ordered by CompareMethodTimes.
         ci.mealmethods.Sort(New CompareMethodTimes)
 
-        methodhasmoved = False
         AdjustMethods()
         methodgrid.ItemsSource = ci.mealmethods
 SkipSort:
@@ -685,7 +680,6 @@ SkipSort:
     End Function
 
     Private Function VerifyFields() As Boolean
-        Dim checktime As DateTime
         Dim result As Boolean = False
 
         If Not VerifyNoServed() Then Return result
@@ -694,7 +688,6 @@ SkipSort:
         Try
             idx = 0
             For Each el As MealRecipeMethod In ci.mealmethods
-                checktime = el.servetime
                 With el
                     ' Rebuilding from the components drops fractions of a second. An unreadable
                     ' time lands in the Catch.
@@ -948,7 +941,6 @@ SkipSort:
         move.servetime = gp.start
         ci.mealmethods.RemoveAt(activityindex)
         ci.mealmethods.Insert(gp.gapmethodid + 1, move)
-        methodhasmoved = True
     End Sub
 #End Region
 

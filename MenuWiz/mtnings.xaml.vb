@@ -6,8 +6,7 @@ Imports cyreTia
 
 Class MaintainIngredients
     Public ingredientrec As Ingredient
-    Public ingredientrec1 As Ingredient
-    Dim closethepopup As Boolean
+    Public newingredientrec As Ingredient
     Dim sh As New Shop
     Dim it As New ImportTrans
     Dim sl As New ShoppingList
@@ -47,26 +46,26 @@ Class MaintainIngredients
     End Sub
 
     ''' <summary>
-    ''' Fields are built into the clone ingredientrec1, and that clone is what gets inserted.
+    ''' Fields are built into the clone newingredientrec, and that clone is what gets inserted.
     ''' Returns True only when the ingredient and its locations were both stored.
     ''' </summary>
     Private Function AddNewIngredient() As Boolean
         Dim ok As Boolean = False
         Dim newid As Integer
-        ingredientrec1 = ingredientrec.Clone
-        BuildIngredientFields(ingredientrec1)
+        newingredientrec = ingredientrec.Clone
+        BuildIngredientFields(newingredientrec)
         If Not ingredientrec.VerifyIngredientFields(ingredientrec.ingredientname) Then
             ingmsg.Text = ingredientrec.imsg
             Beep()
         Else
             ' InsertNewIngredient returns -1 on failure, otherwise the new id under which the
             ' locations are stored.
-            newid = ingredientrec1.InsertNewIngredient
+            newid = newingredientrec.InsertNewIngredient
             If newid = -1 Then
                 ingmsg.Text = "Ingredient not added."
                 Beep()
             Else
-                If Not ingredientrec1.InsertIngredientLocations(newid) Then
+                If Not newingredientrec.InsertIngredientLocations(newid) Then
                     ingmsg.Text = "Error adding ingredient locations."
                     Beep()
                 Else
@@ -134,11 +133,10 @@ Class MaintainIngredients
                         Return ok
                     End If
                     Dim wkindx As Integer = 0
-                    Dim wkingrec As New Ingredient
+                    Dim wkingrec As Ingredient
                     ' Keeps the shared Ingredient.ingredientlist in step by swapping in the
                     ' updated record with the same id.
                     For wkindx = 0 To Ingredient.ingredientlist.Count - 1
-                        wkingrec = New Ingredient
                         wkingrec = Ingredient.ingredientlist(wkindx)
                         If ingredientrec.ingredientid = wkingrec.ingredientid Then
                             Ingredient.ingredientlist(wkindx) = ingredientrec
@@ -235,7 +233,6 @@ Class MaintainIngredients
 
     Private Function DisplayIngredient() As Boolean
         Dim ok As Boolean = False
-        Dim indx As Integer = 0
         ' Setting Nothing first makes the bindings re-read even when the same record is assigned
         ' again.
         Grid1.DataContext = Nothing
@@ -444,10 +441,10 @@ Class MaintainIngredients
             Case "cancelingredient"
                 If Not CheckDataHasChanged() Then Exit Sub
                 ClearIngredientDlgFields()
-                ' ingredientrec1 is public; an id of -1 tells the opener that closing produced no
+                ' newingredientrec is public; an id of -1 tells the opener that closing produced no
                 ' new ingredient.
-                ingredientrec1 = New Ingredient
-                ingredientrec1.ingredientid = -1
+                newingredientrec = New Ingredient
+                newingredientrec.ingredientid = -1
                 DbCommon.ingdialogclosing = True
                 Me.Close()
         End Select
@@ -529,7 +526,7 @@ Class MaintainIngredients
     ''' Any key pressed without Ctrl as the only modifier, including Tab or arrows, marks the data
     ''' as changed. Ctrl shortcuts such as copy do not.
     ''' </summary>
-    Private Sub Window_KeyUp(sender As Object, e As KeyEventArgs) Handles Me.KeyDown
+    Private Sub Window_KeyDown(sender As Object, e As KeyEventArgs) Handles Me.KeyDown
         If System.Windows.Input.Keyboard.Modifiers <> ModifierKeys.Control Then
             datahaschanged = True
         End If

@@ -6,7 +6,6 @@ Imports System.Windows.Input
 Public Class mwCommands
   Private Shared recipedisplay As RoutedUICommand
   Private Shared recipefind As RoutedUICommand
-  Private Shared recipemenu As RoutedUICommand
   Private Shared recipeexport As RoutedUICommand
   Private Shared recipeimport As RoutedUICommand
   Private Shared itemsave As RoutedUICommand
@@ -19,14 +18,10 @@ Public Class mwCommands
   Private Shared categoryopen As RoutedUICommand
   Private Shared measurementunitopen As RoutedUICommand
   Private Shared storeopen As RoutedUICommand
-  Private Shared mealdisplay As RoutedUICommand
+  Private Shared recipebulk As RoutedUICommand
   Private Shared settingsopen As RoutedUICommand
   Private Shared translateopen As RoutedUICommand
-  ''' <summary>
-  ''' Typed as RoutedCommand although it is assigned a RoutedUICommand; the getter below casts it
-  ''' back.
-  ''' </summary>
-  Private Shared repingopen As RoutedCommand
+  Private Shared repingopen As RoutedUICommand
 
   ''' <summary>
   ''' Runs before the first shared property is read, so none of the getters below returns Nothing.
@@ -54,8 +49,7 @@ Public Class mwCommands
     categoryopen = New RoutedUICommand("OpenCategory", "OpenCategory", GetType(mwCommands))
     measurementunitopen = New RoutedUICommand("OpenMeasurementUnit", "OpenMeasurementUnit", GetType(mwCommands))
     storeopen = New RoutedUICommand("OpenStore", "OpenStore", GetType(mwCommands))
-    ' Backs the BulkRecipe property despite the field name.
-    mealdisplay = New RoutedUICommand("BulkRecipe", "BulkRecipe", GetType(mwCommands))
+    recipebulk = New RoutedUICommand("BulkRecipe", "BulkRecipe", GetType(mwCommands))
     settingsopen = New RoutedUICommand("OpenSettings", "OpenSettings", GetType(mwCommands))
     translateopen = New RoutedUICommand("OpenTranslate", "OpenTranslate", GetType(mwCommands))
     ' Its Name is OpenRepIng, matching the property, while its text is OpenReIng.
@@ -149,7 +143,7 @@ Public Class mwCommands
 
   Public Shared ReadOnly Property BulkRecipe() As RoutedUICommand
     Get
-      Return mealdisplay
+      Return recipebulk
     End Get
   End Property
 
@@ -167,9 +161,7 @@ Public Class mwCommands
 
   Public Shared ReadOnly Property OpenRepIng() As RoutedUICommand
     Get
-      ' DirectCast succeeds because the shared constructor stores a RoutedUICommand; assigning a
-      ' plain RoutedCommand would make this throw InvalidCastException.
-      Return DirectCast(repingopen, RoutedUICommand)
+      Return repingopen
     End Get
   End Property
 

@@ -99,11 +99,10 @@ Partial Public Class MenuWiz
             Me.CommandBindings.Add(openrepingbinding)
             Me.Focus()
         Catch exc As Exception
-            Dim errmsg As String = exc.Message.ToString
             ' The window is not whole, so the start stops (Application_Startup reads baderror).
             Application.baderror = True
             Beep()
-            MsgBox(errmsg, MsgBoxStyle.OkOnly, "Critical Error")
+            MsgBox(exc.Message, MsgBoxStyle.OkOnly, "Critical Error")
         End Try
     End Sub
     Private Sub Window_Closed(sender As Object, e As EventArgs) Handles Me.Closed
@@ -128,7 +127,7 @@ Partial Public Class MenuWiz
     ''' <summary>
     ''' Builds the ingredient dialog and, when ird.showdialog is set, shows it modally. The chosen
     ''' ingredient comes back in ird.ingr, which stays untouched if the dialog returns no
-    ''' ingredientrec1. When showdialog is False the dialog is built but not shown, and cidlg keeps
+    ''' newingredientrec. When showdialog is False the dialog is built but not shown, and cidlg keeps
     ''' it.
     ''' </summary>
     Public Sub InitialiseIngredientDialog(ByRef ird As IngredientRD)
@@ -161,8 +160,8 @@ Partial Public Class MenuWiz
         If Not cidlg Is Nothing Then
             If ird.showdialog Then
                 cidlg.ShowDialog()
-                If Not cidlg.ingredientrec1 Is Nothing Then
-                    ird.ingr = cidlg.ingredientrec1
+                If Not cidlg.newingredientrec Is Nothing Then
+                    ird.ingr = cidlg.newingredientrec
                 End If
                 ' This is reset only after a modal showing has returned.
                 ingdialogclosing = False
@@ -238,7 +237,7 @@ Partial Public Class MenuWiz
         mw.messages.Text = ""
         If datahaschanged Then
             If MsgBox("You have unsaved data. Do you want to save?", MsgBoxStyle.YesNo, "Data was changed") = MsgBoxResult.Yes Then
-                If Not OpenMWObject(3) Then e.Cancel = True
+                If Not OpenMWObject(functiontype.fsave) Then e.Cancel = True
             End If
         End If
     End Sub
@@ -246,22 +245,21 @@ Partial Public Class MenuWiz
         Dim tvi As TreeViewItem = tvcategories.SelectedItem
         mr.AddCategory(tvi)
     End Sub
-    Private insertinprogress As Boolean = False
     Private Sub Window_Loaded(sender As System.Object, e As System.Windows.RoutedEventArgs) Handles Me.Loaded
         ' Result 2 means a database error and 1 an upgrade error. Result 0 stops without a
         ' message. Any other value continues startup. Setting baderror also makes Closing and
         ' Closed skip saving.
         Dim result As Integer = InitMenuWiz()
         Select Case result
-            Case 2 'db error
+            Case initrc.dberror 'db error
                 Application.baderror = True
                 Beep()
                 MsgBox("Database Error. MenuWiz cannot continue.", MsgBoxStyle.OkOnly, "Critical Error")
                 Exit Sub
-            Case 0
+            Case initrc.migratecancelled
                 Application.baderror = True
                 Exit Sub
-            Case 1 ' Upgrade error
+            Case initrc.migratefailed ' Upgrade error
                 Application.baderror = True
                 Beep()
                 MsgBox("Upgrade failed.  Please restore your database and revert to old MenuWiz version", MsgBoxStyle.OkOnly, "Critical Error")
@@ -342,13 +340,13 @@ Partial Public Class MenuWiz
         e.CanExecute = True
     End Sub
     Private Sub SaveItem_Executed(sender As Object, e As System.Windows.Input.ExecutedRoutedEventArgs)
-        OpenMWObject(3)
+        OpenMWObject(functiontype.fsave)
     End Sub
     Private Sub CloseItem_Executed(sender As Object, e As System.Windows.Input.ExecutedRoutedEventArgs)
-        OpenMWObject(4)
+        OpenMWObject(functiontype.fclose)
     End Sub
     Private Sub ImageItem_Executed(sender As Object, e As System.Windows.Input.ExecutedRoutedEventArgs)
-        OpenMWObject(5)
+        OpenMWObject(functiontype.fimage)
     End Sub
     Private Sub HelpItem_Executed(sender As Object, e As System.Windows.Input.ExecutedRoutedEventArgs)
         Dim functionname As String = currentfunctionname
@@ -464,13 +462,12 @@ Partial Public Class MenuWiz
         Next
     End Sub
     Private Sub templateitems_SelectionChanged(sender As Object, e As System.Windows.RoutedPropertyChangedEventArgs(Of Object)) Handles templateitems.SelectionChanged
-        Dim gllist As RibbonGallery = e.OriginalSource
         Dim template As mwTemplates = templateitems.SelectedItem
         If Not template Is Nothing Then
             ' An open body is closed first. If OpenMWObject(4) returns False, the template is not
             ' read and the selection is left as it was.
             If appbodyopen = True Then
-                If Not OpenMWObject(4) Then
+                If Not OpenMWObject(functiontype.fclose) Then
                     Exit Sub
                 End If
             End If

@@ -28,15 +28,15 @@ Partial Public Class MenuWiz
             currentitemname = tm.itemname
         End If
 
-        Select Case CType(sender, MenuItem).Name
+        Select Case m.Name
             ' These three options do not change anything yet. They record the chosen option and
             ' open the recipe menu, and the add or replace happens later in rCatContext_Click when
             ' a recipe is picked. A copy function of 1 marks the action as targeting templates.
             Case "addaftermeal", "addafteritem", "replaceitem"
                 copyoption = m.Name
-                currentcopyfunction = 1
+                currentcopyfunction = currentcopy.template
                 Home.IsSelected = True
-                CType(Me.rmenu, Ribbon.RibbonMenuButton).IsDropDownOpen = True
+                rmenu.IsDropDownOpen = True
                 datahaschanged = True
             Case "deletedaymeals"
                 mt.DeleteDayMeals()
@@ -65,21 +65,21 @@ Partial Public Class MenuWiz
         If appbodyopen = True Then
             ' While an object body is open, the new template is shown only if OpenMWObject(4)
             ' returns True.
-            If OpenMWObject(4) = False Then Exit Sub
+            If OpenMWObject(functiontype.fclose) = False Then Exit Sub
         End If
         mt.DisplayNewTemplate()
     End Sub
 
     Private Sub rmenutemplate_MouseDoubleClick(ByVal sender As Object, ByVal e As System.Windows.Input.MouseButtonEventArgs) Handles rmenutemplate.MouseDoubleClick
         If appbodyopen = True Then
-            If OpenMWObject(4) = False Then Exit Sub
+            If OpenMWObject(functiontype.fclose) = False Then Exit Sub
         End If
         mt.DisplayNewTemplate()
     End Sub
     Private Sub rmenutemplatecontext_Click(ByVal sender As Object, ByVal e As System.Windows.RoutedEventArgs)
         ' The drop-down is closed before the delete so the template list is not left open on an
         ' entry being removed.
-        CType(Me.rmenutemplate, Ribbon.RibbonMenuButton).IsDropDownOpen = False
+        rmenutemplate.IsDropDownOpen = False
         mt.DeleteSelectedTemplate()
     End Sub
 #End Region
@@ -97,11 +97,10 @@ Partial Public Class MenuWiz
     End Sub
 
     Private Sub menucatcontext_Click(ByVal sender As Object, ByVal e As System.Windows.RoutedEventArgs)
-        Dim cm As MenuItem
-        cm = CType(sender, MenuItem)
+        Dim cm As MenuItem = sender
         ' The drop-down is closed first so the menu list is not left open over the action that
         ' follows.
-        CType(Me.rmenumenu, Ribbon.RibbonMenuButton).IsDropDownOpen = False
+        rmenumenu.IsDropDownOpen = False
 
 
         Dim pdlg As PrintDlg
@@ -110,7 +109,7 @@ Partial Public Class MenuWiz
             Case "menudelete"
                 mb.DeleteSelectedMenu()
             Case "menuprint"
-                printcandidate = 0
+                printcandidate = printenum.menu
                 pdlg = New PrintDlg()
                 With pdlg
                     .Owner = mw
@@ -138,15 +137,15 @@ Partial Public Class MenuWiz
                 Home.IsSelected = True
                 ' A copy function of 2 marks the pending add or replace as targeting the built
                 ' menu, not a template.
-                currentcopyfunction = 2
-                CType(rmenu, Ribbon.RibbonMenuButton).IsDropDownOpen = True
+                currentcopyfunction = currentcopy.menu
+                rmenu.IsDropDownOpen = True
                 datahaschanged = True
             Case "creplacefromsource"
                 ' The row's category becomes the current item, and AddSelectedItem(1, 0) replaces
                 ' the row from it. These are the same arguments as the "catreplacemenuitem"
                 ' choice.
                 currentitemid = mb.bm.MenuViewlist(origpos).categoryid
-                mb.AddSelectedItem(1, 0)
+                mb.AddSelectedItem(itmtype.category, addoption.replace)
             Case "cdeleterecipe", "cdeletemealtype"
                 mb.DeleteSelectedItem()
                 datahaschanged = True
@@ -154,7 +153,7 @@ Partial Public Class MenuWiz
                 DisplayRecipe(mb.bm.MenuViewlist(origpos).itemid)
             Case "cmethods"
                 ' A meal row carries its meal id only once the menu is saved.
-                If datahaschanged AndAlso Not OpenMWObject(3) Then Exit Sub
+                If datahaschanged AndAlso Not OpenMWObject(functiontype.fsave) Then Exit Sub
                 Dim dt As Date = mb.FindItemDate(origpos)
                 mmdlg = New MtnCookIns(mb.bm.MenuViewlist(origpos).itemid, mb.bm.MenuViewlist(origpos).itemname, mb.bm.numberofpeople, dt)
                 With mmdlg
@@ -200,11 +199,10 @@ Partial Public Class MenuWiz
     End Sub
 
     Private Sub menuitems_SelectionChanged(sender As Object, e As System.Windows.RoutedPropertyChangedEventArgs(Of Object)) Handles menuitems.SelectionChanged
-        Dim cg As Ribbon.RibbonGallery = CType(e.OriginalSource, Ribbon.RibbonGallery)
         Dim m As mwMenus = CType(Me.menuitems.SelectedItem, mwMenus)
         If m IsNot Nothing Then
             If appbodyopen = True Then
-                If OpenMWObject(4) = False Then Exit Sub
+                If OpenMWObject(functiontype.fclose) = False Then Exit Sub
             End If
             mb.ReadSelectedMenu(m)
         End If
@@ -248,8 +246,7 @@ Partial Public Class MenuWiz
                         ' A row with category -1 has no source category, so "replace from source"
                         ' stays hidden for it.
                         If ctv <> -1 Then 'if a recipe then enable replace from source
-                            Dim cat As New cyreTia.Recipes.Categories
-                            cat = mc.FindCategory(ctv)
+                            Dim cat As cyreTia.Recipes.Categories = mc.FindCategory(ctv)
                             Dim mnutitle As String = cat.categoriesname
                             If cat.parent <> -1 Then
                                 ' A subcategory is shown with its parent, for example "Replace
@@ -574,22 +571,21 @@ Partial Public Class MenuWiz
     Public Sub rCatContext_Click(ByVal sender As Object, ByVal e As System.Windows.RoutedEventArgs)
         'Called when a choice was made in context menu
         'Name is the name of the called popup item from context menu
-        If currentcopyfunction = 0 Then
+        If currentcopyfunction = currentcopy.none Then
             Exit Sub 'do nothing if nothing selected
         End If
         Dim mnuname As String = CType(sender, MenuItem).Name
-        Dim tx As Ribbon.RibbonMenuButton = Me.rmenu
-        tx.IsDropDownOpen = False
+        rmenu.IsDropDownOpen = False
 
         Select Case mnuname
             Case "catreplacemenuitem"
                 ' The second argument selects the placement: 0 replaces, 1 inserts before, and 2
                 ' inserts after.
-                mb.AddSelectedItem(1, 0)
+                mb.AddSelectedItem(itmtype.category, addoption.replace)
             Case "catbeforemenuitem"
-                mb.AddSelectedItem(1, 1)
+                mb.AddSelectedItem(itmtype.category, addoption.before)
             Case "cataftermenuitem"
-                mb.AddSelectedItem(1, 2)
+                mb.AddSelectedItem(itmtype.category, addoption.after)
         End Select
 
     End Sub

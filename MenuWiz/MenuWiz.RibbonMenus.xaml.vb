@@ -10,7 +10,6 @@ Partial Public Class MenuWiz
 
     Public Sub rCatContext_Opening(sender As Object, e As RoutedEventArgs)
         Dim ctx As ContextMenu
-        Dim n As String = CType(sender, MenuItem).Name
         ctx = CType(GlobalData.mw.FindResource("rCatContextMenu"), ContextMenu)
         Dim coll As Object, mi As MenuItem
         Dim p As Integer
@@ -28,7 +27,7 @@ Partial Public Class MenuWiz
                 If p <> -1 Then
                     ' Only rows at listlevel 2 can be replace, before or after targets. A selected
                     ' row at any other level counts as no selection.
-                    If GlobalData.mb.bm.MenuViewlist.Item(p).listlevel <> 2 Then p = -1
+                    If GlobalData.mb.bm.MenuViewlist.Item(p).listlevel <> mwMenus.levelno.lvlrecipe Then p = -1
                 End If
                 For Each mi In ctx.Items
                     If p <> -1 Then
@@ -50,15 +49,14 @@ Partial Public Class MenuWiz
     Public Sub rmenu_Click(sender As Object, e As RoutedEventArgs)
 
         messages.Text = ""
-        Dim rmn As RibbonMenuItem, s As String, d As RibbonGalleryItem
-        Dim rc As RecipeNames
+        Dim rmn As RibbonMenuItem, s As String
 
         s = sender.GetType.Name
         ' An active copy function turns this click into a cancel. The flag is reset and nothing
         ' opens. With no copy active, only clicks raised by a RibbonMenuItem go on; clicks from
         ' the split button itself are ignored.
-        If GlobalData.currentcopyfunction <> 0 Then
-            GlobalData.currentcopyfunction = 0
+        If GlobalData.currentcopyfunction <> currentcopy.none Then
+            GlobalData.currentcopyfunction = currentcopy.none
             Return
         Else
             If s <> "RibbonMenuItem" Then
@@ -70,12 +68,11 @@ Partial Public Class MenuWiz
         If GlobalData.appbodyopen Then
             ' While an item is open in the app body, OpenMWObject(4) must return True before
             ' anything else is loaded. False abandons the click.
-            If Not GlobalCode.OpenMWObject(4) Then Return
+            If Not GlobalCode.OpenMWObject(functiontype.fclose) Then Return
         End If
         ' A Tag of 0 or less marks the placeholder entry shown when there are no recipes. A
         ' positive Tag is the recipe id.
         If rmn.Tag > 0 Then
-            rc = New RecipeNames
             ' The fresh header gets its id and name before ReadRecipe is called.
             GlobalData.mr.re.recipeheader = New cyreTia.Recipes.RecipeHead
             GlobalData.mr.re.recipeheader.recipeid = rmn.Tag
@@ -96,7 +93,7 @@ Partial Public Class MenuWiz
         Select Case cn
             Case "nrecipe"
                 If GlobalData.appbodyopen Then
-                    If Not GlobalCode.OpenMWObject(4) Then Return
+                    If Not GlobalCode.OpenMWObject(functiontype.fclose) Then Return
                 End If
                 GlobalData.mr.InitRecipeFields()
         End Select
@@ -106,20 +103,20 @@ Partial Public Class MenuWiz
     ''' Closing the recipe dropdown cancels any copy that is still pending.
     ''' </summary>
     Private Sub rmenu_DropDownClosed(sender As Object, e As EventArgs) Handles rmenu.DropDownClosed
-        GlobalData.currentcopyfunction = 0
+        GlobalData.currentcopyfunction = currentcopy.none
     End Sub
 
     Private Sub rmenumenu_MouseDoubleClick(sender As Object, e As System.Windows.Input.MouseButtonEventArgs) Handles rmenumenu.MouseDoubleClick
 
         If GlobalData.appbodyopen Then
-            If Not GlobalCode.OpenMWObject(4) Then Return
+            If Not GlobalCode.OpenMWObject(functiontype.fclose) Then Return
         End If
         GlobalData.mb.DisplayNewMenu()
 
     End Sub
     Private Sub rmenu_MouseDoubleClick(sender As Object, e As System.Windows.Input.MouseButtonEventArgs) Handles rmenu.MouseDoubleClick
         If GlobalData.appbodyopen Then
-            If Not GlobalCode.OpenMWObject(4) Then Return
+            If Not GlobalCode.OpenMWObject(functiontype.fclose) Then Return
         End If
         GlobalData.mr.InitRecipeFields()
     End Sub
@@ -142,45 +139,45 @@ Partial Public Class MenuWiz
         ' The item's image is compared by reference: the catbmi image marks a category (btype 1),
         ' anything else a recipe (btype 0).
         If b.ImageSource Is catbmi Then
-            btype = 1
+            btype = itmtype.category
         Else
-            btype = 0
+            btype = itmtype.recipe
         End If
         ' Copy function 1 copies into a template and 2 copies into a menu. Either branch resets
         ' the function to 0, closes the dropdown and marks the event handled. With any other value
         ' the click is left alone, so the dropdown stays open.
         Select Case currentcopyfunction
-            Case 1      'template handling
+            Case currentcopy.template      'template handling
                 Select Case copyoption
                     Case "addaftermeal", "addafteritem"
                         ' The second argument gives the position: 2 adds after the selection and 0
                         ' replaces it. This matches the replace/before/after codes 0/1/2 used in
                         ' rRecipe_Click.
-                        GlobalData.mt.AddSelectedDish(btype, 2)
+                        GlobalData.mt.AddSelectedDish(btype, addoption.after)
                     Case "replaceitem"
-                        GlobalData.mt.AddSelectedDish(btype, 0)
+                        GlobalData.mt.AddSelectedDish(btype, addoption.replace)
                 End Select
-                currentcopyfunction = 0
-                CType(rmenu, RibbonMenuButton).IsDropDownOpen = False
+                currentcopyfunction = currentcopy.none
+                rmenu.IsDropDownOpen = False
                 e.Handled = True
-            Case 2      'menu handling
+            Case currentcopy.menu      'menu handling
                 Select Case copyoption
                     Case "caddrecipe"
                         ' The first argument passed on is the same 0/1 value as btype.
-                        If btype = 0 Then
-                            GlobalData.mb.AddSelectedItem(0, 2)
+                        If btype = itmtype.recipe Then
+                            GlobalData.mb.AddSelectedItem(itmtype.recipe, addoption.after)
                         Else
-                            GlobalData.mb.AddSelectedItem(1, 2)
+                            GlobalData.mb.AddSelectedItem(itmtype.category, addoption.after)
                         End If
                     Case "creplacerecipe"
-                        If btype = 0 Then
-                            GlobalData.mb.AddSelectedItem(0, 0)
+                        If btype = itmtype.recipe Then
+                            GlobalData.mb.AddSelectedItem(itmtype.recipe, addoption.replace)
                         Else
-                            GlobalData.mb.AddSelectedItem(1, 0)
+                            GlobalData.mb.AddSelectedItem(itmtype.category, addoption.replace)
                         End If
                 End Select
-                currentcopyfunction = 0
-                CType(rmenu, RibbonMenuButton).IsDropDownOpen = False
+                currentcopyfunction = currentcopy.none
+                rmenu.IsDropDownOpen = False
                 e.Handled = True
         End Select
 
@@ -188,7 +185,7 @@ Partial Public Class MenuWiz
     Private Sub rmmenu_Click(sender As Object, e As RoutedEventArgs)
 
         If GlobalData.appbodyopen Then
-            If Not GlobalCode.OpenMWObject(4) Then Return
+            If Not GlobalCode.OpenMWObject(functiontype.fclose) Then Return
         End If
         GlobalData.mb.DisplayNewMenu()
 
@@ -197,11 +194,10 @@ Partial Public Class MenuWiz
     Public Sub rRecipe_Click(sender As Object, e As RoutedEventArgs)
 
         Dim cn As String, reportwin As PrintDlg
-        Dim rmn As RibbonMenuItem, s As String, d As RibbonGalleryItem
 
         cn = CType(sender, MenuItem).Name
         ' The dropdown is closed before the chosen action runs.
-        CType(rmenu, RibbonMenuButton).IsDropDownOpen = False
+        rmenu.IsDropDownOpen = False
         Select Case cn
             Case "delrecipe"        'delete selected recipe
                 GlobalData.mr.DeleteSelectedRecipe()
@@ -210,15 +206,15 @@ Partial Public Class MenuWiz
             Case "printrecipe"      'print selected recipe
                 ' printcandidate tells PrintDlg what to print: 2 recipe, 3 shopping list, 5
                 ' cooking instructions. It is set before the dialog is constructed.
-                GlobalData.printcandidate = 2
+                GlobalData.printcandidate = printenum.recipe
                 reportwin = New PrintDlg With {.Owner = GlobalData.mw, .ShowInTaskbar = False, .WindowStyle = System.Windows.WindowStyle.SingleBorderWindow}
             ' The second argument gives the position: 0 replace, 1 before, 2 after.
             Case "recreplacemenuitem"
-                GlobalData.mb.AddSelectedItem(0, 0)
+                GlobalData.mb.AddSelectedItem(itmtype.recipe, addoption.replace)
             Case "recbeforemenuitem"
-                GlobalData.mb.AddSelectedItem(0, 1)
+                GlobalData.mb.AddSelectedItem(itmtype.recipe, addoption.before)
             Case "recaftermenuitem"
-                GlobalData.mb.AddSelectedItem(0, 2)
+                GlobalData.mb.AddSelectedItem(itmtype.recipe, addoption.after)
             Case "exportrecipe"
                 GlobalData.ex.AddRecipe()
         End Select
@@ -328,7 +324,7 @@ Partial Public Class MenuWiz
     Private Sub slcontext_Click(sender As Object, e As RoutedEventArgs)
 
         If GlobalData.appbodyopen Then
-            If Not GlobalCode.OpenMWObject(4) Then Return
+            If Not GlobalCode.OpenMWObject(functiontype.fclose) Then Return
         End If
         GlobalData.sl.DisplayNewShopList()
 
@@ -350,7 +346,7 @@ Partial Public Class MenuWiz
 
     Private Sub rslist_MouseDoubleClick(sender As Object, e As System.Windows.Input.MouseButtonEventArgs) Handles rslist.MouseDoubleClick
         If GlobalData.appbodyopen Then
-            If Not GlobalCode.OpenMWObject(4) Then Return
+            If Not GlobalCode.OpenMWObject(functiontype.fclose) Then Return
         End If
         GlobalData.sl.DisplayNewShopList()
 
@@ -360,12 +356,12 @@ Partial Public Class MenuWiz
         Dim cn As String, reportwin As PrintDlg
 
         cn = CType(sender, MenuItem).Name
-        CType(rslist, RibbonMenuButton).IsDropDownOpen = False
+        rslist.IsDropDownOpen = False
         Select Case cn
             Case "sldelete"     'delete selected shopping list
                 GlobalData.sl.DeleteSelectedShoppingList()
             Case "slprint"
-                GlobalData.printcandidate = 3
+                GlobalData.printcandidate = printenum.shoppinglist
                 reportwin = New PrintDlg With {.Owner = GlobalData.mw, .ShowInTaskbar = False, .WindowStyle = System.Windows.WindowStyle.SingleBorderWindow}
         End Select
 
@@ -393,11 +389,10 @@ Partial Public Class MenuWiz
 
     End Sub
     Private Sub slistitems_SelectionChanged(ByVal sender As Object, ByVal e As System.Windows.RoutedPropertyChangedEventArgs(Of Object)) Handles slistitems.SelectionChanged
-        Dim tx As RibbonGallery = CType(e.OriginalSource, RibbonGallery)
         Dim shl As ShoppingList = CType(slistitems.SelectedItem, ShoppingList)
         If shl IsNot Nothing Then
             If GlobalData.appbodyopen Then
-                If Not GlobalCode.OpenMWObject(4) Then Return
+                If Not GlobalCode.OpenMWObject(functiontype.fclose) Then Return
             End If
             GlobalData.sl.ReadSelectedSList(shl)
         End If
@@ -430,12 +425,12 @@ Partial Public Class MenuWiz
         Dim cn As String, reportwin As PrintDlg
 
         cn = CType(sender, MenuItem).Name
-        CType(rcinstr, RibbonMenuButton).IsDropDownOpen = False
+        rcinstr.IsDropDownOpen = False
         Select Case cn
             Case "cidelete"     'delete selected cooking instructions
                 GlobalCode.DeleteSelectedCi()
             Case "ciprint"
-                GlobalData.printcandidate = 5
+                GlobalData.printcandidate = printenum.cookinginstructions
                 reportwin = New PrintDlg With {.Owner = GlobalData.mw, .ShowInTaskbar = False, .WindowStyle = System.Windows.WindowStyle.SingleBorderWindow}
         End Select
 
@@ -461,7 +456,6 @@ Partial Public Class MenuWiz
     End Sub
 
     Private Sub rcitems_SelectionChanged(ByVal sender As Object, ByVal e As System.Windows.RoutedPropertyChangedEventArgs(Of Object)) Handles rcitems.SelectionChanged
-        Dim tx As RibbonGallery = CType(e.OriginalSource, RibbonGallery)
         Dim ci As CiHeader = CType(rcitems.SelectedItem, CiHeader)
         If ci IsNot Nothing Then
             GlobalData.mmdlg = New MtnCookIns(ci.cimenumealid, ci.cimealname, ci.cinoserved, ci.cimealdate)
