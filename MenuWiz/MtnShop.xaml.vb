@@ -70,7 +70,7 @@ Partial Public Class MtnShop
 
         ' An aisle moves with its sections, so it can only move when there is an aisle block to
         ' swap with on that side.
-        If sh.storesectionslist(cursectionidx).rectype = 0 Then
+        If sh.storesectionslist(cursectionidx).rectype = storerectype.isle Then
             CountSectionsInAisle()
             If FindNextAisle() = -1 Then
                 sectiondown.IsEnabled = False
@@ -256,7 +256,7 @@ Partial Public Class MtnShop
         ' check for duplicate isle name
         For i = 0 To sh.storesectionslist.Count - 2
             For ii = i + 1 To sh.storesectionslist.Count - 1
-                If sh.storesectionslist(i).rectype = 0 And sh.storesectionslist(ii).rectype = 0 Then
+                If sh.storesectionslist(i).rectype = storerectype.isle And sh.storesectionslist(ii).rectype = storerectype.isle Then
                     If sh.storesectionslist(i).storeislename = sh.storesectionslist(ii).storeislename Then
                         If sh.storesectionslist(i).storeislename <> "" Then
                             shmsg.Text = "Duplicate isle name " & sh.storesectionslist(ii).storeislename & ".  Save cancelled."
@@ -271,7 +271,7 @@ Partial Public Class MtnShop
         ' check for duplicate section name
         For i = 0 To sh.storesectionslist.Count - 2
             For ii = i + 1 To sh.storesectionslist.Count - 1
-                If sh.storesectionslist(i).rectype = 1 And sh.storesectionslist(ii).rectype = 1 Then
+                If sh.storesectionslist(i).rectype = storerectype.section And sh.storesectionslist(ii).rectype = storerectype.section Then
                     If sh.storesectionslist(i).sectionname = sh.storesectionslist(ii).sectionname Then
                         If sh.storesectionslist(i).sectionname <> "" Then
                             shmsg.Text = "Duplicate section name " & sh.storesectionslist(ii).sectionname & ".  Save cancelled."
@@ -343,7 +343,7 @@ Partial Public Class MtnShop
 
         ' first see if any sections defined have ingredients
         For secidx = idx + 1 To sh.storesectionslist.Count - 1
-            If sh.storesectionslist(secidx).rectype <> 0 Then
+            If sh.storesectionslist(secidx).rectype <> storerectype.isle Then
                 If sh.CanSectionDelete(sh.storesectionslist(secidx).storesectionid) Then
                     shmsg.Text = "Aisle has sections with ingredients.  Cannot be deleted."
                     Beep()
@@ -394,7 +394,7 @@ Partial Public Class MtnShop
             Exit Sub
         End If
 
-        If section.rectype = 0 Then  ' delete aisle with confirmation
+        If section.rectype = storerectype.isle Then  ' delete aisle with confirmation
             DeleteStoreAisle(idx)
         Else
             ' verify that section no longer has ingredients
@@ -652,7 +652,7 @@ Partial Public Class MtnShop
             sh.storesectionrec = sect
             ' update item shopping list data in database
             sh.storesectionrec.shoppingsequence = shoppingseq
-            If sh.storesectionrec.rectype = 0 Then
+            If sh.storesectionrec.rectype = storerectype.isle Then
                 If sh.storesectionrec.storeislename <> "" Then
                     ' An id of 0 marks a row not yet in the database, so it is inserted. Any other
                     ' id is updated.
@@ -763,7 +763,7 @@ Partial Public Class MtnShop
         ' row i in shschk and row i in sh are the same section, old id and new id.
         For i = 0 To shschk.storesectionslist.Count - 1
             'process sections only
-            If shschk.storesectionslist(i).rectype = 1 Then
+            If shschk.storesectionslist(i).rectype = storerectype.section Then
                 oldsecid = shschk.storesectionslist(i).storesectionid
                 newsecid = sh.storesectionslist(i).storesectionid
                 tss.storesectionid = oldsecid
@@ -844,7 +844,7 @@ Partial Public Class MtnShop
         ' confirm delete
         'delete aisles and sections
         For i = sh.storesectionslist.Count - 1 To 0 Step -1
-            If sh.storesectionslist(i).rectype = 0 Then ' delete aisle
+            If sh.storesectionslist(i).rectype = storerectype.isle Then ' delete aisle
                 If Not DeleteStoreAisle(i) Then
                     shmsg.Text = sh.stmsg
                     Beep()
@@ -881,7 +881,7 @@ Partial Public Class MtnShop
 
     Public Sub shAddAisle()
         sh.storesectionrec = New Shop.StoreSection
-        sh.storesectionrec.rectype = 0
+        sh.storesectionrec.rectype = storerectype.isle
         sh.storesectionrec.storeislename = "New Aisle"
         ' Appended to the end. Reachable from the menu only when the list is empty.
         sh.storesectionslist.Add(sh.storesectionrec)
@@ -897,7 +897,7 @@ Partial Public Class MtnShop
         Dim idx As Integer
 
         section.sectionname = "New Section"
-        section.rectype = 1
+        section.rectype = storerectype.section
 
         ' get selection in list.  insert item before selected record
         idx = shsections.SelectedIndex
@@ -915,7 +915,7 @@ Partial Public Class MtnShop
         Dim section As New Shop.StoreSection
         Dim idx As Integer
         section.sectionname = "New Section"
-        section.rectype = 1
+        section.rectype = storerectype.section
 
         ' get selection in list.  insert item before selected record
         idx = shsections.SelectedIndex
@@ -930,7 +930,7 @@ Partial Public Class MtnShop
         Dim section As New Shop.StoreSection
         Dim idx As Integer
         section.storeislename = "New Aisle"
-        section.rectype = 0
+        section.rectype = storerectype.isle
 
         ' get selection in list.  insert item before selected record
         idx = shsections.SelectedIndex
@@ -946,7 +946,7 @@ Partial Public Class MtnShop
         Dim section As New Shop.StoreSection
         Dim idx As Integer
         section.storeislename = "New Aisle"
-        section.rectype = 0
+        section.rectype = storerectype.isle
 
         ' get selection in list.  insert item before selected record
         idx = shsections.SelectedIndex
@@ -967,7 +967,7 @@ Partial Public Class MtnShop
         ' non-section row. Example: aisle at 2 followed by sections at 3 and 4 gives 3.
         notomove = 1
         For i = cursectionidx + 1 To sh.storesectionslist.Count - 1
-            If sh.storesectionslist(i).rectype <> 1 Then Exit For
+            If sh.storesectionslist(i).rectype <> storerectype.section Then Exit For
             notomove += 1
         Next
     End Sub
@@ -977,7 +977,7 @@ Partial Public Class MtnShop
 
         ' loop from current to end of list finding next isle
         For idx = cursectionidx + notomove + 1 To sh.storesectionslist.Count - 1
-            If sh.storesectionslist(idx).rectype = 0 Then
+            If sh.storesectionslist(idx).rectype = storerectype.isle Then
                 Return idx
             End If
         Next
@@ -989,7 +989,7 @@ Partial Public Class MtnShop
 
         ' loop from current to start of list finding previous isle
         For idx = cursectionidx - 1 To 0 Step -1
-            If sh.storesectionslist(idx).rectype = 0 Then
+            If sh.storesectionslist(idx).rectype = storerectype.isle Then
                 Return idx
             End If
         Next
@@ -1007,7 +1007,7 @@ Partial Public Class MtnShop
         Dim ts As Shop.StoreSection
         ts = sh.storesectionslist.Item(cursectionidx)
 
-        If sh.storesectionslist(cursectionidx).rectype = 0 Then
+        If sh.storesectionslist(cursectionidx).rectype = storerectype.isle Then
             MoveAisle(up)
         Else
             ' A section moves one row at a time and can cross an aisle row. On save it then
