@@ -22,7 +22,7 @@ Public Class MtnTemplates
         ' the next meal or day row, or at the end if none follows.
         Do Until ix > mn.templatemeallist.Count - 1
             mtrec = mw.templatelb.Items.Item(ix)
-            If mtrec.templatetype = 3 Or mtrec.templatetype = 2 Then
+            If mtrec.templatetype = mwTemplates.templatetype.Category Or mtrec.templatetype = mwTemplates.templatetype.Recipe Then
                 ix += 1
             Else
                 found = True
@@ -36,7 +36,7 @@ Public Class MtnTemplates
         mnu = sender
         mtrec.itemid = GetMealTypeId(mnu.Header)
         mtrec.itemname = mnu.Header
-        mtrec.templatetype = 1
+        mtrec.templatetype = mwTemplates.templatetype.Meal
         mn.templatemeallist.Insert(ix, mtrec)
     End Sub
     Public Function AddSelectedDish(rorc As Integer, aopt As Integer) As Boolean
@@ -52,7 +52,7 @@ Public Class MtnTemplates
         End Select
         mn.templatemealrec = New TemplateMeal
         If rorc = 0 Then
-            mn.templatemealrec.templatetype = 2
+            mn.templatemealrec.templatetype = mwTemplates.templatetype.Recipe
             mn.templatemealrec.itemid = CInt(currentitemid)
             mn.templatemealrec.itemname = currentitemname
         Else
@@ -64,7 +64,7 @@ Public Class MtnTemplates
             Else
                 mn.templatemealrec.itemname = currentitemname
             End If
-            mn.templatemealrec.templatetype = 3
+            mn.templatemealrec.templatetype = mwTemplates.templatetype.Category
             mn.templatemealrec.itemid = CInt(currentitemid)
         End If
         Select Case aopt
@@ -112,14 +112,14 @@ Public Class MtnTemplates
             mn.templatemealrec = New TemplateMeal
             mn.templatemealrec.itemid = ix + 1
             mn.templatemealrec.itemname = "Day " + mn.templatemealrec.itemid.ToString
-            mn.templatemealrec.templatetype = 0
+            mn.templatemealrec.templatetype = mwTemplates.templatetype.Day
             mn.templatemeallist.Add(mn.templatemealrec)
             For Each mtype As MealType In MealType.mealtypelist
                 If mtype.isselected Then
                     mn.templatemealrec = New TemplateMeal
                     mn.templatemealrec.itemid = mtype.mealtypeid
                     mn.templatemealrec.itemname = mtype.mealtypename
-                    mn.templatemealrec.templatetype = 1
+                    mn.templatemealrec.templatetype = mwTemplates.templatetype.Meal
                     mn.templatemeallist.Add(mn.templatemealrec)
                 End If
             Next
@@ -160,9 +160,9 @@ Public Class MtnTemplates
         ' Removes every meal, dish and category row after the selected day, up to the next day row
         ' or the end. The day row itself stays.
         Do Until recid = mn.templatemeallist.Count
-            If mn.templatemeallist(recid).templatetype = 2 Or
-                mn.templatemeallist(recid).templatetype = 3 Or
-                mn.templatemeallist(recid).templatetype = 1 Then
+            If mn.templatemeallist(recid).templatetype = mwTemplates.templatetype.Recipe Or
+                mn.templatemeallist(recid).templatetype = mwTemplates.templatetype.Category Or
+                mn.templatemeallist(recid).templatetype = mwTemplates.templatetype.Meal Then
                 mn.templatemeallist.RemoveAt(recid)
             Else
                 Exit Do
@@ -183,8 +183,8 @@ Public Class MtnTemplates
         Dim ix As Integer = mw.templatelb.SelectedIndex + 1
         DeleteMealItems = False
         Do Until ix = mn.templatemeallist.Count
-            If mn.templatemeallist.Item(ix).templatetype = 2 Or
-                mn.templatemeallist.Item(ix).templatetype = 3 Then
+            If mn.templatemeallist.Item(ix).templatetype = mwTemplates.templatetype.Recipe Or
+                mn.templatemeallist.Item(ix).templatetype = mwTemplates.templatetype.Category Then
                 mn.templatemeallist.RemoveAt(ix)
             Else
                 Exit Do
@@ -349,7 +349,7 @@ Public Class MtnTemplates
         mnu = sender
         mtrec.itemid = GetMealTypeId(mnu.Header)
         mtrec.itemname = mnu.Header
-        mtrec.templatetype = 1
+        mtrec.templatetype = mwTemplates.templatetype.Meal
         ' Replacing the row object, rather than editing it, makes the ObservableCollection signal
         ' the change to the bound list box. Dish rows under the meal are kept.
         mn.templatemeallist.RemoveAt(id)
