@@ -305,7 +305,7 @@ Public Class MtnShopList
                         Else
                             si.isselected = 0
                         End If
-                        si.origin = 2
+                        si.origin = originenum.regular
                         si.appearsinshoppinglist = ing.appearsinshoppinglist
                         si.preferredbrand = ing.preferredbrand
                         si.defaultquantity = ing.defaultquantity
