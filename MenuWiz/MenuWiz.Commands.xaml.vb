@@ -464,7 +464,7 @@ Partial Public Class MenuWiz
     Private Sub templateitems_SelectionChanged(sender As Object, e As System.Windows.RoutedPropertyChangedEventArgs(Of Object)) Handles templateitems.SelectionChanged
         Dim template As mwTemplates = templateitems.SelectedItem
         If Not template Is Nothing Then
-            ' An open body is closed first. If OpenMWObject(4) returns False, the template is not
+            ' An open body is closed first. If OpenMWObject(fclose) returns False, the template is not
             ' read and the selection is left as it was.
             If appbodyopen = True Then
                 If Not OpenMWObject(functiontype.fclose) Then

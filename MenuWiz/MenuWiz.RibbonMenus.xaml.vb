@@ -66,7 +66,7 @@ Partial Public Class MenuWiz
 
         rmn = CType(sender, RibbonMenuItem)
         If GlobalData.appbodyopen Then
-            ' While an item is open in the app body, OpenMWObject(4) must return True before
+            ' While an item is open in the app body, OpenMWObject(fclose) must return True before
             ' anything else is loaded. False abandons the click.
             If Not GlobalCode.OpenMWObject(functiontype.fclose) Then Return
         End If

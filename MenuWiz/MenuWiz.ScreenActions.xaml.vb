@@ -63,7 +63,7 @@ Partial Public Class MenuWiz
 
     Private Sub templatecontext_Click(ByVal sender As Object, ByVal e As System.Windows.RoutedEventArgs) Handles addtemplate.Click
         If appbodyopen = True Then
-            ' While an object body is open, the new template is shown only if OpenMWObject(4)
+            ' While an object body is open, the new template is shown only if OpenMWObject(fclose)
             ' returns True.
             If OpenMWObject(functiontype.fclose) = False Then Exit Sub
         End If
@@ -141,7 +141,7 @@ Partial Public Class MenuWiz
                 rmenu.IsDropDownOpen = True
                 datahaschanged = True
             Case "creplacefromsource"
-                ' The row's category becomes the current item, and AddSelectedItem(1, 0) replaces
+                ' The row's category becomes the current item, and AddSelectedItem(category, replace) replaces
                 ' the row from it. These are the same arguments as the "catreplacemenuitem"
                 ' choice.
                 currentitemid = mb.bm.MenuViewlist(origpos).categoryid
